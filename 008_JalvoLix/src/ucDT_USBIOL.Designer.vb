@@ -1,0 +1,54 @@
+Partial Class ucDT_USBIOL
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents RBPDHex As System.Windows.Forms.RadioButton
+    Friend WithEvents tbOutputsW As System.Windows.Forms.TextBox
+    Friend WithEvents cmdPDWrite As System.Windows.Forms.Button
+    Friend WithEvents tb_Version As System.Windows.Forms.TextBox
+    Friend WithEvents lbl_Version As System.Windows.Forms.Label
+    Friend WithEvents GB_ConnectedDevice As System.Windows.Forms.GroupBox
+    Friend WithEvents PBIOLDevice As System.Windows.Forms.PictureBox
+    Friend WithEvents tb_IOL_VendorID As System.Windows.Forms.TextBox
+    Friend WithEvents lbl_IOL_VendorID As System.Windows.Forms.Label
+    Friend WithEvents lbl_IOL_DeviceID As System.Windows.Forms.Label
+    Friend WithEvents tb_IOL_DeviceID As System.Windows.Forms.TextBox
+    Friend WithEvents tb_IOL_VendorName As System.Windows.Forms.TextBox
+    Friend WithEvents lbl_IOL_VendorName As System.Windows.Forms.Label
+    Friend WithEvents tb_IOL_DeviceName As System.Windows.Forms.TextBox
+    Friend WithEvents lbl_IOL_DeviceName As System.Windows.Forms.Label
+    Friend WithEvents cmd_Actuate As System.Windows.Forms.Button
+    Friend WithEvents tb_IOL_DeviceText As System.Windows.Forms.TextBox
+    Friend WithEvents lbl_IOL_DeviceText As System.Windows.Forms.Label
+    Friend WithEvents cmdDeleteDevice As System.Windows.Forms.Button
+    Friend WithEvents GBSTM32 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents tbIOLPort2 As System.Windows.Forms.TextBox
+    Friend WithEvents lblModul2 As System.Windows.Forms.Label
+    Friend WithEvents LblPort2 As System.Windows.Forms.Label
+    Friend WithEvents PBPort2 As System.Windows.Forms.PictureBox
+    Friend WithEvents PBPort_na_2 As System.Windows.Forms.PictureBox
+    Friend WithEvents PBPort2_no As System.Windows.Forms.PictureBox
+    Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents PBPort3 As System.Windows.Forms.PictureBox
+    Friend WithEvents LblPort3 As System.Windows.Forms.Label
+    Friend WithEvents tbIOLPort3 As System.Windows.Forms.TextBox
+    Friend WithEvents lblModul3 As System.Windows.Forms.Label
+    Friend WithEvents PBPort_na_3 As System.Windows.Forms.PictureBox
+    Friend WithEvents PBPort3_no As System.Windows.Forms.PictureBox
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents tbIOLPort1 As System.Windows.Forms.TextBox
+    Friend WithEvents lblModul1 As System.Windows.Forms.Label
+    Friend WithEvents LblPort1 As System.Windows.Forms.Label
+    Friend WithEvents PBPort1 As System.Windows.Forms.PictureBox
+    Friend WithEvents PBPort_na_1 As System.Windows.Forms.PictureBox
+    Friend WithEvents PBPort1_no As System.Windows.Forms.PictureBox
+    Friend WithEvents GroupBox5 As System.Windows.Forms.GroupBox
+    Friend WithEvents LblPort0 As System.Windows.Forms.Label
+    Friend WithEvents PBPort0 As System.Windows.Forms.PictureBox
+    Friend WithEvents PBPort0_no As System.Windows.Forms.PictureBox
+    Friend WithEvents PBPort_na_0 As System.Windows.Forms.PictureBox
+    Friend WithEvents tbIOLPort0 As System.Windows.Forms.TextBox
+    Friend WithEvents lblModul0 As System.Windows.Forms.Label
+    Friend WithEvents CmdCheckConfigSTM As System.Windows.Forms.Button
+    Friend WithEvents ToolTip As System.Windows.Forms.ToolTip
+End Class

@@ -1,0 +1,221 @@
+Imports IOLDT_CI
+Imports IOLDT_DC
+Imports IOLDT_IODI
+
+Partial Public Class clsUpDownload
+    Private DownloadAll As Boolean = False
+
+    Private vD As Device_Interface
+    ''' <summary>
+    ''' blockParamFailed and ParamUploadStartFailed share the value 8, so a caller testing for 8
+    ''' cannot tell them apart. waiting marks a request still in progress.
+    ''' </summary>
+    Public Enum eErr
+        ok = 0 ' Parameter download successful
+        noValues = 1
+        noConnection = 2
+        noChangedValues = 3
+        blockParamCommitFailed = 4 'Committing block parameter: write access to data storage index 2 subindex 0 failed 
+        blockParamFailed = 8
+        ParamDownloadStartFailed = 5
+        TimeOut = 6
+        modifiesOtherVariables = 7  'returns 0x80 0x23: modifies other parameters
+        ParamUploadStartFailed = 8  'returns 0x80 0x21: Application error
+        ParamUploadEndFailed = 9    'returns 0x80 0x22: Function temporary unavailable
+        blockContainsEmpty = 10     ' Cannot execute download. The download block contains empty values.
+        busy = 11                   ' Is returned if another up- or download is already running
+        waiting = 255
+        retrigger = 256
+
+    End Enum
+
+    ''' <summary>
+    ''' Written by the completion callbacks and polled by Upload. Reset to waiting before every
+    ''' request.
+    ''' </summary>
+    Private SyncFlag As eErr = eErr.ok
+    ''' <summary>
+    ''' Blocks overlapping transfers unless UpDownActiveOverride is True. Every return path of
+    ''' Upload clears it again.
+    ''' </summary>
+    Private UpDownActive As Boolean = False
+    Private UpDownActiveOverride As Boolean = False
+    Private vProgress As Device_Interface.dlgProgress
+    Private P As New clsProgress
+    Public Sub New(ByRef D As Device_Interface, ByRef pProgress As Device_Interface.dlgProgress)
+        vD = D
+        vProgress = pProgress
+    End Sub
+    Private Sub Progress(ByVal value As Integer)
+        If IsNothing(vProgress) = False Then vProgress(value)
+    End Sub
+    ''' <summary>
+    ''' Value returns vCounter as a percentage of vMax, capped at 100, and then advances the
+    ''' counter. With Init(1, 3) the calls give 33, 67, 100. A Max of 0 is treated as 100.
+    ''' </summary>
+    Private Class clsProgress
+        Private vCounter As Integer = 0
+        Private vMax As Integer = 100
+        Public Sub Init(ByVal Counter As Integer, ByVal Max As Integer)
+            vCounter = Counter
+            vMax = Max
+            If vMax = 0 Then vMax = 100
+        End Sub
+        Public Function Value() As Integer
+            Dim p As Integer
+            If vMax = 0 Then vMax = 100
+            p = 100 / vMax * vCounter
+            If p > 100 Then p = 100
+            vCounter += 1
+            Return p
+        End Function
+
+    End Class
+    Private Function ParComm() As Boolean
+        If IsNothing(vD.DCI) = True Then Return False
+        If vD.DCI.IOL_GetCommState() = CI.eDeviceConnected.COM Or vD.DCI.IOL_GetCommState() = CI.eDeviceConnected.SIO Then
+            Return True
+        Else
+        End If
+        Return False
+    End Function
+    Private Sub Download1(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef IOL_ErrorCode As UInt16, ByRef err As CI.eError)
+        If (err <> CI.eError.no_error) Or (IOL_ErrorCode <> 0) Then SyncFlag = eErr.ParamDownloadStartFailed Else SyncFlag = eErr.ok
+    End Sub
+    Private Sub Download3(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef IOL_ErrorCode As UInt16, ByRef err As CI.eError)
+        If (err <> CI.eError.no_error) Or (IOL_ErrorCode <> 0) Then SyncFlag = eErr.blockParamCommitFailed Else SyncFlag = eErr.ok
+    End Sub
+    ''' <summary>
+    ''' Reads every listed variable from the device. For devices not at revision V1_0_1 that
+    ''' support blockParameter, the reads are bracketed by writing 1 and then 2 to index 2
+    ''' subindex 0. An empty list returns ok without touching the device.
+    ''' </summary>
+    Public Function Upload(ByVal VarListType As Device_Interface.eVarListType, Optional ByRef varlist() As Device_Interface.sVarList = Nothing) As eErr
+        Dim i As Integer
+        Dim time As Integer
+        If UpDownActive = True And UpDownActiveOverride = False Then Return eErr.busy
+        UpDownActive = True
+        Dim pVarList() As Device_Interface.sVarList = vD.GetVariableListForTransfer(VarListType, varlist)
+        If pVarList.Length = 0 Then
+            UpDownActive = False
+            Return eErr.ok
+        End If
+        P.Init(1, pVarList.Length)
+        SyncFlag = eErr.waiting
+
+        Dim data() As Byte
+        If vD.DeviceType.IOLCommNetProfile.IOLRevision <> iIODI.eIOLRevision.V1_0_1 Then
+            If vD.DeviceType.ProfileBody.DeviceFunction.Features.blockParameter = True Then
+                data = New Byte() {1}
+                vD.DCI.IOL_WriteReq(2, 0, data, AddressOf Upload2)
+                ' 601 polls of 10 ms give about 6 s. Exit For leaves time at 0 or above, and
+                ' only running out of polls leaves it at -1.
+                For time = 600 To 0 Step -1
+                    System.Windows.Forms.Application.DoEvents()
+                    Threading.Thread.Sleep(10)
+                    Select Case SyncFlag
+                        Case eErr.ok
+                            Exit For
+                        Case eErr.blockParamFailed
+                            UpDownActive = False
+                            Return SyncFlag
+                        Case eErr.waiting
+                        Case Else
+                            UpDownActive = False
+                            Return SyncFlag
+                    End Select
+                Next
+                If time < 0 Then
+                    UpDownActive = False
+                    Return eErr.TimeOut
+                Else
+                End If
+            End If
+        End If
+
+        For i = 0 To pVarList.Length - 1
+            ' The connection is checked before each read, so a lost link aborts the upload
+            ' with noConnection and progress reset to 0.
+            If ParComm() = False Then
+                Progress(0)
+                UpDownActive = False
+                Return eErr.noConnection
+            End If
+            ' Progress is reported before each read, and each P.Value call advances the
+            ' counter.
+            Progress(P.Value)
+
+            SyncFlag = eErr.waiting
+            vD.DCI.IOL_ReadReq(pVarList(i).index, pVarList(i).subindex, AddressOf Upload1)
+            For time = 600 To 0 Step -1
+                System.Windows.Forms.Application.DoEvents()
+                Threading.Thread.Sleep(10)
+                Select Case SyncFlag
+                    Case eErr.ok
+                        Exit For
+                    ' A TimeOut state ends the wait for this variable only, and the loop
+                    ' continues with the next one.
+                    Case eErr.TimeOut
+                        Exit For
+                    Case eErr.waiting
+                    Case Else
+                        UpDownActive = False
+                        Return SyncFlag
+                End Select
+            Next
+            If time < 0 Then
+                UpDownActive = False
+                Return eErr.TimeOut
+            Else
+            End If
+        Next
+        ' Reset before the closing write, because the last read left the flag at ok or
+        ' TimeOut.
+        SyncFlag = eErr.waiting
+        If vD.DeviceType.IOLCommNetProfile.IOLRevision <> iIODI.eIOLRevision.V1_0_1 Then
+            If vD.DeviceType.ProfileBody.DeviceFunction.Features.blockParameter = True Then
+                data = New Byte() {2}
+                vD.DCI.IOL_WriteReq(2, 0, data, AddressOf Upload3)
+                For time = 600 To 0 Step -1
+                    System.Windows.Forms.Application.DoEvents()
+                    Threading.Thread.Sleep(10)
+                    Select Case SyncFlag
+                        Case eErr.ok
+                            Progress(0)
+                            Exit For
+                        Case eErr.waiting
+                        Case Else
+                            If SyncFlag = eErr.ParamUploadEndFailed Then
+                                Progress(0)
+                                UpDownActive = False
+                                Return SyncFlag
+                            Else
+                                Progress(0)
+                                UpDownActive = False
+                                Return SyncFlag
+                            End If
+                    End Select
+                Next
+                Progress(0)
+                If time < 0 Then
+                    UpDownActive = False
+                    Return eErr.TimeOut
+                End If
+
+            End If
+        End If
+        Progress(0)
+        UpDownActive = False
+        Return eErr.ok
+    End Function
+    ''' <summary>
+    ''' Any transport or IOL error on the opening write becomes blockParamFailed.
+    ''' </summary>
+    Private Sub Upload2(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef IOL_ErrorCode As UInt16, ByRef err As CI.eError)
+        If (err <> CI.eError.no_error) Or (IOL_ErrorCode <> 0) Then SyncFlag = eErr.blockParamFailed Else SyncFlag = eErr.ok
+    End Sub
+    Private Sub Upload3(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef IOL_ErrorCode As UInt16, ByRef err As CI.eError)
+        If (err <> CI.eError.no_error) Or (IOL_ErrorCode <> 0) Then SyncFlag = eErr.ParamUploadEndFailed Else SyncFlag = eErr.ok
+    End Sub
+
+End Class
