@@ -4,6 +4,7 @@ Public Class clsXMLInfo
     ''' reads back comma-separated.
     ''' </summary>
     Private Col_IODD As New System.Collections.Specialized.NameValueCollection
+    Private NotWellFormed As Boolean = False
 
     Sub New(ByRef sXML As String)
         Dim xmlSr As System.IO.TextReader
@@ -20,7 +21,7 @@ Public Class clsXMLInfo
         ReDim ElementPath(-1)
 
         With XMLR
-            Do While .Read()
+            Do While ReadNode(XMLR)
                 Select Case .NodeType
                     Case Xml.XmlNodeType.Element
                         'Store in Col_IODD
@@ -72,6 +73,10 @@ Public Class clsXMLInfo
                         Col_IODD.Add(ElementPathToString(ElementPath, .Name), .Value)
                     Case Xml.XmlNodeType.XmlDeclaration
                         XmlVersion = .Value
+                        ' The declaration's attributes are stored under "\@name", e.g. "\@encoding".
+                        Do While .MoveToNextAttribute
+                            Col_IODD.Add("\@" & .Name, .Value)
+                        Loop
                 End Select
             Loop
         End With
@@ -82,6 +87,23 @@ Public Class clsXMLInfo
         xmlSr.Close()
 
     End Sub
+    ''' <summary>
+    ''' Reads the next node. Text that is not well-formed ends the reading and sets IsNotWellFormed;
+    ''' what was read before the fault stays stored.
+    ''' </summary>
+    Private Function ReadNode(ByVal XMLR As Xml.XmlReader) As Boolean
+        Try
+            Return XMLR.Read()
+        Catch ex As Xml.XmlException
+            NotWellFormed = True
+            Return False
+        End Try
+    End Function
+
+    Public Function IsNotWellFormed() As Boolean
+        Return NotWellFormed
+    End Function
+
     Private Function GetElementFromPath(ByVal CheckPath As String, ByVal Path As String) As String
         Dim Temp As String
         Dim LTemp As Integer

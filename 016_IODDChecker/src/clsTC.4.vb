@@ -417,15 +417,14 @@ Partial Public Class clsTC
         Dim strHeader As String = "test case : ""Check regarding IODD"" : "
 
         ' D.FileName is a language file. Cutting at its last dash before the extension gives the
-        ' parent name. "V-D-20230115-IODD1.1-de.xml" becomes "V-D-20230115-IODD1.1.XML".
+        ' parent name. "V-D-20230115-IODD1.1-de.xml" becomes "V-D-20230115-IODD1.1.xml".
         Dim requiredParentFile As String = GetFile(D.FileName)   ' <VENDOR...><DEVICE>-<DATE>-iodd1.1.xml
 
         ' get parent file name
         For jj As Integer = requiredParentFile.Length - 4 To 1 Step -1
             If Mid(requiredParentFile, jj, 1) = "-" Then
-                ' The extension is built in uppercase. Dir on Windows matches file names without
-                ' regard to case.
-                requiredParentFile = Mid(requiredParentFile, 1, jj - 1) + "." + "XML"
+                ' The extension is kept as the language file writes it.
+                requiredParentFile = Mid(requiredParentFile, 1, jj - 1) + Mid(requiredParentFile, requiredParentFile.Length - 3)
                 Exit For
             End If
         Next

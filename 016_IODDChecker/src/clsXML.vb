@@ -414,8 +414,8 @@ Done:
     ' WhereAttrValue: the attribute value which is searched for
     'FindAttr: is the attribute for which the position is returned.
     '          If FindAttr is not found then the returned position is the start of referred element
-    Public Function GLC(ByRef XMLstr As String, ByVal XMLpath As String, ByVal WhereAttr As String, _
-                        ByVal WhereAttrValue As String, ByVal FindAttr As String) As String
+    Public Function GLC(ByRef XMLstr As String, ByVal XMLpath As String, Optional ByVal WhereAttr As String = "", _
+                        Optional ByVal WhereAttrValue As String = "", Optional ByVal FindAttr As String = "") As String
 
         Dim sMsg As String
         Dim sSearch, LcText As String
@@ -460,8 +460,14 @@ Done:
 
                 If WhereAttr <> "" Then
                     'find also the attribute WhereAttr = WhereAttrValue
-                    If IsNothing(XPathNodeIterator.Current.SelectSingleNode("@" & WhereAttr)) = False Then
-                        If XPathNodeIterator.Current.SelectSingleNode("@" & WhereAttr).Value = WhereAttrValue Then
+                    ' A WhereAttr that is no attribute name (e.g. ">#") matches nothing.
+                    Dim WhereNode As System.Xml.XPath.XPathNavigator = Nothing
+                    Try
+                        WhereNode = XPathNodeIterator.Current.SelectSingleNode("@" & WhereAttr)
+                    Catch ex As System.Xml.XPath.XPathException
+                    End Try
+                    If IsNothing(WhereNode) = False Then
+                        If WhereNode.Value = WhereAttrValue Then
                             Found = True
                             Exit Do
                         End If

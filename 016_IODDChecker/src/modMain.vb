@@ -103,7 +103,7 @@ Module modMain
                     Loop
                     ' A help line runs Main1 once with only "-?". Otherwise each listed file is
                     ' checked with the same options.
-                    If cmdArgs.Length = 1 And cmdArgs(0) = "-?" Then
+                    If cmdArgs.Length = 1 AndAlso cmdArgs(0) = "-?" Then
                         Main1(cmdArgs, OneRun)
                     Else
                         For I = 0 To Files.Length - 1
@@ -228,11 +228,11 @@ Module modMain
         ElseIf IODDType = clsIODD.eIODDType.ExternalTextDocument Then
             File = GetFile(FileName)
             ' Starts before the four-character extension and cuts at the last "-", e.g.
-            ' "ABC-IODD1.1-de.xml" becomes "ABC-IODD1.1.XML". With no "-" the name stays
-            ' unchanged.
+            ' "ABC-IODD1.1-de.xml" becomes "ABC-IODD1.1.xml" (the extension kept as written). With
+            ' no "-" the name stays unchanged.
             For i = File.Length - 4 To 1 Step -1
                 If Mid(File, i, 1) = "-" Then
-                    File = Mid(File, 1, i - 1) & ".XML"
+                    File = Mid(File, 1, i - 1) & Mid(File, File.Length - 3)
                     Exit For
                 End If
             Next
@@ -268,6 +268,7 @@ Module modMain
                             Console.ReadKey()
                         End If
                     Next
+                    Return Zw
             End Select
         Else
             Return Main_Check(cmdArgs, Append, Checksum)
@@ -616,17 +617,17 @@ Module modMain
     End Sub
 
     ''' <summary>
-    ''' Returns the text after the last "\", e.g. "C:\a\b.xml" gives "b.xml". A name without "\" is
-    ''' returned unchanged, and "/" is not treated as a separator.
+    ''' Returns the text after the last "\" or "/", e.g. "C:\a\b.xml" gives "b.xml". A name without
+    ''' a separator is returned unchanged.
     ''' </summary>
     Public Function GetFile(ByVal FileWithPath As String) As String
         ' Datei aus FileWithPath selektiert
-        If InStr(FileWithPath, "\") = 0 Then
+        If InStr(FileWithPath, "\") = 0 And InStr(FileWithPath, "/") = 0 Then
             GetFile = FileWithPath
         Else
             Dim i As Integer
             For i = Len(FileWithPath) To 1 Step -1
-                If Mid(FileWithPath, i, 1) = "\" Then
+                If Mid(FileWithPath, i, 1) = "\" Or Mid(FileWithPath, i, 1) = "/" Then
                     Exit For
                 End If
             Next
@@ -635,29 +636,29 @@ Module modMain
     End Function
 
     ''' <summary>
-    ''' Returns the folder without the trailing "\", e.g. "C:\a\b.xml" gives "C:\a". Returns "" when
-    ''' there is no "\".
+    ''' Returns the folder without the trailing "\" or "/", e.g. "C:\a\b.xml" gives "C:\a". Returns ""
+    ''' when there is no separator.
     ''' </summary>
     Public Function GetPath(ByVal Datei As String) As String
         ' Path f. Datei
-        If InStr(Datei, "\") = 0 Then Return ""
-        Do While Microsoft.VisualBasic.Right(Datei, 1) <> "\"
+        If InStr(Datei, "\") = 0 And InStr(Datei, "/") = 0 Then Return ""
+        Do While Microsoft.VisualBasic.Right(Datei, 1) <> "\" And Microsoft.VisualBasic.Right(Datei, 1) <> "/"
             Datei = Microsoft.VisualBasic.Left(Datei, Len(Datei) - 1)
         Loop
         GetPath = Microsoft.VisualBasic.Left(Datei, Len(Datei) - 1)
     End Function
 
     ''' <summary>
-    ''' Like GetPath but keeps the trailing "\", e.g. "C:\a\". Returns "" when there is no "\", so
+    ''' Like GetPath but keeps the trailing separator, e.g. "C:\a\". Returns "" when there is none, so
     ''' joining it with a name leaves the bare name.
     ''' </summary>
     Public Function GetPathWithSlash(ByVal Datei As String) As String
         ' Path f. Datei
-        If InStr(Datei, "\") = 0 Then Return ""
-        Do While Microsoft.VisualBasic.Right(Datei, 1) <> "\"
+        If InStr(Datei, "\") = 0 And InStr(Datei, "/") = 0 Then Return ""
+        Do While Microsoft.VisualBasic.Right(Datei, 1) <> "\" And Microsoft.VisualBasic.Right(Datei, 1) <> "/"
             Datei = Microsoft.VisualBasic.Left(Datei, Len(Datei) - 1)
         Loop
-        GetPathWithSlash = Microsoft.VisualBasic.Left(Datei, Len(Datei) - 1) & "\"
+        GetPathWithSlash = Datei
     End Function
 
     ' Writes text to the log file if required, otherwise to the console
