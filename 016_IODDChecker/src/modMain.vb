@@ -84,8 +84,9 @@ Module modMain
                                 If Temp <> "" Then
                                     ReDim Preserve Files(Files.Length)
                                     ' A path is kept as given only when its second character is
-                                    ' ":". Anything else is joined to the program directory.
-                                    If Strings.Mid(Temp, 2, 1) <> ":" Then
+                                    ' ":" or it starts with "/". Anything else is joined to the
+                                    ' program directory.
+                                    If Strings.Mid(Temp, 2, 1) <> ":" And Strings.Mid(Temp, 1, 1) <> "/" Then
                                         Temp = My.Application.Info.DirectoryPath & "\" & Temp
                                     End If
                                     Files(Files.Length - 1) = Temp
