@@ -1,0 +1,154 @@
+''' <summary>
+''' Runs the checker as a user does, through modMain.Main, on copies of the sample IODD in Data.
+''' One class, so the tests run one after another (modMain keeps its state in module fields).
+''' </summary>
+Public Class CheckerTests
+    Private Const IODD As String = "Acme-Sensor1-20240101-IODD1.1.xml"
+    Private Const LANG As String = "Acme-Sensor1-20240101-IODD1.1-de.xml"
+    Private ReadOnly Folder As String
+
+    Public Sub New()
+        Folder = Path.Combine(Path.GetTempPath(), "iodd-tests-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Folder)
+        For Each src In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data"))
+            File.Copy(src, Path.Combine(Folder, Path.GetFileName(src)))
+        Next
+    End Sub
+
+    Private Function F(name As String) As String
+        Return Path.Combine(Folder, name)
+    End Function
+
+    ''' <summary>Writes a variant of the sample IODD: Change(original text) gives the new one.</summary>
+    Private Sub Edit(name As String, Change As Func(Of String, String))
+        File.WriteAllText(F(name), Change(File.ReadAllText(F(name))))
+    End Sub
+
+    Private Function Run(ByRef Output As String, ParamArray args() As String) As Integer
+        Dim sw As New StringWriter, old = Console.Out
+        Console.SetOut(sw)
+        Try
+            Return modMain.Main(args)
+        Finally
+            Console.SetOut(old)
+            Output = sw.ToString()
+        End Try
+    End Function
+
+    <Fact>
+    Sub ChecksOneIODD()
+        Dim o As String = ""
+        Assert.Equal(0, Run(o, F(IODD)))
+        Assert.Contains("validation against schema IODD1.1.xsd : ok", o)
+        Assert.Equal(38, o.Split({vbLf}, StringSplitOptions.None).Count(Function(l) l.StartsWith("test case : ") AndAlso l.TrimEnd().EndsWith(": ok")))
+        Assert.Contains("0 errors found", o)
+        Assert.Contains("Stamp is not valid", o)
+    End Sub
+
+    <Fact>
+    Sub LogFileAndNoWarnings()
+        Dim o As String = ""
+        Assert.Equal(0, Run(o, F(LANG), "-l" & F("check.log")))
+        Assert.Contains("5 warnings found", o)
+        Dim log = File.ReadAllText(F("check.log"))
+        Assert.Contains("Checks file : " & F(IODD), log)
+        Assert.Contains("Checks file : " & F(LANG), log)
+        Assert.Equal(0, Run(o, F(LANG), "-w", "-k"))
+        Assert.DoesNotContain("warning :", o)
+        Assert.Contains("0 warnings found", o)
+    End Sub
+
+    <Fact>
+    Sub DefSkipsStandardDefinitionFiles()
+        Dim o As String = ""
+        File.Copy(F(IODD), F("IODD-StandardDefinitions1.1.xml"))
+        Edit("IODD-StandardDefinitions1.1.xml", Function(s) s.Replace("2024-01-01", "2024-01-02"))
+        Assert.Equal(1, Run(o, F("IODD-StandardDefinitions1.1.xml")))
+        Assert.Equal(0, Run(o, F("IODD-StandardDefinitions1.1.xml"), "-def"))
+        Assert.DoesNotContain("test case", o)
+    End Sub
+
+    <Fact>
+    Sub StampWrittenCheckedAndTampered()
+        Dim o As String = ""
+        Assert.Equal(7, Run(o, F(IODD), "-crc"))
+        Assert.Equal(0, Run(o, F(IODD), "-s"))
+        Assert.Contains("Stamp written", o)
+        Assert.DoesNotContain("crc=""0""", File.ReadAllText(F(IODD)))
+        Assert.Equal(0, Run(o, F(IODD), "-crc"))
+        Assert.DoesNotContain("test case", o)
+        Assert.Equal(0, Run(o, F(IODD)))
+        Assert.Contains("Stamp is valid", o)
+        Edit(IODD, Function(s) s.Replace("A small sensor", "A large sensor"))
+        Assert.Equal(7, Run(o, F(IODD), "-crc"))
+        ' With errors, -s resets the stamp to 0.
+        Edit(IODD, Function(s) s.Replace("2024-01-01", "2024-01-02"))
+        Assert.Equal(1, Run(o, F(IODD), "-s"))
+        Assert.Contains("Stamp set to 0", o)
+        Assert.Contains("crc=""0""", File.ReadAllText(F(IODD)))
+    End Sub
+
+    <Fact>
+    Sub HelpAndCommandLineErrors()
+        Dim o As String = ""
+        Assert.Equal(4, Run(o, "-?"))
+        Assert.Contains("Return values:", o)
+        Assert.Equal(5, Run(o, F(IODD), "-x"))
+        Assert.Contains("Parameter -x not existing", o)
+        Assert.Equal(5, Run(o, F("missing.xml")))
+        Assert.Contains("Error in Parameter: <Filename>", o)
+    End Sub
+
+    <Fact>
+    Sub BatchRunsTheFilesOfTestLst()
+        Dim o As String = ""
+        Dim lst = Path.Combine(Path.GetDirectoryName(GetType(clsParser).Assembly.Location), "TEST.LST")
+        Try
+            ' Only "+" lines count with -+; the missing file is not marked.
+            File.WriteAllText(lst, "' comment" & vbLf & "-w -l" & F("batch.log") & " -+" & vbLf &
+                              "+" & F(IODD) & vbLf & F("missing.xml") & vbLf & "+" & F(LANG) & vbLf)
+            Assert.Equal(0, Run(o, "-ELNERO"))
+            Dim log = File.ReadAllText(F("batch.log"))
+            Assert.Equal(3, log.Split({"Checks file : "}, StringSplitOptions.None).Length - 1)
+            Assert.Contains("Checks file : " & F(LANG), log)
+            File.Delete(lst)   ' the checker keeps the list open
+            File.WriteAllText(lst, "' only a comment" & vbLf)
+            Assert.Equal(0, Run(o, "-ELNERO"))
+        Finally
+            File.Delete(lst)
+        End Try
+    End Sub
+
+    <Fact>
+    Sub LanguageFileNotCheckedWhenMainIODDFails()
+        Dim o As String = ""
+        Edit(IODD, Function(s) s.Replace("2024-01-01", "2024-01-02"))
+        Assert.Equal(1, Run(o, F(LANG)))
+        Assert.DoesNotContain("Checks file : " & F(LANG), o)
+    End Sub
+
+    <Fact>
+    Sub FaultyFilesGiveTheirExitCodes()
+        Dim o As String = ""
+        Dim orig = File.ReadAllText(F(IODD))
+        File.WriteAllText(F(IODD), orig.Replace("</ProfileHeader>", "</ProfileHeade>"))
+        Assert.Equal(3, Run(o, F(IODD)))
+        File.WriteAllText(F(IODD), orig.Replace("IODD/2010/10""", "IODD/2009/11"""))
+        Assert.Equal(2, Run(o, F(IODD)))
+        Assert.Contains("is not valid for IODD1.1", o)
+        File.WriteAllText(F(IODD), orig.Replace("<DocumentInfo version=""V1.0"" releaseDate=""2024-01-01"" copyright=""Copyright 2024 Acme""/>", ""))
+        Assert.Equal(2, Run(o, F(IODD)))
+        Assert.Contains("No check of business rules", o)
+        File.WriteAllText(F(IODD), orig.Replace("<ObserverRoleMenuSet>" & vbLf & "          <IdentificationMenu menuId=""M_Ident""/>", "<ObserverRoleMenuSet>" & vbLf & "          <IdentificationMenu menuId=""M_None""/>"))
+        Assert.Equal(1, Run(o, F(IODD)))
+        Assert.Contains("test case : ""User interface menuset references"" : errors occured", o)
+    End Sub
+
+    <Fact>
+    Sub LinkedImageIsChecked()
+        Dim o As String = ""
+        Edit(IODD, Function(s) s.Replace("<DeviceVariant productId=""S1"">", "<DeviceVariant productId=""S1"" deviceIcon=""Acme-Sensor1-icon.png"">"))
+        Assert.Equal(1, Run(o, F(IODD)))
+        Assert.Contains("test case : ""File name convention and format of linked files""", o)
+    End Sub
+End Class
