@@ -2201,8 +2201,8 @@ Public Class clsIODD
         sFilter = Left(GetFile(IODD_File), GetFile(IODD_File).Length - 4) & "-???????.xml"
         sVerzeichnis = GetPath(IODD_File)
         If sVerzeichnis = "" Then
-            ' An empty directory becomes "\", the root of the current drive.
-            sVerzeichnis = "\"
+            ' A bare file name lies in the current directory.
+            sVerzeichnis = CurDir()
         End If
         Files = My.Computer.FileSystem.GetFiles(sVerzeichnis, FileIO.SearchOption.SearchTopLevelOnly, sFilter)
         ReDim FI(Files.Count - 1)

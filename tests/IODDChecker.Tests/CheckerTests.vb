@@ -3,6 +3,7 @@
 ''' One class, so the tests run one after another (modMain keeps its state in module fields).
 ''' </summary>
 Public Class CheckerTests
+    Implements IDisposable
     Private Const IODD As String = "Acme-Sensor1-20240101-IODD1.1.xml"
     Private Const LANG As String = "Acme-Sensor1-20240101-IODD1.1-de.xml"
     Private ReadOnly Folder As String
@@ -13,6 +14,10 @@ Public Class CheckerTests
         For Each src In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data"))
             File.Copy(src, Path.Combine(Folder, Path.GetFileName(src)))
         Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Folder, True)
     End Sub
 
     Private Function F(name As String) As String
