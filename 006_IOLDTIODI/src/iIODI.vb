@@ -138,9 +138,24 @@ Public Interface iIODI
 	''' <summary>
 	''' Same values as iIODI_ID.eIOLRevisionId, but a distinct type, so map between them by value.
 	''' </summary>
+	''' <summary>
+	''' The parts spell the revisions several ways; every 1.0 name is V10, every 1.1 name V11, and
+	''' an unknown revision or no device is 0. rev_1_0_1 (IODD 1.0.1) is the IODD of a 1.0 device.
+	''' </summary>
 	Enum eIOLRevision
+		unknown = 0
+		noDevice = 0
+		_UNKNOWN_ = 0
 		V10 = &H10
+		V1_0 = &H10
+		V1_0_1 = &H10
+		T1_0_1 = &H10
+		rev_1_0_1 = &H10
 		V11 = &H11
+		V1_1 = &H11
+		V_11 = &H11
+		T1_1_1 = &H11
+		Revision_V11 = &H11
 	End Enum
 
 End Interface

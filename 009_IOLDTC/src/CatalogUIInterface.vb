@@ -8,6 +8,14 @@ Public Interface CatalogUIInterface
         FromFile
         FromDir
         FromDirAndSubDir
+        ' The names the catalogs and the project use
+        thisIODDOnly = FromFile
+        oneFile = FromFile
+        allIODD = FromDir
+        currentDirectory = FromDir
+        allIODDRekursive = FromDirAndSubDir
+        recursive = FromDirAndSubDir
+        RangeAll = FromDirAndSubDir
     End Enum
 
     Class clsVariant

@@ -37,12 +37,20 @@ Public Module modCommon
         withTimestamp
         followTimestamp
         init
+        ' The names the other parts pass: a new session opens the log, the others are stamped.
+        NewSession = init
+        Err = withTimestamp
+        [Error] = withTimestamp
+        TraceError = withTimestamp
+        Info = withTimestamp
+        Warning = withTimestamp
     End Enum
 
     Public Enum eFormat
         hex 'Hex value of byte16
         dec '0..255
         chr 'display the signs of string to the user 
+        ShortHex = hex
     End Enum
 
     Public Function msg(ByVal TextId As String, ByVal DefaultText As String) As String
@@ -58,7 +66,7 @@ Public Module modCommon
         ' because basic function GetFile is not allowed in kompatibly level 3 We have to parse ourself for the \ char
         Dim i As Integer = Len(FileWithPath)
         Do While i >= 1
-            If Mid(FileWithPath, i, 1) = "\" Then Exit Do
+            If Mid(FileWithPath, i, 1) = "\" Or Mid(FileWithPath, i, 1) = "/" Then Exit Do
             i = i - 1
         Loop
         Return Mid(FileWithPath, i + 1)
@@ -68,7 +76,7 @@ Public Module modCommon
         ' because basic function GetFile is not allowed in kompatibly level 3 We have to parse ourself for the \ char
         Dim i As Integer = Len(FileWithPath)
         Do While i >= 1
-            If Mid(FileWithPath, i, 1) = "\" Then Exit Do
+            If Mid(FileWithPath, i, 1) = "\" Or Mid(FileWithPath, i, 1) = "/" Then Exit Do
             i = i - 1
         Loop
         Return Mid(FileWithPath, i + 1, Len(FileWithPath) - i - 4)
@@ -76,7 +84,7 @@ Public Module modCommon
 
     Public Function GetPath(ByVal fileName As String) As String
         If IsNothing(fileName) Then Return ""
-        While Right(fileName, 1) <> "\"
+        While Right(fileName, 1) <> "\" And Right(fileName, 1) <> "/"
             fileName = Left(fileName, Len(fileName) - 1)
         End While
         fileName = Left(fileName, Len(fileName) - 1)
@@ -85,8 +93,8 @@ Public Module modCommon
     End Function
 
     Public Function GetPathWithSlash(ByVal path As String) As String
-        If InStr(path, "\") = 0 Then Return ""
-        While Right(path, 1) <> "\"
+        If InStr(path, "\") = 0 And InStr(path, "/") = 0 Then Return ""
+        While Right(path, 1) <> "\" And Right(path, 1) <> "/"
             path = Left(path, Len(path) - 1)
         End While
         path = Left(path, Len(path) - 1)

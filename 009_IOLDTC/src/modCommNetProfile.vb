@@ -15,6 +15,13 @@ Public Module modCommNetProfile
       IOLINK_FB
       Technology
       SIO
+      ' The names the device catalog and the tools use
+      none = unknown
+      Safety = IOLINK_safety
+      Wireless = IOLINK_wireless
+      FunctionBlock = IOLINK_FB
+      TechnologyInterface = Technology
+      DI_C_Q = IOLINK
    End Enum
 
    Enum eFBCommNetProfile
@@ -25,6 +32,14 @@ Public Module modCommNetProfile
       EtherNetIP
       EtherCAT
       IndustrialEthernet
+      CommNetProfileCCLINK
+      ' The names the transports and the project use
+      SerialComLayer = USB
+      CommNetProfileUSB = USB
+      CommNetProfileProfinet = PROFINET
+      CommNetProfileProfibus = PROFIBUS
+      CommNetProfileEtherCAT = EtherCAT
+      CommNetProfileEthernet = IndustrialEthernet
    End Enum
 
    Class clsIOLCommNetProfile
@@ -190,6 +205,10 @@ Public Module modCommNetProfile
                vText = "Industrial Ethernet"
                vAbbr = "IE"
                vImageName = "IndustrialEthernet"
+            Case eFBCommNetProfile.CommNetProfileCCLINK
+               vText = "CC-Link"
+               vAbbr = "CC"
+               vImageName = "INTERFACE"
             ' As in clsIOLCommNetProfile, undefined values are stored as unknown.
             Case Else
                vCommNetProfile = eFBCommNetProfile.unknown
