@@ -23,7 +23,13 @@ Public Class clsUcIODI ' base class for ucIODI
     End Sub
 
 
+    Private vIODI_direct As iIODI_direct
+
+    ''' <summary>
+    ''' Kept for ReadVariable/WriteVariable below; an override calls MyBase to keep it.
+    ''' </summary>
     Public Overridable Sub SetIODI_direct(ByRef pIODI_direct As iIODI_direct) Implements iIODI_DI.SetIODI_direct
+        vIODI_direct = pIODI_direct
     End Sub
     Public Overridable Sub Activate() Implements iIODI_DI.Activate
     End Sub
@@ -37,9 +43,11 @@ Public Class clsUcIODI ' base class for ucIODI
     '===================================================================
 
     Public Function WriteVariable(ByVal Index As Integer, ByVal Subindex As Integer, ByVal Data() As Byte) As UShort Implements iIODI_direct.WriteVariable
+        If Not IsNothing(vIODI_direct) Then Return vIODI_direct.WriteVariable(Index, Subindex, Data)
     End Function
 
     Public Function ReadVariable(ByVal Index As Integer, ByVal Subindex As Integer, ByRef Data() As Byte) As UShort Implements iIODI_direct.ReadVariable
+        If Not IsNothing(vIODI_direct) Then Return vIODI_direct.ReadVariable(Index, Subindex, Data)
     End Function
 
 End Class

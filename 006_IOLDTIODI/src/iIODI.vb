@@ -79,11 +79,16 @@ Public Interface iIODI
 		nc
 		preoperate
 		operate
+		SIO
+		' The names the device's plug-in interface uses
+		NOCOMM = nc
+		COM = operate
 	End Enum
 
 	Enum eOnlineParAccess
 		rw
 		ro
+		na
 	End Enum
 
 	Enum ePDAccess
@@ -105,6 +110,9 @@ Public Interface iIODI
 		observer = 2
 		maintenance = 1
 		specialist = 0
+		userObservatorRole = observer
+		userMaintenanceRole = maintenance
+		userSpecialistRole = specialist
 	End Enum
 
 	Enum e_VariableState
@@ -115,6 +123,7 @@ Public Interface iIODI
 		changed = 5
 		readerror = 6
 		writeerror = 7
+		no_error = empty
 	End Enum
 
 	Enum eIODIError
@@ -128,8 +137,17 @@ Public Interface iIODI
 		syntax
 		notValid
 		timeout
+		Var_Modify_access_deniedError
+		' The names the device's plug-in interface uses
+		no_error = ok
+		Variable_Not_Found = variableDoesNotExist
+		Recorditem_Not_Found = itemDoesNotExist
+		no_record = notARecord
+		no_array = notAnArray
+		SyntaxError = syntax
+		NoNumber_Or_SizeZero = notValid
 		''' <summary>
-		''' The jump to 100 leaves 10 to 99 unused; ok is 0, so zero means success.
+		''' The jump to 100 leaves 11 to 99 unused; ok is 0, so zero means success.
 		''' </summary>
 		internalError = 100                    'COMM: special code
 
@@ -138,6 +156,14 @@ Public Interface iIODI
 	''' <summary>
 	''' Same values as iIODI_ID.eIOLRevisionId, but a distinct type, so map between them by value.
 	''' </summary>
+	''' <summary>
+	''' Inspection level of a port (low four bits): vendor ID, device ID and serial number are
+	''' checked, the master's IDENTICAL (CI.eInspectionLevel).
+	''' </summary>
+	Enum eInspectionLevel
+		VendorIdDeviceIdSerial = 2
+	End Enum
+
 	''' <summary>
 	''' The parts spell the revisions several ways; every 1.0 name is V10, every 1.1 name V11, and
 	''' an unknown revision or no device is 0. rev_1_0_1 (IODD 1.0.1) is the IODD of a 1.0 device.
