@@ -14,11 +14,40 @@ Public Interface CI
         SIO_INPUT = 3
         SIO_OUTPUT = 4
         SIO_INOUT = 5
+        ' The names the master, project, tool-calling and main parts use, by meaning
+        inactive = NC : DISABLED = NC : portNotUse = NC : Not_Configured = NC : Not_Used = NC
+        PortDeactivated = NC : AllDeActivated = NC : DeactivatedIOL = NC : Undefined = NC
+        standardInput = SIO_INPUT : DI = SIO_INPUT : Digital_Input = SIO_INPUT : DIC_Input = SIO_INPUT
+        Digital_Input_Module = SIO_INPUT
+        standardOutput = SIO_OUTPUT : [DO] = SIO_OUTPUT : Digital_Output = SIO_OUTPUT
+        SIO = SIO_INOUT
+        IOL_COM1 = IOLINK_PO : IOL_COM2 = IOLINK_OP : IOL_COM3 = IOLINK_FALLBACK
+        IOL_Visit = IOLINK_PO_FALLBACK : SIO_and_IOL = IOLINK_OP_FALLBACK
+        IOL_MANUAL = IOLINK_OP : ManualConfiguration = IOLINK_OP : ConfPort = IOLINK_OP
+        ReadParamAndConfigPort = IOLINK_OP : PortModeDEVICECOMREADY = IOLINK_OP : IO_Link = IOLINK_OP
+        IOL_AUTOSTART = IOLINK_PO : AutoIdentification = IOLINK_PO : IOL_Auto = IOLINK_PO
+        IOL_Automatic = IOLINK_PO
+        Auto_SIO = IOLINK_FALLBACK : IO_Link_SIO = IOLINK_FALLBACK
+        IOLNonStandardPort = 20
+        Comm_Error = 21
+        EventCapture = 22
+        Safety = 23
+        smartSensorMode1 = 24
+        DEVICEINPUT16bytes = 25
+    End Enum
+    ''' <summary>
+    ''' Details of the vendor-specific port modes that have none.
+    ''' </summary>
+    Enum eConfiguredModeDetails
+        Not_Used_No_Details = 0
+        Comm_Error_No_Details = 0
     End Enum
     Enum eDSState
         unknown = 0
         empty = 1
         valid = 2
+        Disabled = 3
+        None = unknown
     End Enum
     ''' <summary>
     ''' Mixes small status values (0, 1, 2) with &amp;H80 and &amp;HFF. Compare by equality, not by
@@ -30,6 +59,13 @@ Public Interface CI
         operate = &HFF
         unknown = 1
         noMasterConnection = 2
+        SIO = 3
+        ' The names the master, device and main parts use
+        NotConnected = nc : not_Connected = nc : [None] = nc : No = nc : offline = nc
+        Initialized = unknown : UNDEFINED = unknown
+        tryToConnect = preoperate : inComing = preoperate
+        online = operate : COM = operate : Yes = operate
+        noBaudrate = noMasterConnection
     End Enum
     ''' <summary>
     ''' The numbers match the DSCOMMAND note in eCommCommand: 1 upload, 2 download, 3 clear.
@@ -38,6 +74,7 @@ Public Interface CI
         UPLOAD = 1
         DOWNLOAD = 2
         CLEAR = 3
+        DSDownloadNewDataStorage = DOWNLOAD
     End Enum
     ''' <summary>
     ''' ENABLED is &amp;H81 Or &amp;H82, so it carries both the UPLOAD and DOWNLOAD bits. DISABLED
@@ -48,6 +85,14 @@ Public Interface CI
         ENABLED = &H83
         UPLOAD = &H81
         DOWNLOAD = &H82
+        ' The vendor names of the tool-calling part and the master part, by meaning
+        UNDEFINED = DISABLED : NoStorage = DISABLED : ConfigDisabled = DISABLED : NA_Dummy = DISABLED
+        Upload_and_Download = ENABLED : downloadAndStore = ENABLED : ActivatedByMaster = ENABLED
+        RestoreParallel_En_DS_Incompatible_Dev = ENABLED : Auto_Detect = ENABLED
+        Download_active = ENABLED : AutoBackupUseIfAvailable = ENABLED
+        DSCMinVerifyDSSize = ENABLED : DSCMinVerify = ENABLED : DSCMaxVerifyDSSize = ENABLED
+        Download_inactive = UPLOAD : DownloadDisabled = UPLOAD
+        UploadDisabled = DOWNLOAD
     End Enum
     ''' <summary>
     ''' ALL is 0, so it cannot be found with a bit test against the other types.
@@ -57,6 +102,7 @@ Public Interface CI
         [WARNING] = &H20
         [MESSAGE] = &H10
         [ALL] = &H0
+        IOLInformation = [MESSAGE]
     End Enum
     ''' <summary>
     ''' APPEARS is SINGLESHOT Or DISAPPEARS (&amp;H40 Or &amp;H80 = &amp;HC0).
@@ -77,6 +123,7 @@ Public Interface CI
         DL = 2
         AL = 3
         APP = 4
+        IOLMaster = 5
     End Enum
 
     Enum eMode
@@ -87,7 +134,7 @@ Public Interface CI
         SIO_INPUT = 3
         SIO_OUTPUT = 4
         SIO_INOUT = 5
-
+        SIO_MODE = SIO_INOUT
 
     End Enum
     ''' <summary>
@@ -100,6 +147,7 @@ Public Interface CI
         INVERT
         P = &H80
         N = &H40
+        Automatic = NORMAL : Cycle_Time = NORMAL
     End Enum
 
     Class clsCIMasterPort
@@ -175,7 +223,10 @@ Public Interface CI
         End Function
     End Class
 
-    Enum eCommCommand
+    ''' <summary>
+    ''' Command byte of a telegram (a Byte, so that telegrams can be built from it).
+    ''' </summary>
+    Enum eCommCommand As Byte
         GETMASTERINFO = &H67
         MASTERINFOINDICATION = &H69
 
@@ -227,6 +278,56 @@ Public Interface CI
         IDLE = &H9B
 
         DUMMY = &HFF
+
+        ' The names the UDP and USB transports use: requests, confirmations and the tags of their
+        ' request queues are the telegram's command byte
+        ConnectReq = CONNECT : ConnectCon = CONNECT : IOL_Connect = CONNECT
+        DisconnectReq = DISCONNECT : DisconnectCon = DISCONNECT
+        IdleReq = IDLE : IdleCon = IDLE : IOL_Idle = IDLE : CMD_IOL_IdleCon = IDLE
+        GetMasterInfoReq = GETMASTERINFO : GetMasterInfoCon = GETMASTERINFO : GetMasterInfoRes = GETMASTERINFO
+        IOL_GetMasterInfo = GETMASTERINFO : CMD_IOL_GetMasterInfoReq = GETMASTERINFO : Int_GetMasterInfo = GETMASTERINFO
+        CommNotificationIndln_Master_ConfigStatus = MASTERINFOINDICATION
+        GetModeReq = GETMODE : GetModeCon = GETMODE : IOL_GetMode = GETMODE : CMD_IOL_GetModeReq = GETMODE
+        GetPortConfigReq = GETPORTCONFIG : GetPortConfigCon = GETPORTCONFIG : IOL_GetPortConfig = GETPORTCONFIG
+        CMD_IOL_GetPortConfigReq = GETPORTCONFIG
+        SetPortConfigReq = SETPORTCONFIG : SetPortConfigCon = SETPORTCONFIG : IOL_SetPortConfig = SETPORTCONFIG
+        CMD_IOL_SetPortConfigReq = SETPORTCONFIG
+        SetCommandReq = SETCOMMAND : SetCommandCon = SETCOMMAND : IOL_SetCommand = SETCOMMAND
+        CMD_IOL_SetCommandReq = SETCOMMAND
+        ReadParamReq = ALREADREQ : IOL_Read = ALREADREQ : CMD_IOL_ReadReq = ALREADREQ
+        ReadConnectCon = ALREADCON : ReadConnectErr = ALREADERR
+        WriteParamReq = ALWRITEREQ : IOL_Write = ALWRITEREQ : CMD_IOL_WriteReq = ALWRITEREQ
+        WriteConnectCon = ALWRITECON : WriteConnectErr = ALWRITEERR
+        ReadProcessDataInputsReq = READPROCESSDATA : ReadProcessDataInputsCon = READPROCESSDATA
+        IOL_ReadProcessDataInputs = READPROCESSDATA : CMD_IOL_ReadProcessDataInputsReq = READPROCESSDATA
+        WriteProcessDataReq = WRITEPROCESSDATA : WriteProcessDataCon = WRITEPROCESSDATA
+        IOL_WriteProcessDataOutputs = WRITEPROCESSDATA : CMD_IOL_WriteProcessDataOutputsReq = WRITEPROCESSDATA
+        ReadProcessDataOutputsReq = READPROCESSOUTPUTS : ReadProcessDataOutputsCon = READPROCESSOUTPUTS
+        IOL_ReadProcessDataOutputs = READPROCESSOUTPUTS : CMD_IOL_ReadProcessDataOutputsReq = READPROCESSOUTPUTS
+        DSCommandReq = DSCOMMAND : DSCommandCon = DSCOMMAND : IOL_DSCommand = DSCOMMAND : CMD_IOL_DSCommandReq = DSCOMMAND
+        DSContentGetReq = DSCONTENTGET : DSContentGetCon = DSCONTENTGET : IOL_DSContentGet = DSCONTENTGET
+        CMD_IOL_DSContentGetReq = DSCONTENTGET
+        DSContentSetReq = DSCONTENTSET : DSContentSetCon = DSCONTENTSET : IOL_DSContentSetData = DSCONTENTSET
+        CMD_IOL_DSContentSetDataReq = DSCONTENTSET
+        DSContentSetStartReq = DSCONTENTSETSTART : DSContentSetStartCon = DSCONTENTSETSTART
+        IOL_DSContentSetStart = DSCONTENTSETSTART : CMD_IOL_DSContentSetReq = DSCONTENTSETSTART
+        Int_MasterDiscoveryGet = MASTERDISCOVERYGET : eMasterDiscoveryGet = MASTERDISCOVERYGET
+        Int_MasterDiscoverySet = MASTERDISCOVERYSET : eMasterDiscoverySet = MASTERDISCOVERYSET
+        Int_MasterDiscoveryBlink = MASTERDISCOVERYBLINK : eMasterDiscoveryBlink = MASTERDISCOVERYBLINK
+        ' names of the UDP transport's telegram log: an event and a mode telegram received
+        Int_TelegramIndication = EventInd : Int_DevcieEvent = GETMODE
+        ' commands no telegram carries here
+        GetEventReq = &HFB
+        CommNotificationIndShutDown = &HFC
+        Int_Comm = &HFD
+    End Enum
+
+    ''' <summary>
+    ''' Type byte of a telegram: 3 for the GETPORTCONFIG of revision V3, else 2.
+    ''' </summary>
+    Enum eTelType As Byte
+        e2 = 2
+        e3 = 3
     End Enum
 
     ''' <summary>
@@ -288,12 +389,32 @@ Public Interface CI
         DEVICE_NOT_AVAILABLE = -2
         INTERNAL_ERROR = -1
         OK = 0
+        ' The names the transports and upper parts use: every success is 0, every failure has its
+        ' own negative value
+        success = 0 : none = 0 : no_error = 0 : NOERROR = 0 : IOL_NO_ERROR = 0
+        timeout = -13
+        master_error = -14
+        LLIadrRef = -15
+        UDPNotConnected = -16
+        UDPDisconnected = -17
+        Err_WrongState = -18
+        errPortInUse = -19
+        errDeviceNotAvailable = -20
+        errDeviceDisconnected = -21
+        ReceiveFail = -22
+        CommLoss = -23
+        Loading = -24
     End Enum
 
     Enum eInspectionLevel
         NONE = 0                'No inspection at all.
         COMPATIBLE = 1           'Vendor ID and Device ID are accepted for compatible devices. (Device ID defines device behaviour). Type, serial number, revision and function ID are checked and accepted when different
         IDENTICAL = 2            'Vendor ID, device ID, type, serial number, revision and function ID have to be identical.
+        ' The names the master, tool-calling and main parts use, by meaning
+        noCheck = NONE : NO_CHECK = NONE : No_Vendor_ID_or_DeviceID_check = NONE
+        CheckCompatible = COMPATIBLE : TypeCompatibility = COMPATIBLE : TYPE_COMP = COMPATIBLE
+        CompatibleOrIdentical = COMPATIBLE
+        CheckIdentical = IDENTICAL : IdentityCheck = IDENTICAL : TYPE_IDENT = IDENTICAL
     End Enum
 
     ''' <summary>
@@ -311,9 +432,15 @@ Public Interface CI
         COMERROR = 255
     End Enum
 
+    ''' <summary>
+    ''' Parallel is PROFINET; Serial, Profibus and DPV1 are PROFIBUS DP; MC has a bus of its own.
+    ''' </summary>
     Enum eBuscategory
         PN
         DP
+        busCategoryMC
+        Parallel = PN
+        Serial = DP : Profibus = DP : busCategoryDPV1 = DP
     End Enum
 
     'Event cmd received
@@ -395,6 +522,7 @@ Public Interface CI
         [PD_OUT_VALID] = 6     'MASTER IO-Link Only
         [PD_OUT_INVALID] = 7   'MASTER IO-Link Only
         [OPERATE] = 8          'MASTER
+        IOL_Command_Deviceoperate = [OPERATE]
     End Enum
     Delegate Sub IOL_SetPortConfigCon(ByVal Port As UInteger, ByRef err As eError)
     Delegate Sub IOL_SetCommandCon(ByVal Port As UInteger, ByVal err As eError)

@@ -10,6 +10,10 @@ Public Interface CI_LLI
         IOLMmissing = 4
         NotSupported = 5
         NoDriver = 6
+        FirmwareUpdateRequiredNotSupportedNotValid = 7
+        ' The names the USB transport uses
+        notset = actual : FirmwareUpdateRequired = updateRequired
+        FirmwareUpdateRequiredNotSupported = outOfDate : MasterNotSupported = NotSupported
     End Enum
     Enum eIPAddressMode
         RW = 1
@@ -18,6 +22,7 @@ Public Interface CI_LLI
         DHCP_SET = 8
         NAME_RW = 16
         NAME_RO = 16
+        DefinedByDD = 32
     End Enum
 
     Delegate Sub LLI_GetMasterInfoCon(ByRef CommRef As String, ByRef MasterInfo As clsMasterInfo, ByRef err As CI.eError)
