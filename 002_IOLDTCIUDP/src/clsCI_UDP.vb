@@ -6,7 +6,7 @@ Imports IOLDT_CI
 ''' through the callbacks passed to IOL_ConnectReq.
 ''' </summary>
 Public Class clsCI_UDP
-    Inherits CI
+    Implements CI
 
 
     Private UDP As clsCI_UDP_Comm
@@ -44,7 +44,8 @@ Public Class clsCI_UDP
         Connected = False
         Dim Thread_ As Threading.Thread
         Try
-            Thread_ = New Threading.Thread(AddressOf Texecute)
+            ' A background thread, so that the worker loop does not keep the process alive.
+            Thread_ = New Threading.Thread(AddressOf Texecute) With {.IsBackground = True}
             Thread_.Start()
         Catch ex As Exception
 
@@ -70,7 +71,7 @@ Public Class clsCI_UDP
     End Function
 
 
-    Public Sub Execute()
+    Public Sub Execute() Implements CI.Execute
         If ServiceInWork Then
         End If
         ServiceInWork = False
@@ -171,7 +172,7 @@ Public Class clsCI_UDP
                             If Not IsNothing(IOL_ConnectReq_dis) Then
                                 ' The caller learns of the loss before the master and the
                                 ' low-level link are shut down.
-                                IOL_ConnectReq_dis(eError.UDPNotConnected)
+                                IOL_ConnectReq_dis(CI.eError.UDPNotConnected)
                             End If
                             UDP.IOL_DisconnectReq(Nothing)
                             LLI.LLI_Disconnect(CommRef)
@@ -197,7 +198,7 @@ Public Class clsCI_UDP
     Private Sub IOL_IdleReq(ByVal d As clsCI_UDP_Comm.IOL_IdleCon)
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_Idle
+        qe.CommCommand = CI.eCommCommand.IOL_Idle
         qe.CommRef = CommRef
         qe.IOL_IdleCon = d
         Q(CommRef).Queue.Enqueue(qe)
@@ -214,7 +215,7 @@ Public Class clsCI_UDP
     ''' <summary>
     ''' Raw bytes from the low-level link are handed to the comm layer for parsing.
     ''' </summary>
-    Private Sub LLI_ReceiveCon(ByRef CommRef As String, ByRef Data() As Byte, ByRef err As eError)
+    Private Sub LLI_ReceiveCon(ByRef CommRef As String, ByRef Data() As Byte, ByRef err As CI.eError)
         UDP.Receive(Data)
     End Sub
 
@@ -225,7 +226,7 @@ Public Class clsCI_UDP
     ''' The low-level link is opened first, then the connect request is queued. Connected only
     ''' becomes True in ConnectCon after an OK result.
     ''' </summary>
-    Public Overloads Sub IOL_ConnectReq(ByVal pCommRef As String, ByVal baudrate As UInteger, ByVal TimeOut As Byte, ByVal d As CI.IOL_ConnectCon, ByVal dis As CI.IOL_DisconnectCon, ByVal MCSind As CI.IOL_MasterInfoIndication)
+    Public Overloads Sub IOL_ConnectReq(ByVal pCommRef As String, ByVal baudrate As UInteger, ByVal TimeOut As Byte, ByVal d As CI.IOL_ConnectCon, ByVal dis As CI.IOL_DisconnectCon, ByVal MCSind As CI.IOL_MasterInfoIndication) Implements CI.IOL_ConnectReq
         CommRef = pCommRef
         IOL_ConnectReq_d = d
         IOL_ConnectReq_dis = dis
@@ -243,7 +244,7 @@ Public Class clsCI_UDP
         LLI.LLI_Connect(CommRef, 0, ProtocolRevision, AddressOf LLI_ReceiveCon, Nothing)
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_Connect
+        qe.CommCommand = CI.eCommCommand.IOL_Connect
         qe.CommRef = CommRef
         qe.TimeOut = TimeOut
         qe.IOL_ConnectCon = AddressOf ConnectCon
@@ -255,7 +256,7 @@ Public Class clsCI_UDP
     End Sub
 
     Private Sub ConnectCon(ByRef err As CI.eError)
-        If err = eError.OK Then
+        If err = CI.eError.OK Then
             Connected = True
             ' The timeout handler is only attached once the connection has succeeded.
             UDP.TimeOut = New clsCI_UDP_Comm.D_Timeout(AddressOf UDPTimeOut)
@@ -303,7 +304,7 @@ Public Class clsCI_UDP
     Private Sub UDPTimeOut()
         Disconnect()
         If Not IsNothing(IOL_ConnectReq_dis) Then
-            IOL_ConnectReq_dis(eError.UDPDisconnected)
+            IOL_ConnectReq_dis(CI.eError.UDPDisconnected)
         End If
     End Sub
 
@@ -312,17 +313,17 @@ Public Class clsCI_UDP
     ''' An empty CommRef means IOL_ConnectReq was never called, so nothing is sent. Otherwise the
     ''' caller is told UDPDisconnected.
     ''' </summary>
-    Public Sub IOL_DisconnectReq()
+    Public Sub IOL_DisconnectReq() Implements CI.IOL_DisconnectReq
         If Not CommRef = "" Then
             UDP.IOL_DisconnectReq(Nothing)
             UDPTimeOut()
         End If
     End Sub
 
-    Public Sub IOL_DSCommandReq(ByVal Port As UInteger, ByVal DSCommand As CI.eDSCommand, ByVal d As CI.IOL_DSCommandCon)
+    Public Sub IOL_DSCommandReq(ByVal Port As UInteger, ByVal DSCommand As CI.eDSCommand, ByVal d As CI.IOL_DSCommandCon) Implements CI.IOL_DSCommandReq
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_DSCommand
+        qe.CommCommand = CI.eCommCommand.IOL_DSCommand
         qe.CommRef = CommRef
         qe.Port = Port
         qe.DSCommand = DSCommand
@@ -331,10 +332,10 @@ Public Class clsCI_UDP
         Mut.ReleaseMutex()
     End Sub
 
-    Public Sub IOL_DSContentGetReq(ByVal Port As UInteger, ByVal d As CI.IOL_DSContentGetCon)
+    Public Sub IOL_DSContentGetReq(ByVal Port As UInteger, ByVal d As CI.IOL_DSContentGetCon) Implements CI.IOL_DSContentGetReq
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_DSContentGet
+        qe.CommCommand = CI.eCommCommand.IOL_DSContentGet
         qe.CommRef = CommRef
         qe.Port = Port
         ' Starts with an empty buffer.
@@ -347,19 +348,19 @@ Public Class clsCI_UDP
         Mut.ReleaseMutex()
     End Sub
 
-    Private Sub IOL_DSContentGetReq1(ByVal Port As UInteger, ByVal Counter As Byte, ByVal Data() As Byte, ByVal d As CI.IOL_DSContentGetCon, ByRef err As eError)
+    Private Sub IOL_DSContentGetReq1(ByVal Port As UInteger, ByVal Counter As Byte, ByVal Data() As Byte, ByVal d As CI.IOL_DSContentGetCon, ByRef err As CI.eError)
         ' Only a counter of 128 or more calls d and frees the worker via Execute. Lower counters
         ' return without doing anything.
         If Counter >= 128 Then
-            d(Port, Data, eError.OK)
+            d(Port, Data, CI.eError.OK)
             Execute()
         End If
     End Sub
 
-    Public Sub IOL_DSContentSetReq(ByVal Port As UInteger, ByRef Content() As Byte, ByVal d As CI.IOL_DSContentSetCon)
+    Public Sub IOL_DSContentSetReq(ByVal Port As UInteger, ByRef Content() As Byte, ByVal d As CI.IOL_DSContentSetCon) Implements CI.IOL_DSContentSetReq
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_DSContentSetStart
+        qe.CommCommand = CI.eCommCommand.IOL_DSContentSetStart
         qe.CommRef = CommRef
         qe.Port = Port
         ' 255 marks the first step of the transfer. IOL_DSContentSetReq1 treats it as "continue",
@@ -373,8 +374,8 @@ Public Class clsCI_UDP
         Q(CommRef).Queue.Enqueue(qe)
         Mut.ReleaseMutex()
     End Sub
-    Private Sub IOL_DSContentSetReq1(ByVal Port As UInteger, ByVal Counter As Byte, ByVal Content() As Byte, ByVal SegmentLength As Integer, ByVal MaxBufferLength As Integer, ByVal d As CI.IOL_DSContentSetCon, ByRef err As eError)
-        If err = eError.OK Then
+    Private Sub IOL_DSContentSetReq1(ByVal Port As UInteger, ByVal Counter As Byte, ByVal Content() As Byte, ByVal SegmentLength As Integer, ByVal MaxBufferLength As Integer, ByVal d As CI.IOL_DSContentSetCon, ByRef err As CI.eError)
+        If err = CI.eError.OK Then
             Dim t As DateTime = Now
             Dim ts As String = t.Second & ":" & t.Millisecond
             ' Example: a counter of 130 calls d and stops, 255 or 5 queue another data step, and
@@ -385,7 +386,7 @@ Public Class clsCI_UDP
             End If
             Mut.WaitOne()
             Dim qe As New clsQueueElement
-            qe.CommCommand = eCommCommand.IOL_DSContentSetData
+            qe.CommCommand = CI.eCommCommand.IOL_DSContentSetData
             qe.CommRef = CommRef
             qe.Port = Port
             qe.Counter = Counter
@@ -404,20 +405,20 @@ Public Class clsCI_UDP
 
     End Sub
 
-    Public Sub IOL_GetMasterInfoReq(ByVal d As CI.IOL_GetMasterInfoCon)
+    Public Sub IOL_GetMasterInfoReq(ByVal d As CI.IOL_GetMasterInfoCon) Implements CI.IOL_GetMasterInfoReq
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_GetMasterInfo
+        qe.CommCommand = CI.eCommCommand.IOL_GetMasterInfo
         qe.CommRef = CommRef
         qe.IOL_GetMasterInfoCon = d
         Q(CommRef).Queue.Enqueue(qe)
         Mut.ReleaseMutex()
     End Sub
 
-    Public Sub IOL_GetModeReq(ByVal Port As UInteger, ByVal d As CI.IOL_GetModeCon)
+    Public Sub IOL_GetModeReq(ByVal Port As UInteger, ByVal d As CI.IOL_GetModeCon) Implements CI.IOL_GetModeReq
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_GetMode
+        qe.CommCommand = CI.eCommCommand.IOL_GetMode
         qe.CommRef = CommRef
         qe.Port = Port
         qe.IOL_GetModeCon = d
@@ -425,10 +426,10 @@ Public Class clsCI_UDP
         Mut.ReleaseMutex()
     End Sub
 
-    Public Sub IOL_GetPortConfigReq(ByVal Port As UInteger, ByVal d As CI.IOL_GetPortConfigCon)
+    Public Sub IOL_GetPortConfigReq(ByVal Port As UInteger, ByVal d As CI.IOL_GetPortConfigCon) Implements CI.IOL_GetPortConfigReq
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_GetPortConfig
+        qe.CommCommand = CI.eCommCommand.IOL_GetPortConfig
         qe.CommRef = CommRef
         qe.Port = Port
         qe.IOL_GetPortConfigCon = d
@@ -436,14 +437,14 @@ Public Class clsCI_UDP
         Mut.ReleaseMutex()
     End Sub
 
-    Public Function IOL_IsConnected() As Boolean
+    Public Function IOL_IsConnected() As Boolean Implements CI.IOL_IsConnected
         Return LLI.LLI_IsConnected(CommRef)
     End Function
 
-    Public Sub IOL_ReadProcessDataInputsReq(ByVal Port As UInteger, ByVal d As CI.IOL_ReadProcessDataInputsCon)
+    Public Sub IOL_ReadProcessDataInputsReq(ByVal Port As UInteger, ByVal d As CI.IOL_ReadProcessDataInputsCon) Implements CI.IOL_ReadProcessDataInputsReq
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_ReadProcessDataInputs
+        qe.CommCommand = CI.eCommCommand.IOL_ReadProcessDataInputs
         qe.CommRef = CommRef
         qe.Port = Port
         qe.IOL_ReadProcessDataInputsCon = d
@@ -451,10 +452,10 @@ Public Class clsCI_UDP
         Mut.ReleaseMutex()
     End Sub
 
-    Public Sub IOL_ReadProcessDataOutputsReq(ByVal Port As UInteger, ByVal d As CI.IOL_ReadProcessDataOutputsCon)
+    Public Sub IOL_ReadProcessDataOutputsReq(ByVal Port As UInteger, ByVal d As CI.IOL_ReadProcessDataOutputsCon) Implements CI.IOL_ReadProcessDataOutputsReq
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_ReadProcessDataOutputs
+        qe.CommCommand = CI.eCommCommand.IOL_ReadProcessDataOutputs
         qe.CommRef = CommRef
         qe.Port = Port
         qe.IOL_ReadProcessDataOutputsCon = d
@@ -462,10 +463,10 @@ Public Class clsCI_UDP
         Mut.ReleaseMutex()
     End Sub
 
-    Public Sub IOL_ReadReq(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByVal d As CI.IOL_ReadCon)
+    Public Sub IOL_ReadReq(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByVal d As CI.IOL_ReadCon) Implements CI.IOL_ReadReq
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_Read
+        qe.CommCommand = CI.eCommCommand.IOL_Read
         qe.CommRef = CommRef
         qe.Port = Port
         qe.index = Index
@@ -475,10 +476,10 @@ Public Class clsCI_UDP
         Mut.ReleaseMutex()
     End Sub
 
-    Public Sub IOL_SetCommandReq(ByVal Port As UInteger, ByVal Command As CI.eCommand, ByVal CycleTime As UInteger, ByVal d As CI.IOL_SetCommandCon)
+    Public Sub IOL_SetCommandReq(ByVal Port As UInteger, ByVal Command As CI.eCommand, ByVal CycleTime As UInteger, ByVal d As CI.IOL_SetCommandCon) Implements CI.IOL_SetCommandReq
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_SetCommand
+        qe.CommCommand = CI.eCommCommand.IOL_SetCommand
         qe.CommRef = CommRef
         qe.Port = Port
         qe.Command = Command
@@ -488,10 +489,10 @@ Public Class clsCI_UDP
         Mut.ReleaseMutex()
     End Sub
 
-    Public Sub IOL_SetPortConfigReq(ByVal Port As UInteger, ByRef PC As CI.clsPortConfig, ByVal d As CI.IOL_SetPortConfigCon)
+    Public Sub IOL_SetPortConfigReq(ByVal Port As UInteger, ByRef PC As CI.clsPortConfig, ByVal d As CI.IOL_SetPortConfigCon) Implements CI.IOL_SetPortConfigReq
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_SetPortConfig
+        qe.CommCommand = CI.eCommCommand.IOL_SetPortConfig
         qe.CommRef = CommRef
         qe.Port = Port
         qe.PC = PC
@@ -500,10 +501,10 @@ Public Class clsCI_UDP
         Mut.ReleaseMutex()
     End Sub
 
-    Public Sub IOL_WriteProcessDataOutputsReq(ByVal Port As UInteger, ByRef ProcessData() As Byte, ByVal d As CI.IOL_WriteProcessDataOutputsCon)
+    Public Sub IOL_WriteProcessDataOutputsReq(ByVal Port As UInteger, ByRef ProcessData() As Byte, ByVal d As CI.IOL_WriteProcessDataOutputsCon) Implements CI.IOL_WriteProcessDataOutputsReq
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_WriteProcessDataOutputs
+        qe.CommCommand = CI.eCommCommand.IOL_WriteProcessDataOutputs
         qe.CommRef = CommRef
         qe.Port = Port
         qe.ProcessData = ProcessData
@@ -512,10 +513,10 @@ Public Class clsCI_UDP
         Mut.ReleaseMutex()
     End Sub
 
-    Public Sub IOL_WriteReq(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef data() As Byte, ByVal d As CI.IOL_WriteCon)
+    Public Sub IOL_WriteReq(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef data() As Byte, ByVal d As CI.IOL_WriteCon) Implements CI.IOL_WriteReq
         Mut.WaitOne()
         Dim qe As New clsQueueElement
-        qe.CommCommand = eCommCommand.IOL_Write
+        qe.CommCommand = CI.eCommCommand.IOL_Write
         qe.CommRef = CommRef
         qe.Port = Port
         qe.index = Index
@@ -526,11 +527,11 @@ Public Class clsCI_UDP
         Mut.ReleaseMutex()
     End Sub
 
-    Public Sub IOL_EventRegister(ByVal d As CI.IOL_EventIndication)
+    Public Sub IOL_EventRegister(ByVal d As CI.IOL_EventIndication) Implements CI.IOL_EventRegister
         UDP.IOL_EventRegister(d)
     End Sub
 
-    Public WriteOnly Property CI_MasterPorts() As CI.clsCIMasterPort()
+    Public WriteOnly Property CI_MasterPorts() As CI.clsCIMasterPort() Implements CI.CI_MasterPorts
         Set(ByVal value() As CI.clsCIMasterPort)
 
         End Set
@@ -555,10 +556,10 @@ Public Class clsCI_UDP
     ''' </summary>
     Friend Class clsQueueElement
         Public CommRef As String = ""
-        Public CommCommand As eCommCommand = eCommCommand.IOL_Idle
+        Public CommCommand As CI.eCommCommand = CI.eCommCommand.IOL_Idle
         Public Port As UInteger = 0
         Public TimeOut As Byte = 0
-        Public DSCommand As IOLDT_CI.CI.eDSCommand = eDSCommand.DSDownloadNewDataStorage
+        Public DSCommand As IOLDT_CI.CI.eDSCommand = CI.eDSCommand.DSDownloadNewDataStorage
         Public Counter As Byte = 0
         ''' <summary>
         ''' Empty array by default, not Nothing.
@@ -568,7 +569,7 @@ Public Class clsCI_UDP
         Public MaxBufferLength As Integer = 0
         Public index As Integer = 0
         Public subindex As Integer = 0
-        Public Command As CI.eCommand = eCommand.IOL_Command_Deviceoperate
+        Public Command As CI.eCommand = CI.eCommand.IOL_Command_Deviceoperate
         Public CycleTime As UInteger = 0
         Public PC As CI.clsPortConfig = Nothing
         Public data() As Byte = Nothing

@@ -1,7 +1,7 @@
 Imports System.Timers
 Imports IOLDT_C
 
-Friend Class clsCI_UDP_Comm
+Public Class clsCI_UDP_Comm
     Private LLI As IOLDT_CI.CI_LLI
     Private ProtocolRevision As String
     Private QueueHandler As IOLDT_CI.CI
@@ -813,6 +813,47 @@ Friend Class clsCI_UDP_Comm
         End Select
         d_IOL_GetPortConfigCon = d
         Return PrepareRetry(New Byte() {5, 0, revision, 16, Port}, Port, cRetries)
+    End Function
+
+    ''' <summary>
+    ''' SETPORTCONFIG: the same 37-byte layout as the GETPORTCONFIG answer, byte 5 (the answer's
+    ''' result) 0: [6] mode details, [7] mode, [8] revision, [9] data storage, [13] inspection level,
+    ''' [14..15] vendor ID, [16..18] device ID, [19..34] serial number, [35] input, [36] output length.
+    ''' </summary>
+    Public Function IOL_SetPortConfigReq(Port As UInteger, ByRef PC As IOLDT_CI.CI.clsPortConfig, d As IOLDT_CI.CI.IOL_SetPortConfigCon) As IOLDT_CI.CI.eError
+        d_IOL_SetPortConfigCon = d
+        Dim Command(36) As Byte
+        Command(0) = 37 : Command(2) = 2 : Command(3) = &HF : Command(4) = CByte(Port)
+        Command(6) = PC.ModeDetails
+        Command(7) = CByte(PC.ConfiguredMode)
+        Command(8) = CByte(PC.ConfiguredRevisionId)
+        Command(9) = CByte(PC.DSConfigure)
+        Command(13) = CByte(PC.InspectionLevel)
+        Command(14) = CByte((PC.VendorID \ 256) And &HFF) : Command(15) = CByte(PC.VendorID And &HFF)
+        Command(16) = CByte((PC.DeviceID \ 65536) And &HFF) : Command(17) = CByte((PC.DeviceID \ 256) And &HFF)
+        Command(18) = CByte(PC.DeviceID And &HFF)
+        Dim snr() As Byte = System.Text.Encoding.UTF8.GetBytes(If(PC.SerialNumber, ""))
+        Array.ConstrainedCopy(snr, 0, Command, 19, Math.Min(snr.Length, 16))
+        Command(35) = CByte(PC.InputLength)
+        Command(36) = CByte(PC.OutputLength)
+        Return PrepareRetry(Command, Port, cRetries)
+    End Function
+
+    ''' <summary>
+    ''' SETCOMMAND: [5] command, [6] cycle time code.
+    ''' </summary>
+    Public Function IOL_SetCommandReq(Port As UInteger, Command As IOLDT_CI.CI.eCommand, CycleTime As UInteger, d As IOLDT_CI.CI.IOL_SetCommandCon) As IOLDT_CI.CI.eError
+        d_IOL_SetCommandCon = d
+        Dim Code As Byte = (New IOLDT_CI.CI.clsPortMode).GetCycleTimeCode(CInt(CycleTime))
+        Return PrepareRetry(New Byte() {7, 0, 2, &H1, CByte(Port), CByte(Command), Code}, Port, cRetries)
+    End Function
+
+    ''' <summary>
+    ''' DSCOMMAND: [5] 1 upload, 2 download, 3 clear.
+    ''' </summary>
+    Public Function IOL_DSCommandReq(Port As UInteger, DSCommand As IOLDT_CI.CI.eDSCommand, d As IOLDT_CI.CI.IOL_DSCommandCon) As IOLDT_CI.CI.eError
+        D_IOL_DSCommandCon = d
+        Return PrepareRetry(New Byte() {6, 0, 2, &H15, CByte(Port), CByte(DSCommand)}, Port, cRetries)
     End Function
 
     Public Function IOL_ReadProcessDataInputsReq(Port As UInteger, d As IOLDT_CI.CI.IOL_ReadProcessDataInputsCon) As IOLDT_CI.CI.eError

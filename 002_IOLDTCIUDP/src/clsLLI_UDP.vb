@@ -4,8 +4,6 @@ Option Explicit On
 Imports System.Threading
 Imports IOLDT_C.modCommon
 Imports IOLDT_CI
-Imports IOLDT_CI.CI
-Imports IOLDT_CI.CI_LLI
 Imports System.Timers
 
 Public Class clsLLI_UDP
@@ -17,17 +15,17 @@ Public Class clsLLI_UDP
     Private Mut As New System.Threading.Mutex
 
     Private Connections() As clsConnection = {}
-    Private LLI_GetMasterInfoCon As LLI_GetMasterInfoCon = Nothing
-    Private LLI_MasterDiscoveryBlinkCon As LLI_MasterDiscoveryBlinkCon
-    Private IOLMaster As New clsMasterDiscoveryList
+    Private LLI_GetMasterInfoCon As CI_LLI.LLI_GetMasterInfoCon = Nothing
+    Private LLI_MasterDiscoveryBlinkCon As CI_LLI.LLI_MasterDiscoveryBlinkCon
+    Private IOLMaster As New CI_LLI.clsMasterDiscoveryList
     Private ixNew As Integer = 0
-    Private UdpIOLMaster() As clsMasterDiscoveryGet = {}
-    Private d_LLI_MasterDiscoveryGetCon As LLI_MasterDiscoveryGetCon
+    Private UdpIOLMaster() As CI_LLI.clsMasterDiscoveryGet = {}
+    Private d_LLI_MasterDiscoveryGetCon As CI_LLI.LLI_MasterDiscoveryGetCon
     Private timerMasterDiscovery As System.Timers.Timer
-    Private LLI_MasterDiscoverySetCon As LLI_MasterDiscoverySetCon
+    Private LLI_MasterDiscoverySetCon As CI_LLI.LLI_MasterDiscoverySetCon
     Private ConnectionLost As Boolean = False
 
-    Public Function Open() As Boolean
+    Public Function Open() As Boolean Implements CI_LLI.Open
         'create client
         Try
             m_Client = New System.Net.Sockets.UdpClient
@@ -39,7 +37,7 @@ Public Class clsLLI_UDP
 
         'start receiving  thread
         Try
-            Dim readThread As New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf Receive))
+            Dim readThread As New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf Receive)) With {.IsBackground = True}
             readThread.Start()
         Catch ex As System.Exception
             Return False
@@ -49,7 +47,7 @@ Public Class clsLLI_UDP
     End Function
 
 
-    Public Function Install() As Boolean
+    Public Function Install() As Boolean Implements CI_LLI.Install
         'Install Servicefile in Windows Firewall
         Dim firewall As New clsFirewall
         firewall.OpenFirewall()
@@ -58,12 +56,12 @@ Public Class clsLLI_UDP
     End Function
 
 
-    Public Function LLI_Connect(ByVal CommRef As String, ByVal baudrate As UInteger, ByVal ProtocolRevision As String, ByVal drec As LLI_ReceiveCon, ByVal ddis As LLI_DisconnectCon) As eError
+    Public Function LLI_Connect(ByVal CommRef As String, ByVal baudrate As UInteger, ByVal ProtocolRevision As String, ByVal drec As CI_LLI.LLI_ReceiveCon, ByVal ddis As CI_LLI.LLI_DisconnectCon) As CI.eError Implements CI_LLI.LLI_Connect
 
         'Check connection reference
         For i As Integer = 0 To Connections.Length - 1
             If (Connections(i).CommRef = CommRef) Then
-                Return eError.LLIadrRef
+                Return CI.eError.LLIadrRef
             End If
         Next
 
@@ -76,7 +74,7 @@ Public Class clsLLI_UDP
 
     End Function
 
-    Public Sub LLI_Disconnect(ByVal CommRef As String)
+    Public Sub LLI_Disconnect(ByVal CommRef As String) Implements CI_LLI.LLI_Disconnect
         For i As Integer = 0 To Connections.Length - 1
             If (Connections(i).CommRef = CommRef) Then
                 For j As Integer = (i + 1) To Connections.Length - 1
@@ -88,10 +86,10 @@ Public Class clsLLI_UDP
         Next
     End Sub
 
-    Public Sub LLI_GetMasterInfoReq(ByVal CommRef as String, ByVal d As LLI_GetMasterInfoCon) Implements CI_LLI.LLI_GetMasterInfoReq
+    Public Sub LLI_GetMasterInfoReq(ByVal CommRef as String, ByVal d As CI_LLI.LLI_GetMasterInfoCon) Implements CI_LLI.LLI_GetMasterInfoReq
         LLI_GetMasterInfoCon = d
 
-        Dim b() As Byte = {5, 0, eTelType.e2, eCommCommand.Int_GetMasterInfo, 0}
+        Dim b() As Byte = {5, 0, CI.eTelType.e2, CI.eCommCommand.Int_GetMasterInfo, 0}
 
         Dim RemoteIpEndPoint As New System.Net.IPEndPoint(System.Net.IPAddress.Parse(CommRef), 1999)
         Mut.WaitOne()
@@ -110,9 +108,9 @@ Public Class clsLLI_UDP
         Next
 
         If Not err Then
-            Dim new_MasterInfo = New clsMasterInfo
+            Dim new_MasterInfo = New CI_LLI.clsMasterInfo
             new_MasterInfo.DeviceId = "none"
-            d.Invoke(CommRef, New_MasterInfo, eError.timeout)
+            d.Invoke(CommRef, New_MasterInfo, CI.eError.timeout)
         End If
     End Sub
 
@@ -127,7 +125,7 @@ Public Class clsLLI_UDP
 
         Dim x As Integer = CType(request(3), Integer)
         Try
-            Dim com As eCommCommand = CType(x, eCommCommand)
+            Dim com As CI.eCommCommand = CType(x, CI.eCommCommand)
 
             cmd = com.ToString()
             cmd = cmd & " " & DebugPrintDecode(Text, com, request)
@@ -136,12 +134,12 @@ Public Class clsLLI_UDP
         End Try
     End Sub
 
-    Private Function DebugPrintDecode(ByVal req As String, ByVal cmd As eCommCommand, ByRef request() As Byte) As String
+    Private Function DebugPrintDecode(ByVal req As String, ByVal cmd As CI.eCommCommand, ByRef request() As Byte) As String
         DebugPrintDecode = ""
         Select Case req
             Case "Receive"
                 Select Case cmd
-                    Case eCommCommand.Int_TelegramIndication
+                    Case CI.eCommCommand.Int_TelegramIndication
 
                         Dim DataLengthPD As Integer = CType(request(10) + &H100 * request(11), Integer)
 
@@ -160,7 +158,7 @@ Public Class clsLLI_UDP
                                 DebugPrintDecode = DebugPrintDecode & " ???"
                         End Select
 
-                    Case eCommCommand.Int_DevcieEvent
+                    Case CI.eCommCommand.Int_DevcieEvent
 
                         'Port
                         DebugPrintDecode = DebugPrintDecode & " Port " & CType(request(4), Integer).ToString
@@ -181,7 +179,7 @@ Public Class clsLLI_UDP
 
             Case "Send"
                 Select Case cmd
-                    Case eCommCommand.Int_Comm
+                    Case CI.eCommCommand.Int_Comm
 
                 End Select
 
@@ -201,9 +199,9 @@ Public Class clsLLI_UDP
         Return False
     End Function
 
-    Public Sub LLI_MasterDiscoveryBlinkReq(ByVal CommRef as String, d As LLI_MasterDiscoveryBlinkCon) Implements CI_LLI.LLI_MasterDiscoveryBlinkReq
+    Public Sub LLI_MasterDiscoveryBlinkReq(ByVal CommRef as String, d As CI_LLI.LLI_MasterDiscoveryBlinkCon) Implements CI_LLI.LLI_MasterDiscoveryBlinkReq
         LLI_MasterDiscoveryBlinkCon = d
-        Dim b() As Byte = {5, 0, eTelType.e2, eCommCommand.Int_MasterDiscoveryBlink, 0}
+        Dim b() As Byte = {5, 0, CI.eTelType.e2, CI.eCommCommand.Int_MasterDiscoveryBlink, 0}
         Dim RemoteIpEndPoint As New System.Net.IPEndPoint(System.Net.IPAddress.Parse(CommRef), 1999)
         Mut.WaitOne()
         m_Client.Send(b, b.Length, RemoteIpEndPoint)
@@ -212,7 +210,7 @@ Public Class clsLLI_UDP
 
     End Sub
 
-    Public Sub LLI_MasterDiscoveryGetReq(ByVal CommRef As String, ByRef pIOLMasters As clsMasterDiscoveryList, d As LLI_MasterDiscoveryGetCon) Implements CI_LLI.LLI_MasterDiscoveryGetReq
+    Public Sub LLI_MasterDiscoveryGetReq(ByVal CommRef As String, ByRef pIOLMasters As CI_LLI.clsMasterDiscoveryList, d As CI_LLI.LLI_MasterDiscoveryGetCon) Implements CI_LLI.LLI_MasterDiscoveryGetReq
         d_LLI_MasterDiscoveryGetCon = d
         IOLMaster = Nothing
         IOLMaster = pIOLMasters
@@ -245,7 +243,7 @@ Public Class clsLLI_UDP
 
     Private Sub LLI_MasterDiscoveryGetReq1(ByVal IPAdr As String)
         Try
-            Dim b() As Byte = {43, 0, eTelType.e2, eCommCommand.Int_MasterDiscoveryGet, 0, 16}
+            Dim b() As Byte = {43, 0, CI.eTelType.e2, CI.eCommCommand.Int_MasterDiscoveryGet, 0, 16}
 
             Dim Identifier() As Byte = System.Text.Encoding.ASCII.GetBytes("IO-Link-Device-Tool-Device-Discovery")
             ReDim Preserve b(b.Length + Identifier.Length + 1 - 1)
@@ -306,11 +304,11 @@ Public Class clsLLI_UDP
         Next
 
         If Not noInfo Then
-            IOL_MasterDiscoveryGetReq3("", Nothing, CType(0, eError))
+            IOL_MasterDiscoveryGetReq3("", Nothing, CType(0, CI.eError))
         End If
     End Sub
 
-    Private Sub IOL_MasterDiscoveryGetReq3(ByRef CommRef As String, ByRef MasterInfo As clsMasterInfo, ByRef err As eError)
+    Private Sub IOL_MasterDiscoveryGetReq3(ByRef CommRef As String, ByRef MasterInfo As CI_LLI.clsMasterInfo, ByRef err As CI.eError)
         Dim ready As Boolean = True
         Dim count As Integer = 0
 
@@ -344,9 +342,9 @@ Public Class clsLLI_UDP
 
     End Sub
 
-    Public Sub LLI_MasterDiscoverySetReq(ByVal CommRef As String, ByRef DiscoverySet As CI_LLI.clsMasterDiscoverySet, d As LLI_MasterDiscoverySetCon) Implements CI_LLI.LLI_MasterDiscoverySetReq
+    Public Sub LLI_MasterDiscoverySetReq(ByVal CommRef As String, ByRef DiscoverySet As CI_LLI.clsMasterDiscoverySet, d As CI_LLI.LLI_MasterDiscoverySetCon) Implements CI_LLI.LLI_MasterDiscoverySetReq
         LLI_MasterDiscoverySetCon = d
-        Dim b() As Byte = {5, 1, eTelType.e2, eCommCommand.Int_MasterDiscoverySet, 0}
+        Dim b() As Byte = {5, 1, CI.eTelType.e2, CI.eCommCommand.Int_MasterDiscoverySet, 0}
 
         ReDim Preserve b(260)
         GetMACBytes(b, 5, DiscoverySet.MACAddress)
@@ -387,7 +385,7 @@ Public Class clsLLI_UDP
     End Sub
 
 
-    Public Function LLI_SendReq(ByVal CommRef as String, ByRef Data() As Byte) As eError Implements CI_LLI.LLI_SendReq
+    Public Function LLI_SendReq(ByVal CommRef as String, ByRef Data() As Byte) As CI.eError Implements CI_LLI.LLI_SendReq
         Try
             Dim RemoteIpEndPoint As New System.Net.IPEndPoint(System.Net.IPAddress.Parse(CommRef.ToString), 1999)
             m_Client.Send(Data, Data.Length, RemoteIpEndPoint)
@@ -423,9 +421,9 @@ Public Class clsLLI_UDP
                 (ReceivedData(2) <> 2 And ReceivedData(2) <> 3) Then
                     WriteLog("UDP communication: non valid telegram: " & GetHexStr(ReceivedData), eWriteLog.Err)
                 Else
-                    Dim command As eCommCommand = CType(CInt(System.Enum.Parse(GetType(eCommCommand), CStr(ReceivedData(3)))), eCommCommand)
+                    Dim command As CI.eCommCommand = CType(CInt(System.Enum.Parse(GetType(CI.eCommCommand), CStr(ReceivedData(3)))), CI.eCommCommand)
                     Select Case command
-                        Case eCommCommand.eMasterDiscoveryGet
+                        Case CI.eCommCommand.eMasterDiscoveryGet
                             Dim hexStr As String = ""
                             For i As Integer = 0 To ReceivedData.Length - 1
                                 hexStr = hexStr & HEX2(ReceivedData(i))
@@ -433,7 +431,7 @@ Public Class clsLLI_UDP
 
                             If ReceivedData.Length = 262 Or ReceivedData.Length = 277 Then
                                 ReDim Preserve UdpIOLMaster(UdpIOLMaster.Length)
-                                UdpIOLMaster(UdpIOLMaster.Length - 1) = New clsMasterDiscoveryGet
+                                UdpIOLMaster(UdpIOLMaster.Length - 1) = New CI_LLI.clsMasterDiscoveryGet
                                 With UdpIOLMaster(UdpIOLMaster.Length - 1)
                                     .IPAddress = ReceivedData(12).ToString & "." & ReceivedData(13).ToString & "." & ReceivedData(14).ToString & "." & ReceivedData(15).ToString
                                 End With
@@ -445,7 +443,7 @@ Public Class clsLLI_UDP
                                     .MACAddress = HEX2(ReceivedData(6)) & ":" & HEX2(ReceivedData(7)) & ":" & HEX2(ReceivedData(8)) & ":" & HEX2(ReceivedData(9)) & ":" & HEX2(ReceivedData(10)) & ":" & HEX2(ReceivedData(11))
                                 End With
                                 UdpIOLMaster(UdpIOLMaster.Length - 1).NameOfStation = System.Text.Encoding.ASCII.GetString(ReceivedData, 21, 240)
-                                UdpIOLMaster(UdpIOLMaster.Length - 1).IPAddressMode = CType(ReceivedData(20), eIPAddressMode)
+                                UdpIOLMaster(UdpIOLMaster.Length - 1).IPAddressMode = CType(ReceivedData(20), CI_LLI.eIPAddressMode)
                                 UdpIOLMaster(UdpIOLMaster.Length - 1).UniqueDeviceIdentifier = UdpIOLMaster(UdpIOLMaster.Length - 1).MACAddress
 
 
@@ -466,13 +464,13 @@ Public Class clsLLI_UDP
                                 WriteLog("UDP communication: MASTERDISCOVERYGET illegal respone: " & GetHexStr(ReceivedData), eWriteLog.Err)
                             End If
 
-                        Case eCommCommand.eMasterDiscoveryBlink
-                            If Not IsNothing(LLI_MasterDiscoveryBlinkCon) Then LLI_MasterDiscoveryBlinkCon.Invoke(RemoteIpEndPoint.Address.ToString, CType(0, eError))
+                        Case CI.eCommCommand.eMasterDiscoveryBlink
+                            If Not IsNothing(LLI_MasterDiscoveryBlinkCon) Then LLI_MasterDiscoveryBlinkCon.Invoke(RemoteIpEndPoint.Address.ToString, CType(0, CI.eError))
 
-                        Case eCommCommand.eMasterDiscoverySet
-                            If Not IsNothing(LLI_MasterDiscoverySetCon) Then LLI_MasterDiscoverySetCon.Invoke(RemoteIpEndPoint.Address.ToString, CType(0, eError))
+                        Case CI.eCommCommand.eMasterDiscoverySet
+                            If Not IsNothing(LLI_MasterDiscoverySetCon) Then LLI_MasterDiscoverySetCon.Invoke(RemoteIpEndPoint.Address.ToString, CType(0, CI.eError))
 
-                        Case eCommCommand.Int_GetMasterInfo
+                        Case CI.eCommCommand.Int_GetMasterInfo
                             If Not IsNothing(LLI_GetMasterInfoCon) Then
                                 If ReceivedData.Length = 20 Then
                                     Dim request As String = ""
@@ -480,7 +478,7 @@ Public Class clsLLI_UDP
                                         request = request & HEX2(ReceivedData(i))
                                     Next
 
-                                    Dim masterinfo As New clsMasterInfo
+                                    Dim masterinfo As New CI_LLI.clsMasterInfo
                                     masterinfo.DeviceId = "0x" & Right("000000" & Hex(ReceivedData(13) * &H10000 + ReceivedData(14) * &H100 + ReceivedData(15)).ToString, 6)
                                     masterinfo.VendorId = "0x" & Right("0000" & Hex(ReceivedData(11) * &H100 + ReceivedData(12)).ToString, 4)
                                     With masterinfo
@@ -491,7 +489,7 @@ Public Class clsLLI_UDP
                                     End With
                                     masterinfo.MasterConfigState = ReceivedData(19)
 
-                                    LLI_GetMasterInfoCon.Invoke(RemoteIpEndPoint.Address.ToString, masterinfo, CType(0, eError))
+                                    LLI_GetMasterInfoCon.Invoke(RemoteIpEndPoint.Address.ToString, masterinfo, CType(0, CI.eError))
                                     LLI_GetMasterInfoCon = Nothing
                                 Else
                                     WriteLog("UDP communication: GETMASTERINFO illegal respone: " & GetHexStr(ReceivedData), eWriteLog.Err)
@@ -500,7 +498,7 @@ Public Class clsLLI_UDP
                             Else
                                 For i As Integer = 0 To Connections.Length - 1
                                     If (Connections(i).CommRef = RemoteIpEndPoint.Address.ToString) Then
-                                        Connections(i).LLI_ReceiveCon.Invoke(RemoteIpEndPoint.Address.ToString, ReceivedData, CType(0, eError))
+                                        Connections(i).LLI_ReceiveCon.Invoke(RemoteIpEndPoint.Address.ToString, ReceivedData, CType(0, CI.eError))
                                         Exit For
                                     End If
                                 Next
@@ -512,7 +510,7 @@ Public Class clsLLI_UDP
                             ' handle all other receiving telegrams
                             For i As Integer = 0 To Connections.Length - 1
                                 If (Connections(i).CommRef = RemoteIpEndPoint.Address.ToString) Then
-                                    Connections(i).LLI_ReceiveCon.Invoke(RemoteIpEndPoint.Address.ToString, ReceivedData, CType(0, eError))
+                                    Connections(i).LLI_ReceiveCon.Invoke(RemoteIpEndPoint.Address.ToString, ReceivedData, CType(0, CI.eError))
                                     Exit For
                                 End If
                             Next
@@ -575,8 +573,8 @@ Public Class clsLLI_UDP
 
     Friend Class clsConnection
         Public CommRef As String = ""
-        Public LLI_ReceiveCon As LLI_ReceiveCon = Nothing
-        Public LLI_DisconnectCon As LLI_DisconnectCon = Nothing
+        Public LLI_ReceiveCon As CI_LLI.LLI_ReceiveCon = Nothing
+        Public LLI_DisconnectCon As CI_LLI.LLI_DisconnectCon = Nothing
         Public close As Boolean = False
     End Class
 
