@@ -55,20 +55,23 @@ Public Class clsCI_UDP
 
     ''' <summary>
     ''' Returns the queue for CommRef, creating and appending it on first use, so it never returns
-    ''' Nothing. The array grows by one per new CommRef and is searched linearly.
+    ''' Nothing. The array grows by one per new CommRef and is searched linearly. The worker thread
+    ''' and the callers both call it, so one at a time.
     ''' </summary>
     Private Function Q(ByVal CommRef As String) As clsQueue
-
-        For i As Integer = 0 To Queues.Length - 1
-            If Queues(i).CommRef = CommRef Then
-                Return Queues(i)
-            End If
-        Next i
-        ReDim Preserve Queues(Queues.Length)
-        Queues(Queues.Length - 1) = New clsQueue
-        Queues(Queues.Length - 1).CommRef = CommRef
-        Return Queues(Queues.Length - 1)
+        SyncLock QLock
+            For i As Integer = 0 To Queues.Length - 1
+                If Queues(i).CommRef = CommRef Then
+                    Return Queues(i)
+                End If
+            Next i
+            ReDim Preserve Queues(Queues.Length)
+            Queues(Queues.Length - 1) = New clsQueue
+            Queues(Queues.Length - 1).CommRef = CommRef
+            Return Queues(Queues.Length - 1)
+        End SyncLock
     End Function
+    Private ReadOnly QLock As New Object
 
 
     Public Sub Execute() Implements CI.Execute
