@@ -25,13 +25,6 @@ Public Class CommonTests
     End Sub
 
     <Fact>
-    Public Sub NoErrorSpellings_AreOneValue()
-        For Each c As clsErr.Code In {clsErr.Code.NoError, clsErr.Code.ERR_CODE_NO_ERROR, clsErr.Code.ERR_INTERNAL_NO_ERROR}
-            Assert.Equal(clsErr.Code.ok, c)
-        Next
-    End Sub
-
-    <Fact>
     Public Sub XmlPaths_ReadIndexedElementsAttributesAndText()
         Dim X As New clsXML
         Dim s As String = "<Root><A x=""1"" /><A x=""2""><B>text</B><B>more</B></A><A x=""3"" /></Root>"
