@@ -154,9 +154,6 @@ Public Interface iIODI
 	End Enum
 
 	''' <summary>
-	''' Same values as iIODI_ID.eIOLRevisionId, but a distinct type, so map between them by value.
-	''' </summary>
-	''' <summary>
 	''' Inspection level of a port (low four bits): vendor ID, device ID and serial number are
 	''' checked, the master's IDENTICAL (CI.eInspectionLevel).
 	''' </summary>
@@ -165,6 +162,7 @@ Public Interface iIODI
 	End Enum
 
 	''' <summary>
+	''' Same values as iIODI_ID.eIOLRevisionId, but a distinct type, so map between them by value.
 	''' The parts spell the revisions several ways; every 1.0 name is V10, every 1.1 name V11, and
 	''' an unknown revision or no device is 0. rev_1_0_1 (IODD 1.0.1) is the IODD of a 1.0 device.
 	''' </summary>
