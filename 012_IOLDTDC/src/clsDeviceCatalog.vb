@@ -249,10 +249,10 @@ Public Class clsDeviceCatalog
 
         If ErrCode = clsErr.Code.ERR_CODE_NO_ERROR Then
             Select Case vDeviceT(vDeviceT.Length - 1).IODD.IOLCommNetProfile.IOLRevision
-                Case iIODI.eIOLRevision.T1_0_1
+                Case iIODI.eIOLRevision.V10
                     vDeviceT(vDeviceT.Length - 1).StdDef = StdDef_101
                     vDeviceT(vDeviceT.Length - 1).StdUnitDef = StdUnitDef_101
-                Case iIODI.eIOLRevision.T1_1_1
+                Case iIODI.eIOLRevision.V11
                     vDeviceT(vDeviceT.Length - 1).StdDef = StdDef_11
                     vDeviceT(vDeviceT.Length - 1).StdUnitDef = StdUnitDef_11
                 Case Else
@@ -452,12 +452,12 @@ Public Class clsDeviceCatalog
                             Case 3
                                 'Special procedure that for the device name that where not defined in 1.1 one will
                                 'be able to find a similar device in 1.1 of same vendorId and deviceId
-                                If vDeviceT(ii).IODD.IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.T1_0_1 Then
+                                If vDeviceT(ii).IODD.IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.V10 Then
                                     IdentityFound = False
                                     ' The 1.1.1 match is searched by vendorId and deviceId over
                                     ' the whole array, not only the current group.
                                     For ii2 = 0 To vDeviceT.Length - 1
-                                        If vDeviceT(ii2).IODD.IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.T1_1_1 Then
+                                        If vDeviceT(ii2).IODD.IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.V11 Then
                                             If vDeviceT(ii2).IODD.ProfileBody.DeviceIdentity.vendorId = vDeviceT(ii).IODD.ProfileBody.DeviceIdentity.vendorId Then
                                                 If vDeviceT(ii2).IODD.ProfileBody.DeviceIdentity.deviceId = vDeviceT(ii).IODD.ProfileBody.DeviceIdentity.deviceId Then
                                                     ArrKey(ii) = xLib.GetInternationalText(vDeviceT(ii2).IODD.ProfileBody.DeviceIdentity.DeviceName.textId, _
@@ -566,7 +566,7 @@ Public Class clsDeviceCatalog
         End If
     End Sub
 
-    Public Function ImportDeviceTypes(ByVal Path As String, ByVal Range As CatalogUIInterface.eRange, Optional ByVal DDFile As String = "") As clsErr.Code
+    Public Function ImportDeviceTypes(ByVal Path As String, ByVal Range As CatalogUIInterface.eRange, Optional ByVal DDFile As String = "") As clsErr.Code Implements CatalogUIInterface.ImportDeviceTypes
         Dim files() As String
         Dim file As String
         Dim ErrCode As clsErr.Code = clsErr.Code.ERR_CODE_NO_ERROR
@@ -578,7 +578,7 @@ Public Class clsDeviceCatalog
         ReDim files(-1)
         'Preparing all files
         Select Case Range
-            Case CatalogUIInterface.eRange.thisIODDOnly
+            Case CatalogUIInterface.eRange.FromFile
                 ' A single-file import without a file name returns ERR_INTERNAL_NO_ERROR and
                 ' changes nothing.
                 If DDFile = "" Then
@@ -586,12 +586,12 @@ Public Class clsDeviceCatalog
                 End If
                 ReDim files(0)
                 files(0) = Path & "\" & DDFile
-            Case CatalogUIInterface.eRange.allIODD
+            Case CatalogUIInterface.eRange.FromDir
                 Dim fileC As ReadOnlyCollection(Of String)
                 fileC = My.Computer.FileSystem.GetFiles(Path, FileIO.SearchOption.SearchTopLevelOnly, New String() {"*.1.xml"})
                 ReDim files(fileC.Count - 1)
                 My.Computer.FileSystem.GetFiles(Path, FileIO.SearchOption.SearchTopLevelOnly, New String() {"*.1.xml"}).CopyTo(files, 0)
-            Case CatalogUIInterface.eRange.allIODDRekursive
+            Case CatalogUIInterface.eRange.FromDirAndSubDir
                 Dim fileC As ReadOnlyCollection(Of String)
                 fileC = My.Computer.FileSystem.GetFiles(Path, FileIO.SearchOption.SearchAllSubDirectories, New String() {"*.1.xml"})
                 ReDim files(fileC.Count - 1)
@@ -696,7 +696,7 @@ Public Class clsDeviceCatalog
         Return ErrCode
     End Function
 
-    Public Function DeleteDeviceType(ByVal Key As String) As Boolean
+    Public Function DeleteDeviceType(ByVal Key As String) As Boolean Implements CatalogUIInterface.DeleteDeviceType
         Dim l_decviceT As clsDeviceT
         Dim idx2 As Integer
         Dim PrtId As Integer
@@ -835,7 +835,7 @@ Public Class clsDeviceCatalog
         Return True
     End Function
 
-    Public Function GetCatalogInfoDeviceType(ByRef NextKey As String) As CatalogUIInterface.clsCatalogInfo
+    Public Function GetCatalogInfoDeviceType(ByRef NextKey As String) As CatalogUIInterface.clsCatalogInfo Implements CatalogUIInterface.GetCatalogInfoDeviceType
         Dim cci As New CatalogUIInterface.clsCatalogInfo
         Dim ii As Integer
         Dim i As Integer
@@ -853,7 +853,7 @@ Public Class clsDeviceCatalog
         cci.DeviceFamily = xLib.GetInternationalText(l_devicet.IODD.ProfileBody.DeviceIdentity.DeviceFamily.textId, _
                                                          vLanguage, _
                                                          l_devicet.IODD.ExternalTextCollection)
-        If l_devicet.IODD.IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.T1_0_1 Then
+        If l_devicet.IODD.IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.V10 Then
             ' For 1.0.1 entries the textId already holds display text. Sort level 3 wrote it there
             ' (either the 1.1.1 name or the untouched original id), so it is not looked up again.
             cci.DeviceName = l_devicet.IODD.ProfileBody.DeviceIdentity.DeviceName.textId
@@ -930,7 +930,7 @@ Public Class clsDeviceCatalog
         Return name <> "." AndAlso name <> ".."
     End Function
 
-    Public ReadOnly Property DeviceType(ByVal Key As String, Optional ByVal withoutLoading As Boolean = False) As clsDeviceType
+    Public ReadOnly Property DeviceType(ByVal Key As String, Optional ByVal withoutLoading As Boolean = False) As clsDeviceType Implements DeviceCatalogBLInterface.DeviceType
         Get
             'Item vom tye device 
             Dim devicet As clsDeviceT
@@ -951,7 +951,7 @@ Public Class clsDeviceCatalog
         End Get
     End Property
 
-    Public ReadOnly Property DeviceType(ByVal IODD_Name As String, ByVal IODD_CRC As String) As clsDeviceType
+    Public ReadOnly Property DeviceType(ByVal IODD_Name As String, ByVal IODD_CRC As String) As clsDeviceType Implements DeviceCatalogBLInterface.DeviceType
         Get
             Dim ii As Integer
             Dim l_devicet As clsDeviceT
@@ -977,21 +977,21 @@ Public Class clsDeviceCatalog
         End Get
     End Property
 
-    Public ReadOnly Property DeviceType(ByVal VendorId As UShort, ByVal DeviceId As UInteger, ByVal IOLRevision As iIODI.eIOLRevision) As clsDeviceType
+    Public ReadOnly Property DeviceType(ByVal VendorId As UShort, ByVal DeviceId As UInteger, ByVal IOLRevision As iIODI.eIOLRevision) As clsDeviceType Implements DeviceCatalogBLInterface.DeviceType
         Get
             Select Case IOLRevision
-                Case iIODI.eIOLRevision.T1_0_1, iIODI.eIOLRevision.T1_1_1
+                Case iIODI.eIOLRevision.V10, iIODI.eIOLRevision.V11
                     Return GetDeviceType(VendorId, DeviceId, IOLRevision)
                 Case Else
                     'Not known/initial IODD also return if non-initial IODD is online
                     If VendorId = 0 And DeviceId = 0 Then
                         Return Nothing
                     End If
-                    Dim l_device As clsDeviceType = GetDeviceType(VendorId, DeviceId, iIODI.eIOLRevision.T1_1_1)
+                    Dim l_device As clsDeviceType = GetDeviceType(VendorId, DeviceId, iIODI.eIOLRevision.V11)
                     If Not IsNothing(l_device) Then
                         Return l_device
                     End If
-                    Return GetDeviceType(VendorId, DeviceId, iIODI.eIOLRevision.T1_0_1)
+                    Return GetDeviceType(VendorId, DeviceId, iIODI.eIOLRevision.V10)
 
             End Select
         End Get
@@ -1028,7 +1028,7 @@ Public Class clsDeviceCatalog
     ''' <value>All Events</value>
     ''' <remark> only defined in standard text
     ''' </remark>
-    Public ReadOnly Property StdEventCollection() As clsDeviceType.clsEvent()
+    Public ReadOnly Property StdEventCollection() As clsDeviceType.clsEvent() Implements DeviceCatalogBLInterface.StdEventCollection
         Get
             ' Returns the internal array itself, not a copy, so changes by callers show in the
             ' catalog.
@@ -1042,13 +1042,13 @@ Public Class clsDeviceCatalog
     ''' <value>All error types</value>
     ''' <remark> only defined in standard text 1.1
     ''' </remark>
-    Public ReadOnly Property StdErrorCollection() As clsDeviceType.clsErrorType()
+    Public ReadOnly Property StdErrorCollection() As clsDeviceType.clsErrorType() Implements DeviceCatalogBLInterface.StdErrorCollection
         Get
             Return vStdErrorCollection
         End Get
     End Property
 
-    Public Property Language() As clsText.e_Language
+    Public Property Language() As clsText.e_Language Implements CatalogUIInterface.Language
         Get
             Return vLanguage
         End Get

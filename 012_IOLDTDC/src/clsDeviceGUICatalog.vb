@@ -1,10 +1,8 @@
 Imports IOLDT_IODI
 Imports IOLDT_C.modCommon
-Imports IOLDT_IODI.iIODI
 Imports System.IO
 Imports System.IO.Path
 Imports IOLDT_DC.clsDeviceCatalog
-Imports IOLDT_IODI.iIODI_ID
 Imports System.Reflection
 
 Public Class clsDeviceGUICatalog
@@ -24,9 +22,9 @@ Public Class clsDeviceGUICatalog
 
     Public Class clsDeviceGUI
         Public Name As String
-        Public DllRevisionInfo As clsDllRevisionInfo
-        Public InterfaceRevision As eInterfaceRevision
-        Public DeviceInfo() As clsDeviceInfo
+        Public DllRevisionInfo As iIODI_ID.clsDllRevisionInfo
+        Public InterfaceRevision As iIODI_ID.eInterfaceRevision
+        Public DeviceInfo() As iIODI_ID.clsDeviceInfo
     End Class
 
     Private DeviceGUIs(-1) As clsDeviceGUI
@@ -103,7 +101,7 @@ Public Class clsDeviceGUICatalog
 
         'get current version from list
         For Each gui As clsDeviceGUI In DeviceGUIs
-            For Each dev As clsDeviceInfo In gui.DeviceInfo
+            For Each dev As iIODI_ID.clsDeviceInfo In gui.DeviceInfo
                 If dev.VendorId = VendorId And dev.DeviceId = DeviceId And dev.IOLRevisionId = IOLRevision Then
                     If gui.DllRevisionInfo.ReleaseDate > CurrGUI_ReleaseDate Then
                         CurrGUI_ReleaseDate = gui.DllRevisionInfo.ReleaseDate
@@ -185,16 +183,17 @@ Public Class clsDeviceGUICatalog
     End Function
 
     Public Function GetAllGUIs(ByVal VendorId As Integer, ByVal DeviceId As Integer, ByVal IOLRevisionId As iIODI.eIOLRevision) As clsDeviceGUI()
-        GetAllGUIs = New clsDeviceGUI(-1) {}
+        Dim GUIs As clsDeviceGUI() = New clsDeviceGUI(-1) {}
 
         For CurrGUI As Integer = 0 To DeviceGUIs.Length - 1
             For CurrDev As Integer = 0 To DeviceGUIs(CurrGUI).DeviceInfo.Length - 1
                 If DeviceGUIs(CurrGUI).DeviceInfo(CurrDev).VendorId = VendorId And DeviceGUIs(CurrGUI).DeviceInfo(CurrDev).DeviceId = DeviceId And DeviceGUIs(CurrGUI).DeviceInfo(CurrDev).IOLRevisionId = IOLRevisionId Then
-                    ReDim Preserve GetAllGUIs(GetAllGUIs.Length)
-                    GetAllGUIs(GetAllGUIs.Length - 1) = DeviceGUIs(CurrGUI)
+                    ReDim Preserve GUIs(GUIs.Length)
+                    GUIs(GUIs.Length - 1) = DeviceGUIs(CurrGUI)
                 End If
             Next
         Next
+        Return GUIs
     End Function
 
     Public Function GetGUIControl(ByVal VendorId As Integer, ByVal DeviceId As Integer, ByVal IOLRevisionId As iIODI.eIOLRevision, ByRef DeviceGUI_FileName As String) As iIODI_ID

@@ -517,7 +517,7 @@ Public Class clsDeviceType
                 'IODD1.1
                 Dim IODDStdVariableRef As New clsIODD.s_StdVariableRef
                 Select Case vDT.IODD.IOLCommNetProfile.IOLRevision
-                    Case IOLDT_IODI.iIODI.eIOLRevision.V_11
+                    Case IOLDT_IODI.iIODI.eIOLRevision.V11
                         IODDStdVariableRef.id = "V_ProcessDataIn"
                     Case Else
                         IODDStdVariableRef.id = "V_ProcessDataInput"
@@ -535,7 +535,7 @@ Public Class clsDeviceType
                 'IODD1.1
                 Dim IODDStdVariableRef As New clsIODD.s_StdVariableRef
                 Select Case vDT.IODD.IOLCommNetProfile.IOLRevision
-                    Case IOLDT_IODI.iIODI.eIOLRevision.V_11
+                    Case IOLDT_IODI.iIODI.eIOLRevision.V11
                         IODDStdVariableRef.id = "V_ProcessDataOut"
                     Case Else
                         IODDStdVariableRef.id = "V_ProcessDataOutput"

@@ -2,14 +2,12 @@ Imports System.IO
 Imports System.Text
 Imports System.Drawing
 Imports IOLDT_IODI
-Imports IOLDT_IODI.iIODI
 Imports IOLDT_C
 Imports IOLDT_C.modCommNetProfile
 Imports IOLDT_C.clsXML
 Imports IOLDT_C.clsText
 Imports IOLDT_C.modCommon
 Imports System.Xml
-Imports IOLDT_C.modCommon.Custom
 
 ''' <summary>
 ''' Holds one parsed device description plus any external languages added later. ReadIODD overwrites
@@ -23,10 +21,10 @@ Public Class clsIODD
     ''' </summary>
     Public AssociatedFiles(0) As s_AssociatedFiles
     ''' <summary>
-    ''' Starts as none. ReadIODD may replace it with Safety, Wireless, FunctionBlock or
-    ''' TechnologyInterface, each only when its bit is set in AddIn.C8.
+    ''' Starts as IOLINK. ReadIODD may replace it with IOLINK_safety, IOLINK_wireless, IOLINK_FB or
+    ''' Technology, each only when its bit is set in Custom.AddIn.C8.
     ''' </summary>
-    Public IOLCommNetProfile As New clsIOLCommNetProfile(eIOLCommNetProfile.none, "")
+    Public IOLCommNetProfile As New clsIOLCommNetProfile(eIOLCommNetProfile.IOLINK, "")
     Public encoding As String
     Public xmlNameSpaces As String()
     Public xmlnsxsi As String
@@ -182,7 +180,7 @@ Public Class clsIODD
 
     Public Structure s_CommNetworkProfile
         Public xsitype As String
-        Public iolinkRevision As eIOLRevision
+        Public iolinkRevision As iIODI.eIOLRevision
         Public TransportLayers As s_TransportLayers
         Public Test As s_Test
     End Structure
@@ -699,7 +697,7 @@ Public Class clsIODD
     ''' index &amp;H3E80 and default value "CommNetProfile" arms VSCNP. A later variable with index
     ''' &amp;H3E81 then names the profile in its defaultValue. VSCNP is ByRef, so the armed state
     ''' carries across the caller's loop. If &amp;H3E81 comes before &amp;H3E80, nothing changes.
-    ''' Every switch also needs its bit set in AddIn.C8.
+    ''' Every switch also needs its bit set in Custom.AddIn.C8.
     ''' </summary>
     Private Sub CheckVendorSpecificCommunicationProfile(index As Integer, defaultlevel As String, ByRef VSCNP As Boolean)
         ' An &H3E80 variable with any other default value disarms the flag.
@@ -713,12 +711,12 @@ Public Class clsIODD
         If (index = &H3E81) And VSCNP Then
             Select Case defaultlevel
                 Case "IO-Link wireless"
-                    If (AddIn.C8 And AddIn.CustomFeatureWireless) > 0 Then IOLCommNetProfile = New clsIOLCommNetProfile(eIOLCommNetProfile.Wireless, "")
+                    If (Custom.AddIn.C8 And Custom.AddIn.CustomFeatureWireless) > 0 Then IOLCommNetProfile = New clsIOLCommNetProfile(eIOLCommNetProfile.IOLINK_wireless, "")
                 Case "IO-Link function block"
-                    If (AddIn.C8 And AddIn.CustomFunctionBlock) > 0 Then IOLCommNetProfile = New clsIOLCommNetProfile(eIOLCommNetProfile.FunctionBlock, "")
+                    If (Custom.AddIn.C8 And Custom.AddIn.CustomFunctionBlock) > 0 Then IOLCommNetProfile = New clsIOLCommNetProfile(eIOLCommNetProfile.IOLINK_FB, "")
                 Case Else
                     ' Any other name becomes a TechnologyInterface profile that carries that name.
-                    If (AddIn.C8 And AddIn.CustomTechnologyInterfaces) > 0 Then IOLCommNetProfile = New clsIOLCommNetProfile(eIOLCommNetProfile.TechnologyInterface, defaultlevel)
+                    If (Custom.AddIn.C8 And Custom.AddIn.CustomTechnologyInterfaces) > 0 Then IOLCommNetProfile = New clsIOLCommNetProfile(eIOLCommNetProfile.Technology, defaultlevel)
             End Select
         End If
     End Sub
@@ -775,9 +773,9 @@ Public Class clsIODD
         ' anything further is stored.
         Select Case LCase(xmlns)
             Case LCase("http://www.io-link.com/IODD/2009/11")
-                IOLCommNetProfile.IOLRevision = eIOLRevision.V1_0
+                IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.V10
             Case LCase("http://www.io-link.com/IODD/2010/10")
-                IOLCommNetProfile.IOLRevision = eIOLRevision.V1_1
+                IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.V11
             Case Else
                 Return clsErr.Code.NoTyp
         End Select
@@ -842,7 +840,7 @@ Public Class clsIODD
                 .deviceIconImg = LoadImage(GetPathWithSlash(IODDFileName) & .deviceIcon)
                 ' V1.0 files name these elements ProductName and ProductText; later files use Name
                 ' and Description.
-                If IOLCommNetProfile.IOLRevision = eIOLRevision.V1_0 Then
+                If IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.V10 Then
                     .Name.textId = xLib.XmlGetValue(sIODD, Path & "\ProductName", "textId")
                     .Description.textId = xLib.XmlGetValue(sIODD, Path & "\ProductText", "textId")
                 Else
@@ -857,10 +855,10 @@ Public Class clsIODD
         Path = "IODevice\ProfileBody\DeviceFunction\Features"
         ProfileBody.DeviceFunction.Features.profileCharacteristic = xLib.XmlGetValue(sIODD, Path, "profileCharacteristic")
         ' The Safety profile is chosen when profileCharacteristic contains "32800" anywhere as a
-        ' substring, and only if the matching feature bit is set in AddIn.C8. It must be decided
+        ' substring, and only if the matching feature bit is set in Custom.AddIn.C8. It must be decided
         ' here, before the process data are read, because the safeItem marking depends on it.
         If InStr(ProfileBody.DeviceFunction.Features.profileCharacteristic, "32800") > 0 Then
-            If (AddIn.C8 And AddIn.CustomFeatureSafety) > 0 Then IOLCommNetProfile = New clsIOLCommNetProfile(eIOLCommNetProfile.Safety, "")
+            If (Custom.AddIn.C8 And Custom.AddIn.CustomFeatureSafety) > 0 Then IOLCommNetProfile = New clsIOLCommNetProfile(eIOLCommNetProfile.IOLINK_safety, "")
         End If
 
         If all Then
@@ -904,7 +902,7 @@ Public Class clsIODD
             Next i
 
             ' DirectParameter Overlay
-            If IOLCommNetProfile.IOLRevision = eIOLRevision.V1_0 Then
+            If IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.V10 Then
                 Path = "IODevice\ProfileBody\DeviceFunction\VariableCollection\StdDirectParameterRef"
             Else
                 Path = "IODevice\ProfileBody\DeviceFunction\VariableCollection\DirectParameterOverlay"
@@ -1039,7 +1037,7 @@ Public Class clsIODD
                 ' output count, so that variable needs at least two RecordItemInfo entries. If
                 ' several variables have this index, the last one wins. Outside the Safety profile
                 ' both counts stay 0, and no item is marked.
-                If IOLCommNetProfile.CommNetProfile = eIOLCommNetProfile.Safety Then
+                If IOLCommNetProfile.CommNetProfile = eIOLCommNetProfile.IOLINK_safety Then
                     For x = 0 To ProfileBody.DeviceFunction.VariableCollection.Variable.Length - 1
                         If ProfileBody.DeviceFunction.VariableCollection.Variable(x).index = &H4203 Then
                             Input = Val(ProfileBody.DeviceFunction.VariableCollection.Variable(x).RecordItemInfo(0).defaultValue)
@@ -1129,18 +1127,18 @@ Public Class clsIODD
                 ' profile types below do the same.
                 Select Case xLib.XmlGetValue(sIODD, Path, "iolinkRevision")
                     Case "V1.0"
-                        CommNetworkProfile.iolinkRevision = eIOLRevision.V1_0
+                        CommNetworkProfile.iolinkRevision = iIODI.eIOLRevision.V10
                     Case "V1.1"
-                        CommNetworkProfile.iolinkRevision = eIOLRevision.V1_1
+                        CommNetworkProfile.iolinkRevision = iIODI.eIOLRevision.V11
                     Case Else
-                        CommNetworkProfile.iolinkRevision = eIOLRevision.V1_1
+                        CommNetworkProfile.iolinkRevision = iIODI.eIOLRevision.V11
                 End Select
                 Path = "IODevice\CommNetworkProfile\TransportLayers\PhysicalLayer"
                 CommNetworkProfile.TransportLayers.PhysicalLayer.physics = xLib.XmlGetValue(sIODD, Path, "physics")
                 ' The attribute name follows the revision taken from the namespace, not the
                 ' iolinkRevision attribute just read. V1.0 uses baudrate and later files use
                 ' bitrate; both are stored in baudrate.
-                If IOLCommNetProfile.IOLRevision = eIOLRevision.V1_0 Then
+                If IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.V10 Then
                     CommNetworkProfile.TransportLayers.PhysicalLayer.baudrate = xLib.XmlGetValue(sIODD, Path, "baudrate")
                 Else
                     CommNetworkProfile.TransportLayers.PhysicalLayer.baudrate = xLib.XmlGetValue(sIODD, Path, "bitrate")
@@ -1228,11 +1226,11 @@ Public Class clsIODD
             Case "IOLinkWirelessCommNetworkProfileT"
                 Select Case xLib.XmlGetValue(sIODD, Path, "iolinkRevision")
                     Case "V1.0"
-                        CommNetworkProfile.iolinkRevision = eIOLRevision.V1_0
+                        CommNetworkProfile.iolinkRevision = iIODI.eIOLRevision.V10
                     Case "V1.1"
-                        CommNetworkProfile.iolinkRevision = eIOLRevision.V1_1
+                        CommNetworkProfile.iolinkRevision = iIODI.eIOLRevision.V11
                     Case Else
-                        CommNetworkProfile.iolinkRevision = eIOLRevision.V1_1
+                        CommNetworkProfile.iolinkRevision = iIODI.eIOLRevision.V11
                 End Select
                 Path = "IODevice\CommNetworkProfile\TransportLayers\PhysicalLayer"
                 CommNetworkProfile.TransportLayers.PhysicalLayer.minCycleTime = xLib.XmlGetValue(sIODD, Path, "minCycleTime")
@@ -1265,11 +1263,11 @@ Public Class clsIODD
             Case "IOFBCommNetworkProfileT"
                 Select Case xLib.XmlGetValue(sIODD, Path, "iolinkRevision")
                     Case "V1.0"
-                        CommNetworkProfile.iolinkRevision = eIOLRevision.V1_0
+                        CommNetworkProfile.iolinkRevision = iIODI.eIOLRevision.V10
                     Case "V1.1"
-                        CommNetworkProfile.iolinkRevision = eIOLRevision.V1_1
+                        CommNetworkProfile.iolinkRevision = iIODI.eIOLRevision.V11
                     Case Else
-                        CommNetworkProfile.iolinkRevision = eIOLRevision.V1_1
+                        CommNetworkProfile.iolinkRevision = iIODI.eIOLRevision.V11
                 End Select
                 Path = "IODevice\CommNetworkProfile\TransportLayers\PhysicalLayer"
                 CommNetworkProfile.TransportLayers.PhysicalLayer.minCycleTime = xLib.XmlGetValue(sIODD, Path, "minCycleTime")
@@ -1280,8 +1278,9 @@ Public Class clsIODD
         ' PrimaryLanguage
         Path = "IODevice\ExternalTextCollection\PrimaryLanguage"
         ' Slot 0 is the primary language. ReDim Preserve to (0) also drops languages appended by
-        ' an earlier ReadIODD or ReadExternalTextDocument. Enum.Parse throws when xml:lang is not
-        ' an e_Language name.
+        ' an earlier ReadIODD or ReadExternalTextDocument. A missing xml:lang or one that is not
+        ' an e_Language name ends the read with WrongValue.
+        If Not [Enum].IsDefined(GetType(e_Language), "" & xLib.XmlGetValue(sIODD, Path, "xml:lang")) Then Return clsErr.Code.WrongValue
         ReDim Preserve ExternalTextCollection.Language(0)
         ExternalTextCollection.Language(0).xmllang = [Enum].Parse(GetType(e_Language), xLib.XmlGetValue(sIODD, Path, "xml:lang"))
         Path = "IODevice\ExternalTextCollection\PrimaryLanguage\Text"
@@ -1319,6 +1318,7 @@ Public Class clsIODD
         For i = 1 To iVC
             ReDim Preserve ExternalTextCollection.Language(i)
             Path = "IODevice\ExternalTextCollection\Language(" & i - 1 & ")"
+            If Not [Enum].IsDefined(GetType(e_Language), "" & xLib.XmlGetValue(sIODD, Path, "xml:lang")) Then Return clsErr.Code.WrongValue
             ExternalTextCollection.Language(i).xmllang = [Enum].Parse(GetType(e_Language), xLib.XmlGetValue(sIODD, Path, "xml:lang"))
 
             Path = "IODevice\ExternalTextCollection\Language(" & i - 1 & ")\Text"
@@ -1819,7 +1819,7 @@ Public Class clsIODD
                 If UIRef(ss).buttonValue <> "" Then
                     ' In V1.0 files buttonValue is looked up as an attribute of VariableRef. In
                     ' later files the XPath selects the Button child that carries it.
-                    If IOLCommNetProfile.IOLRevision = eIOLRevision.V1_0 Then
+                    If IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.V10 Then
                         AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                           "]/iodd:VariableRef[@variableId=""" & UIRef(ss).variableId & """]",
                                           "buttonValue", UIRef(ss).buttonValue, "")

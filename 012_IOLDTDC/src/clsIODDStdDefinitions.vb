@@ -130,6 +130,7 @@ Public Class clsIODDStdDefinitions
         ' Language(j - 1).
         For j = 1 To n
             ReDim Preserve ExternalTextCollection.Language(j)
+            Path = "IODDStandardDefinitions\ExternalTextCollection\Language(" & CStr(j - 1) & ")"
             ExternalTextCollection.Language(j).xmllang = System.Enum.Parse(GetType(clsText.e_Language), xLib.XmlGetValue(xml, Path, "xml:lang"))
 
             Path = "IODDStandardDefinitions\ExternalTextCollection\Language(" & CStr(j - 1) & ")\Text"

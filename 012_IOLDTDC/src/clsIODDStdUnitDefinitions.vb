@@ -75,6 +75,7 @@ Public Class clsIODDStdUnitDefinitions
         ' primary language.
         For j = 1 To n
             ReDim Preserve ExternalTextCollection.Language(j)
+            Path = "IODDStandardUnitDefinitions\ExternalTextCollection\Language(" & CStr(j - 1) & ")"
             ExternalTextCollection.Language(j).xmllang = System.Enum.Parse(GetType(clsText.e_Language), xLib.XmlGetValue(xml, Path, "xml:lang"))
 
             Path = "IODDStandardUnitDefinitions\ExternalTextCollection\Language(" & CStr(j - 1) & ")\Text"

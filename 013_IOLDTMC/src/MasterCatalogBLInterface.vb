@@ -4,6 +4,8 @@ Public Interface MasterCatalogBLInterface
 
     Sub LoadDDComplete(ByVal Key As Integer)
 
+    ReadOnly Property MasterTypes() As clsMasterType()
+
     Function GetMasterType(ByVal VendorID As String, ByVal DeviceID As String) As clsMasterType
 
     ''' <summary>

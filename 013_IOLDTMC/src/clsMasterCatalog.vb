@@ -33,7 +33,7 @@ Public Class clsMasterCatalog
     End Sub
 
 
-    Public ReadOnly Property MasterTypes() As clsMasterType()
+    Public ReadOnly Property MasterTypes() As clsMasterType() Implements MasterCatalogBLInterface.MasterTypes
         Get
             Return vMasterTypes
         End Get
@@ -237,7 +237,7 @@ Public Class clsMasterCatalog
         Select Case LoadResult
             Case IOLDT_MC.clsMasterType.eLoadMasterDD_result.ok
                 If Not CheckMasterSupported(vMasterTypes(vMasterTypes.Length - 1).DeviceIdentity.vendorId, vMasterTypes(vMasterTypes.Length - 1).DeviceIdentity.deviceId) Then
-                    WriteLog("Master with Vendor ID = " & vMasterTypes(vMasterTypes.Length - 1).DeviceIdentity.vendorId & " Device ID = " & vMasterTypes(vMasterTypes.Length - 1).DeviceIdentity.deviceId & " is not supported", eWriteLog.error)
+                    WriteLog("Master with Vendor ID = " & vMasterTypes(vMasterTypes.Length - 1).DeviceIdentity.vendorId & " Device ID = " & vMasterTypes(vMasterTypes.Length - 1).DeviceIdentity.deviceId & " is not supported", eWriteLog.withTimestamp)
                     ReDim Preserve vMasterTypes(vMasterTypes.Length - 2)
                     index = -1
                     Return IOLDT_C.clsErr.Code.deviceNotSupported
@@ -251,33 +251,33 @@ Public Class clsMasterCatalog
             Case Else
                 Select Case opt
                     Case eLoadType.import
-                        WriteLog("IOLM " & file & " is defect", eWriteLog.error)
+                        WriteLog("IOLM " & file & " is defect", eWriteLog.withTimestamp)
                         MsgBox(msg("ErrorImportIOLM", "Import IOLM failed. May be the IOLM was changed unauthorized.") & ": " & LoadResult.ToString, MsgBoxStyle.Critical, cTitel)
                         ReDim Preserve vMasterTypes(vMasterTypes.Length - 2)
                         index = -1
                         Return IOLDT_C.clsErr.Code.SystemError
 
                     Case eLoadType.readFromDatabase
-                        WriteLog("IOLM " & file & " is defect", eWriteLog.error)
+                        WriteLog("IOLM " & file & " is defect", eWriteLog.withTimestamp)
                         ReDim Preserve vMasterTypes(vMasterTypes.Length - 2)
                         index = -1
                         Try
                             My.Computer.FileSystem.DeleteFile(file)
 
                         Catch ex As Exception
-                            WriteLog("IOLM " & file & " can't be deleted", eWriteLog.error)
+                            WriteLog("IOLM " & file & " can't be deleted", eWriteLog.withTimestamp)
                         End Try
 
                         Return IOLDT_C.clsErr.Code.SystemError
                     Case eLoadType.reloadFromProject
-                        WriteLog("IOLM " & file & " is defect", eWriteLog.error)
+                        WriteLog("IOLM " & file & " is defect", eWriteLog.withTimestamp)
                         ReDim Preserve vMasterTypes(vMasterTypes.Length - 2)
                         index = -1
 
                         Return IOLDT_C.clsErr.Code.SystemError
 
                     Case Else
-                        WriteLog("IOLM " & file & " is defect", eWriteLog.error)
+                        WriteLog("IOLM " & file & " is defect", eWriteLog.withTimestamp)
                         ReDim Preserve vMasterTypes(vMasterTypes.Length - 2)
                         index = -1
 
@@ -624,7 +624,7 @@ Public Class clsMasterCatalog
 
         Dim DirectoryList As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
         Select Case Range
-            Case CatalogUIInterface.eRange.oneFile
+            Case CatalogUIInterface.eRange.FromFile
                 If DDFile = "" Then
                     Return IOLDT_C.clsErr.Code.NoFileSpecified
                 Else
@@ -632,7 +632,7 @@ Public Class clsMasterCatalog
                     DD(0) = Path & "\" & DDFile
                 End If
 
-            Case CatalogUIInterface.eRange.currentDirectory
+            Case CatalogUIInterface.eRange.FromDir
                 Try
                     DirectoryList = My.Computer.FileSystem.GetFiles( _
                         Path, _
@@ -648,7 +648,7 @@ Public Class clsMasterCatalog
                 Catch ex As Exception
                 End Try
 
-            Case CatalogUIInterface.eRange.recursive
+            Case CatalogUIInterface.eRange.FromDirAndSubDir
                 Try
                     DirectoryList = My.Computer.FileSystem.GetFiles( _
                         Path, _
@@ -799,7 +799,7 @@ Public Class clsMasterCatalog
         End Try
     End Function
 
-    Public Sub LoadDDComplete(ByVal Key As Integer) Implements CatalogUIInterface.LoadDDComplete, MasterCatalogBLInterface.LoadDDComplete
+    Public Sub LoadDDComplete(ByVal Key As Integer) Implements MasterCatalogBLInterface.LoadDDComplete
 
 
     End Sub

@@ -9,5 +9,5 @@ Module modMasterCatalog
     ''' <summary>
     ''' English is the default display language.
     ''' </summary>
-    Friend vLanguage As IOLDT_C.clsText.e_Language = IOLDT_C.clsText.e_Language.English
+    Friend vLanguage As IOLDT_C.clsText.e_Language = IOLDT_C.clsText.e_Language.en
 End Module
