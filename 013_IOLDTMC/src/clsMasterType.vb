@@ -637,7 +637,7 @@ Public Class clsMasterType
                 ExternalTextCollection.Language(0).Text(myF).value = .XmlGetValue(sIOLM, myhref, "value")
             Next
 
-            path_ = path_ & "\ExternalTextCollection\Language"
+            path_ = "IOMaster\ExternalTextCollection\Language"
             myNo = .XmlGetNumberOfElements(sIOLM, path_)
             For myLangIndex = 1 To myNo
                 ReDim Preserve ExternalTextCollection.Language(myLangIndex)
