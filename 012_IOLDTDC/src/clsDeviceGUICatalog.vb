@@ -50,6 +50,8 @@ Public Class clsDeviceGUICatalog
         Dim Files As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
         Dim fi() As String = {"*-IODGUI1.0.dll"}
         Files = My.Computer.FileSystem.GetFiles(vPathToDevices, FileIO.SearchOption.SearchTopLevelOnly, fi)
+        ' The plug-ins are loaded from a copy in the repository's Temp folder.
+        My.Computer.FileSystem.CreateDirectory(vTempPath)
         Dim FilesTemp As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
         FilesTemp = My.Computer.FileSystem.GetFiles(vTempPath, FileIO.SearchOption.SearchTopLevelOnly, fi)
 
