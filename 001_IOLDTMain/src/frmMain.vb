@@ -492,7 +492,7 @@ Public Class frmMain
 
         If CatalogKey <> "" Then
 
-            Dim CurrentDeviceType As IOLDT_DC.clsDeviceType = DCtg_BL.get_DeviceType(CatalogKey, False)
+            Dim CurrentDeviceType As IOLDT_DC.clsDeviceType = DCtg_BL.DeviceType(CatalogKey, False)
             Dim nodekey As New IOLDT_GUI.ucCatalog_clsNodeKey
             ' The variant index is decoded from the catalog node key. The same index then picks
             ' the ProductId from the variant collection.

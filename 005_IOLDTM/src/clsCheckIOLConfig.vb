@@ -156,7 +156,7 @@ Public Class clsCheckIOLConfig
         VendorId = RP(Port).ConfiguredVendorID
         DeviceId = RP(Port).ConfiguredDeviceID
         RevisionId = RP(Port).ConfiguredRevisionID
-        DeviceType = DCtg_BL.get_DeviceType(VendorId, DeviceId, RevisionId)
+        DeviceType = DCtg_BL.DeviceType(VendorId, DeviceId, RevisionId)
         If Not IsNothing(DeviceType) Then
             ' This device has no communication object and is only used to show the result. The
             ' communicating device is built in TakeOver.
@@ -322,7 +322,7 @@ Public Class clsCheckIOLConfig
             MasterPort.Device = Nothing
             Exit Sub
         End If
-        DeviceType = DCtg_BL.get_DeviceType(VendorId, DeviceId, RevisionId)
+        DeviceType = DCtg_BL.DeviceType(VendorId, DeviceId, RevisionId)
 
         If Not IsNothing(DeviceType) Then
             MasterPort.Device = Nothing
