@@ -97,6 +97,37 @@ Public Class CatalogTests
         Assert.Equal({"Temperatursensor"}, CatalogNames(New clsDeviceCatalog(Repo, clsText.e_Language.de)).ToArray)
     End Sub
 
+    ''' <summary>
+    ''' Runs Action and closes the message boxes it shows, returning one entry (its buttons) per box.
+    ''' </summary>
+    Private Shared Function AnswerMessageBoxes(ByVal Action As Action) As List(Of String)
+        Dim Texts As New List(Of String)
+        Dim Done As Boolean = False
+        Dim Closer As New Threading.Thread(
+            Sub()
+                Do Until Done
+                    For Each F As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray
+                        Try
+                            F.Invoke(Sub()
+                                         Texts.Add(String.Join(" ", F.Controls.Cast(Of Windows.Forms.Control).Select(Function(C) C.Text)))
+                                         F.Close()
+                                     End Sub)
+                        Catch ex As Exception
+                        End Try
+                    Next
+                    Threading.Thread.Sleep(50)
+                Loop
+            End Sub)
+        Closer.Start()
+        Try
+            Action()
+        Finally
+            Done = True
+            Closer.Join()
+        End Try
+        Return Texts
+    End Function
+
     <Fact>
     Public Sub DeviceCatalog_RefusesBrokenStampAndForeignLanguageFile()
         Dim Repo As String = NewFolder()
@@ -110,6 +141,14 @@ Public Class CatalogTests
         Assert.Equal({"Pressure sensor P10"}, CatalogNames(Cat).ToArray)
         Assert.False(File.Exists(Path.Combine(Repo, "IOLDT-Broken-20200101-IODD1.1.xml")))
         Assert.DoesNotContain(Cat.vDeviceT(0).IODD.AssociatedFiles, Function(A) A.Name.EndsWith("-de.xml"))
+
+        ' Importing the broken IODD is refused with a message, and nothing is copied.
+        Dim Result As clsErr.Code
+        Dim Shown As List(Of String) = AnswerMessageBoxes(Sub() Result = Cat.ImportDeviceTypes(DataDir("Refused"), CatalogUIInterface.eRange.FromFile, "IOLDT-Broken-20200101-IODD1.1.xml"))
+        Assert.Equal(clsErr.Code.ERR_INTERNAL_IMPORT_FAILED, Result)
+        Assert.Single(Shown)
+        Assert.False(File.Exists(Path.Combine(Repo, "IOLDT-Broken-20200101-IODD1.1.xml")))
+        Assert.Equal(1, Cat.vDeviceT.Length)
     End Sub
 
     <Fact>
