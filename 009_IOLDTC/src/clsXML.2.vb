@@ -60,14 +60,3 @@ Partial Public Class clsXML
     End Function
 
 End Class
-
-Public Module modXMLInfo
-    ''' <summary>
-    ''' A clsXMLInfo exists only for text its constructor parsed to the end (a malformed text
-    ''' throws there), so the last parsed text was well formed.
-    ''' </summary>
-    <System.Runtime.CompilerServices.Extension()>
-    Public Function IsNotWellFormed(ByVal X As clsXMLInfo) As Boolean
-        Return False
-    End Function
-End Module

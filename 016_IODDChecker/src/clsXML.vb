@@ -1,13 +1,12 @@
 Public Class clsXML
     Private X As clsXMLInfo
-    Private sXMLlen As Integer = 0
+    Private sXMLcached As String = Nothing
 
     Public Function XmlGetValue(ByRef sXML As String, ByVal Path As String, ByVal ReturnAttribute As String) As String
-        ' The parsed document is cached and rebuilt only when the string length differs from the
-        ' previous call, so a different string of the same length reuses the earlier parse.
-        If sXMLlen <> sXML.Length Then
+        ' The parsed document is cached and rebuilt only when the text differs from the previous call.
+        If sXMLcached <> sXML Then
             X = New clsXMLInfo(sXML)
-            sXMLlen = sXML.Length
+            sXMLcached = sXML
         End If
         Dim s As String = X.GetValue(Path, ReturnAttribute)
         Return s
@@ -20,9 +19,9 @@ Public Class clsXML
     End Function
 
     Public Function XmlGetNumberOfElements(ByRef sXML As String, ByVal Path As String) As Integer
-        If sXMLlen <> sXML.Length Then
+        If sXMLcached <> sXML Then
             X = New clsXMLInfo(sXML)
-            sXMLlen = sXML.Length
+            sXMLcached = sXML
         End If
         Dim i As Integer = X.GetNumberOfElements(Path)
         Return i

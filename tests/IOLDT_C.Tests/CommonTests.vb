@@ -36,6 +36,8 @@ Public Class CommonTests
         Assert.Equal("more", X.XmlGetValue(s, "Root\A(1)\B(1)", ""))
         Assert.Null(X.XmlGetValue(s, "Root\A(3)", "x"))
         Assert.Equal(0, X.XmlGetNumberOfElements(s, "Root\C"))
+        ' A second document of the same length gives its own values, not the first one's.
+        Assert.Equal("9", X.XmlGetValue(s.Replace("x=""3""", "x=""9"""), "Root\A(2)", "x"))
     End Sub
 
     <Fact>
