@@ -253,7 +253,7 @@ Partial Public Class frmMain
 
 
     Dim NodeAtMouseDown As TreeNode
-    Private Sub TreeViewKatalog_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub TreeViewKatalog_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TreeViewKatalog.MouseDown
         'neues Kontextmenü
         If e.Button = Windows.Forms.MouseButtons.Right Then
 
@@ -318,7 +318,7 @@ Partial Public Class frmMain
         Ctg.Import_IODD()
     End Sub
 
-    Private Sub TreeViewKatalog_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub TreeViewKatalog_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TreeViewKatalog.AfterSelect
         Dim D As ClsCatalog.s_Device
         Dim imageLocation As String
         Select Case Mid(e.Node.Name, 1, 3)

@@ -17,6 +17,9 @@ Public Class clsCustom
         Microchip = 7
         Infineon = 8
         Fujitsu = 9
+        DalbeRio = 10
+        Pelrebex = 11
+        Pelvitia = 12
     End Enum
 
     Private vVendorID As Integer = 0

@@ -31,7 +31,7 @@ Public Class clsDataTypes
     ''' to their subindex and array elements to subindex ix + 1. Check is passed on unchanged. If
     ''' Bytes is Nothing, nothing is written.
     ''' </summary>
-    Public Sub WriteBytesToVar(ByRef D As clsDevice, ByRef var As clsIODD.s_Variable, ByRef Bytes() As Byte, ByVal Check As Boolean)
+    Public Sub WriteBytesToVar(ByRef D As clsDevice, ByRef var As clsIODD.s_Variable, ByRef Bytes() As Byte, Optional ByVal Check As Boolean = False)
         If IsNothing(Bytes) Then Exit Sub
         Select Case var.Datatype.xsitype
             Case "BooleanT"
@@ -528,7 +528,7 @@ Public Class clsDataTypes
                 Dim i As Integer
                 Dim ulValue As ULong = CULng(Val(var._InstanceValue(0)))
                 For i = Bytes.Length - 1 To 0 Step -1
-                    Bytes(i) = CByte(ulValue And 255)
+                    Bytes(i) = CByte(ulValue And 255UL)
                     ulValue >>= 8
                 Next
             Case "Float32T"
@@ -706,7 +706,7 @@ Public Class clsDataTypes
                 ns = CULng(t.Millisecond)
                 ns = CULng(4294967.296 * ns)
                 For i = 0 To 3
-                    Byte1(7 - i) = CByte(ns And 255)
+                    Byte1(7 - i) = CByte(ns And 255UL)
                     ns >>= 8
                 Next
                 PutBitStringToBytes(Bytes, Byte1, CInt(RecordItem.bitOffset), 64)
@@ -813,7 +813,7 @@ Public Class clsDataTypes
                 ns = CULng(t.Millisecond)
                 ns = CULng(4294967.296 * ns)
                 For i = 0 To 3
-                    Byte1(7 - i) = CByte(ns And 255)
+                    Byte1(7 - i) = CByte(ns And 255UL)
                     ns >>= 8
                 Next
                 PutBitStringToBytes(Bytes, Byte1, pos * GetBitLengthOfType(var.Datatype.SimpleDatatype), GetBitLengthOfType(var.Datatype.SimpleDatatype))

@@ -80,7 +80,7 @@ Public Class clsGSDDP
         Dim s As Boolean
 
         ' Kommentare entfernen und am Anfang / Ende Spaces entfernen
-        line = line.Trim(ControlChars.LineFeed)
+        line = line.Trim(ControlChars.Lf)
         line = line.Trim(" ")
 
         ' ";" Kommentare entfernen

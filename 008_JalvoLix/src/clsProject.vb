@@ -2341,6 +2341,15 @@ Public Class clsProject
     End Enum
 
     ''' <summary>
+    ''' What a port pin is defined as (kept as its number in PortDef by the simulated master).
+    ''' </summary>
+    Public Enum ePortDefinition
+        NC = 0
+        IOLINK = 1
+        DI = 2
+    End Enum
+
+    ''' <summary>
     ''' These numbers are saved as PortType in project files, so renumbering changes the meaning of
     ''' existing files.
     ''' </summary>

@@ -521,7 +521,7 @@ Public Class clsStructuredTables
                 Grid.RowTemplate.ReadOnly = True
                 Grid.Rows.Add()
                 Grid.Item(0, Row).Value = FLZ(Menu(i)) & Menu(i).Name
-                Grid.Item(0, Row).ToolTipText = D.GetText(D.Item(Menu(i).VariableId).Description.textId)
+                Grid.Item(0, Row).ToolTipText = D.GetText(D.GetVariable(Menu(i).VariableId).Description.textId)
                 Grid.Item(1, Row).Value = Menu(i).accessRightRestriction
 
                 'Die Variable in der Zeile
@@ -794,7 +794,7 @@ Public Class clsStructuredTables
 
         ' The project is flagged as edited before the read, so even a failed read marks it.
         Project.FlagEdited = True
-        Var = D.Item(VariableId)
+        Var = D.GetVariable(VariableId)
 
         Data_byte_current_read = CSInterface.ReadParameter(Port, Var.index, 0)
         ReadVariableFromDeviceToIOD.Equal = True
@@ -1022,7 +1022,7 @@ Public Class clsStructuredTables
             If Not IsNothing(Vars) Then
                 'Write to Device
                 For i As Integer = 0 To Vars.Length - 1
-                    WriteVariableFromIODToDevice(D, D.Item(Vars(i)), CSInterface, Port)
+                    WriteVariableFromIODToDevice(D, D.GetVariable(Vars(i)), CSInterface, Port)
                     frmMain.TSProgressbar.Value = i * 100 / Vars.Length
                     If Project.Simulation Then
                         Threading.Thread.Sleep(100)

@@ -181,7 +181,7 @@ Partial Public Class frmMain
 
         Return max
     End Function
-    Private Sub TreeViewTopologie_DragEnter(ByVal sender As Object, e As System.Windows.Forms.DragEventArgs)
+    Private Sub TreeViewTopologie_DragEnter(ByVal sender As Object, e As System.Windows.Forms.DragEventArgs) Handles TreeViewTopologie.DragEnter
 
         Dim DroppedNode As TreeNode
 
@@ -205,7 +205,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub TreeViewTopologie_DragOver(ByVal sender As Object, e As System.Windows.Forms.DragEventArgs)
+    Private Sub TreeViewTopologie_DragOver(ByVal sender As Object, e As System.Windows.Forms.DragEventArgs) Handles TreeViewTopologie.DragOver
 
         Dim DroppedNode As TreeNode
 
@@ -249,7 +249,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub TreeViewTopologie_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub TreeViewTopologie_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TreeViewTopologie.AfterSelect
 
         Dim ce As CEventTreeViewTopologie_AfterSelect
         ce = New CEventTreeViewTopologie_AfterSelect

@@ -10,7 +10,7 @@ Partial Public Class frmMain
 #End Region
 #Region " Topology "
 
-    Private Sub TreeViewTopologie_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub TreeViewTopologie_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TreeViewTopologie.MouseDown
 
         If e.Button = Windows.Forms.MouseButtons.Right Then
             Dim pt As New Point(e.X, e.Y)
@@ -97,7 +97,7 @@ Partial Public Class frmMain
         m.e = e
         m.TryCall()
     End Sub
-    Private Sub TSM_Simulation_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSM_Simulation_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSM_Simulation.Click
         Dim m As New CEventTSM_Simulation_Click
         m.s = sender
         m.e = e
@@ -317,13 +317,13 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub TSM_UserManagement_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSM_UserManagement_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSM_UserManagement.Click
         frmUserManagement.init()
         frmUserManagement.ShowDialog()
         Call SetUserText()
     End Sub
 
-    Private Sub TSM_LoginStatus_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TSM_LoginStatus_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TSM_LoginStatus.Click
         If DoNoTSB_User_SelectedIndexChanged = False Then
             Dim m As New CEventTSM_LoginStatus_Click
             m.s = sender

@@ -1,5 +1,25 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmMain
     Inherits System.Windows.Forms.Form
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+    'Das Formular überschreibt den Löschvorgang, um die Komponentenliste zu bereinigen.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Wird vom Windows Form-Designer benötigt.
+    Private components As System.ComponentModel.IContainer
 
     'Hinweis: Die folgende Prozedur ist für den Windows Form-Designer erforderlich.
     'Das Bearbeiten ist mit dem Windows Form-Designer möglich.  
@@ -355,7 +375,7 @@ Partial Class frmMain
         '
         'ImageList1
         '
-        Me.ImageList1.ImageStream = CType(resources.GetObject("ImageList1.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        For Each k In {"ELNERO", "CATALOG", "COMPUTER", "INTERFACE", "PLC", "IOL", "IOLsel", "DP_Device", "PN_Device", "PN", "DP", "CubeModule", "CubeBus", "CubeIOLModule"} : Me.ImageList1.Images.Add(k, CType(resources.GetObject("ImageList1." & k), System.Drawing.Image)) : Next
         Me.ImageList1.TransparentColor = System.Drawing.Color.Transparent
         Me.ImageList1.Images.SetKeyName(0, "ELNERO")
         Me.ImageList1.Images.SetKeyName(1, "CATALOG")
@@ -966,4 +986,45 @@ Partial Class frmMain
         Me.PerformLayout()
 
     End Sub
+    Friend WithEvents BeendenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents BenutzerkontenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DateiToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EigenschaftenToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExtrasToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents HilfeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ImageList1 As System.Windows.Forms.ImageList
+    Friend WithEvents ImportToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents IndexToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents InfoToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents InhaltToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents KatalogToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents KommunikationSimulierenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LoginStatusÄndernToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
+    Friend WithEvents NeuToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ProjektToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SpeichernToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SpeichernUnterToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents StandAloneProjekteToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SuchenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TCIProjekteToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TSM_Datei As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TSM_Exit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TSM_LoginStatus As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TSM_Options As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TSS_Beenden As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem10 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem3 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem4 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem5 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem6 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem7 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem8 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripMenuItem9 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ViewToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents cmd_HideKatalog As System.Windows.Forms.Button
+    Friend WithEvents lblTopology As System.Windows.Forms.Label
+    Friend WithEvents ÖffnenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
 End Class

@@ -16,8 +16,8 @@ Partial Public Class frmMain
     Dim ProjectProperties As ucProjectProperties
     Dim DP_Gateway As ucDP_Gateway
     Dim ShowMain As Boolean
-    Dim TSM_Open_Array() As System.Windows.Forms.ToolStripMenuItem
-    Dim TOPO As clsTopologie
+    Dim TSM_Open_Array(4) As System.Windows.Forms.ToolStripMenuItem
+    Dim TOPO As New clsTopologie
     Dim NoResize As Boolean
 
     Friend WithEvents TreeViewTopologie As System.Windows.Forms.TreeView
@@ -319,7 +319,7 @@ Partial Public Class frmMain
     End Sub
 
 #Region "Menü"
-    Public Sub TSM_New_Click(sender As Object, e As EventArgs)
+    Public Sub TSM_New_Click(sender As Object, e As EventArgs) Handles TSM_New.Click
         With New CEventTSM_New_Click
             .s = sender
             .e = e
@@ -390,7 +390,7 @@ Partial Public Class frmMain
         MenueControl()
     End Sub
 
-    Private Sub TSM_Open_SA_Click(sender As Object, e As EventArgs)
+    Private Sub TSM_Open_SA_Click(sender As Object, e As EventArgs) Handles TSM_Open.Click
         With New CEventTSM_Open_SA_Click
             .s = sender
             .e = e
@@ -497,7 +497,7 @@ Partial Public Class frmMain
     ''' Forcing FlagEdited makes Save write even without changes. With no path yet, it falls through
     ''' to SaveAs.
     ''' </summary>
-    Private Sub TSM_Save_Click(sender As Object, e As EventArgs)
+    Private Sub TSM_Save_Click(sender As Object, e As EventArgs) Handles TSM_Save.Click
         Project.FlagEdited = True
         Save(False)
     End Sub
@@ -506,7 +506,7 @@ Partial Public Class frmMain
         Save(False)
     End Sub
 
-    Private Sub TSM_SaveAs_Click(sender As Object, e As EventArgs)
+    Private Sub TSM_SaveAs_Click(sender As Object, e As EventArgs) Handles TSM_SaveAs.Click
         SaveAs()
     End Sub
 
@@ -575,7 +575,7 @@ Partial Public Class frmMain
         End With
     End Function
 
-    Private Sub TSM_Exit_Click(sender As Object, e As EventArgs)
+    Private Sub TSM_Exit_Click(sender As Object, e As EventArgs) Handles TSM_Exit.Click
         If Beenden() Then
             ' Application.Exit raises FormClosing, so Beenden runs again before End.
             Application.Exit()
@@ -632,10 +632,10 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Menü Ansicht"
-    Private Sub SplitContainer1_SizeChanged(sender As Object, e As EventArgs)
+    Private Sub SplitContainer1_SizeChanged(sender As Object, e As EventArgs) Handles SplitContainer1.SizeChanged
         SplitContainer1.Refresh()
     End Sub
-    Private Sub SplitContainer1_SplitterMoved(sender As Object, e As SplitterEventArgs)
+    Private Sub SplitContainer1_SplitterMoved(sender As Object, e As SplitterEventArgs) Handles SplitContainer1.SplitterMoved
         SplitContainer1.Refresh()
     End Sub
     Private Sub SplitContainer2_SizeChanged(sender As Object, e As EventArgs) Handles SplitContainer2.SizeChanged
@@ -647,12 +647,12 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Leaving the catalog clears its selection and the text and image preview.
     ''' </summary>
-    Private Sub TreeViewKatalog_LostFocus(sender As Object, e As EventArgs)
+    Private Sub TreeViewKatalog_LostFocus(sender As Object, e As EventArgs) Handles TreeViewKatalog.LostFocus
         TreeViewKatalog.SelectedNode = Nothing
         tbCatalogText.Text = ""
         PBCatalog.Image = Nothing
     End Sub
-    Private Sub cmd_HideKatalog_Click(sender As Object, e As EventArgs)
+    Private Sub cmd_HideKatalog_Click(sender As Object, e As EventArgs) Handles cmd_HideKatalog.Click
         ShowCatalog(False)
     End Sub
     Private Sub TSB_View_Catalog_Click(sender As Object, e As EventArgs) Handles TSM_View_Catalog.Click
@@ -675,7 +675,7 @@ Partial Public Class frmMain
 
 #End Region
 
-    Private Sub TreeViewKatalog_ItemDrag(sender As Object, e As ItemDragEventArgs)
+    Private Sub TreeViewKatalog_ItemDrag(sender As Object, e As ItemDragEventArgs) Handles TreeViewKatalog.ItemDrag
         TreeViewKatalog.SelectedNode = e.Item
         If e.Button = MouseButtons.Left Then
             ' A missing selected node raises an error here, which ends the drag without a message.
@@ -689,7 +689,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub TreeViewTopologie_DragDrop(sender As Object, e As System.Windows.Forms.DragEventArgs)
+    Private Sub TreeViewTopologie_DragDrop(sender As Object, e As System.Windows.Forms.DragEventArgs) Handles TreeViewTopologie.DragDrop
         With New CEventTreeViewTopologie_DragDrop
             .s = sender
             .e = e
