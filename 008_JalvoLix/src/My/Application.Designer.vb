@@ -1,0 +1,21 @@
+Namespace My
+
+    'Der Start des Programms (MyType WindowsForms): die Standardinstanz von frmMain ist das
+    'Hauptformular. frmStart zeigt frmMain beim Laden selbst, daher kein SplashScreen hier.
+    Partial Friend Class MyApplication
+
+        <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
+        Public Sub New()
+            MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
+            Me.IsSingleInstance = False
+            Me.EnableVisualStyles = True
+            Me.SaveMySettingsOnExit = False
+            Me.ShutDownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
+        End Sub
+
+        <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.JalvoLix.frmMain
+        End Sub
+    End Class
+End Namespace
