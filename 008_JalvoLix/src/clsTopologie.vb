@@ -58,7 +58,8 @@ Public Class clsTopologie
         End If
 
 
-        frmMain.SimulationOnOff(Project.Simulation)
+        ' A locked simulation menu (demo) stays on whatever the project file says.
+        frmMain.SimulationOnOff(Project.Simulation Or Not frmMain.TSM_Simulation.Enabled)
         Project.LoadTopologyTreeview(TV)
         WriteFNLToRegistry()
 

@@ -375,7 +375,8 @@ Partial Public Class frmMain
             ProjectProperties = Nothing
         End If
 
-        Project = New clsProject
+        ' The new project keeps the simulation state the menu shows (in the demo it is locked on).
+        Project = New clsProject With {.Simulation = TSM_Simulation.Checked}
         TreeViewTopologie.Nodes.Clear()
         Project.ProjectRelatedPath = ""
 
