@@ -1,11 +1,19 @@
 ' Stands in for the Windows Shell's COM type library (Shell32, "Microsoft Shell Controls And
 ' Automation"), with only the members JalvoLix's CreateShortcut calls: a folder's item gives its
 ' link object, whose target, arguments, description and working directory Save writes into the
-' link file as plain "Key=Value" lines (there are no .lnk shortcuts here).
+' link file as plain "Key=Value" lines (there are no .lnk shortcuts here); and the members
+' IOLDT_C's UnzipTo calls (CreateObject("Shell.Application"), NameSpace, Items, CopyHere), which
+' copy a folder's files into another folder.
 Imports System.IO
 
+Public Interface IShellDispatch2
+    Function [NameSpace](ByVal dir As Object) As Folder
+End Interface
+
+<System.Runtime.InteropServices.ProgId("Shell.Application")>
 Public Class Shell
-    Public Function [NameSpace](ByVal dir As Object) As Folder
+    Implements IShellDispatch2
+    Public Function [NameSpace](ByVal dir As Object) As Folder Implements IShellDispatch2.NameSpace
         If Not Directory.Exists(CStr(dir)) Then Return Nothing
         Return New Folder(CStr(dir))
     End Function
@@ -19,10 +27,15 @@ Public Class Folder
     Public Function Items() As FolderItems
         Return New FolderItems(Dir)
     End Function
+    Public Sub CopyHere(ByVal item As Object, Optional ByVal options As Object = Nothing)
+        For Each f As String In Directory.GetFiles(CType(item, FolderItems).Dir)
+            System.IO.File.Copy(f, Path.Combine(Dir, Path.GetFileName(f)), True)
+        Next
+    End Sub
 End Class
 
 Public Class FolderItems
-    Private ReadOnly Dir As String
+    Friend ReadOnly Dir As String
     Public Sub New(ByVal path As String)
         Dir = path
     End Sub
