@@ -3,8 +3,7 @@ Option Explicit On
 Imports System.Threading
 Imports System.IO.Ports
 
-Imports IOLDT_CI.CI
-Imports IOLDT_CI.CI_LLI
+Imports IOLDT_CI
 Imports IOLDT_C.modCommon
 
 Public Class ClsLLI_USB_COMPORT
@@ -18,7 +17,7 @@ Public Class ClsLLI_USB_COMPORT
     Private vUsbCommRevision As String
 
 
-    Sub New(ByVal CommRef As String, ByVal baudrate As UInteger, ByVal UsbCommRevision As String, ByRef d As LLI_ReceiveCon, ByRef dis As LLI_DisconnectCon)
+    Sub New(ByVal CommRef As String, ByVal baudrate As UInteger, ByVal UsbCommRevision As String, ByRef d As CI_LLI.LLI_ReceiveCon, ByRef dis As CI_LLI.LLI_DisconnectCon)
 
         MyBase.New()
 
@@ -206,8 +205,8 @@ Public Class ClsLLI_USB_COMPORT
 
 
         Public ReceiveBuffer(300) As Byte
-        Public ReceiveBlock As LLI_ReceiveCon
-        Public Disconnect As LLI_DisconnectCon
+        Public ReceiveBlock As CI_LLI.LLI_ReceiveCon
+        Public Disconnect As CI_LLI.LLI_DisconnectCon
         Public BlockReceived As Boolean = False
 
         Public Baudrate As UInteger = 921600
@@ -412,7 +411,7 @@ _Cont:  '       <--   goto target
                 End Try
 
                 DeviceOpened = False
-                Call myUSBPort.Disconnect(myUSBPort.CommRef, eError.ReceiveFail)
+                Call myUSBPort.Disconnect(myUSBPort.CommRef, CI.eError.ReceiveFail)
 
             Case 2
 
