@@ -58,7 +58,9 @@ Public Class ClsLLI_USB_COMPORT
         ComPort.DataBits = 8
 
         ComPort.Parity = Parity.None
-        ComPort.ParityReplace = CByte(Asc("?"))
+        ' ParityReplace, ReceivedBytesThreshold and DiscardNull are set to their defaults; Mono
+        ' does not implement their setters, so there they keep the defaults they already have.
+        Try : ComPort.ParityReplace = CByte(Asc("?")) : Catch ex As NotImplementedException : End Try
 
         ComPort.StopBits = StopBits.One
         ComPort.Handshake = Handshake.None
@@ -66,13 +68,13 @@ Public Class ClsLLI_USB_COMPORT
         ComPort.ReadBufferSize = 128000
         ComPort.ReadTimeout = SerialPort.InfiniteTimeout
 
-        ComPort.ReceivedBytesThreshold = 1
+        Try : ComPort.ReceivedBytesThreshold = 1 : Catch ex As NotImplementedException : End Try
 
         ComPort.RtsEnable = False
         ComPort.WriteBufferSize = 200
         ComPort.WriteTimeout = SerialPort.InfiniteTimeout
 
-        ComPort.DiscardNull = False
+        Try : ComPort.DiscardNull = False : Catch ex As NotImplementedException : End Try
         ComPort.DtrEnable = False
 
         ' Set before Open and cleared again if Open or the thread start throws.
@@ -87,7 +89,7 @@ Public Class ClsLLI_USB_COMPORT
             ThreadState = 1
 
             ' --- generate a thread to cyclically receive new data
-            Dim myNewThread As New Thread(AddressOf ThreadProc)
+            Dim myNewThread As New Thread(AddressOf ThreadProc) With {.IsBackground = True}
 
             myNewThread.Start()
 
@@ -323,9 +325,10 @@ Public Class ClsLLI_USB_COMPORT
 
                             Mut.WaitOne()
 
-                            ' --- read the first telegram
+                            ' --- read the first telegram (a 5-byte telegram has no more bytes; a read of
+                            ' none would wait for the next byte under Mono)
                             Try
-                                ComPort.Read(myUSBPort.ReceiveBuffer, 5, myUSBPort.Length - 5)
+                                If myUSBPort.Length > 5 Then ComPort.Read(myUSBPort.ReceiveBuffer, 5, myUSBPort.Length - 5)
                             Catch ex As Exception
                                 Mut.ReleaseMutex()  '   jetzt wieder senden erlauben
                                 Exit Do

@@ -573,7 +573,7 @@ Public Class clsCI_CS
         iBuscategory = Buscategory
         iTCICOMM = New clsCS_Comm(iBuscategory)
         Try
-            Dim lThreadExec As New Thread(AddressOf Texecute)
+            Dim lThreadExec As New Thread(AddressOf Texecute) With {.IsBackground = True}
             lThreadExec.Start()
         Catch ex As Exception
 

@@ -1,0 +1,112 @@
+''' <summary>
+''' IOLDT_CIUSB: the CI over a serial master (queue of one request on the wire), the port open
+''' path and the master-info answer the scan compares with the catalog.
+''' </summary>
+Public Class CiUsbTests
+
+    ''' <summary>Test helper: a master behind the CI_LLI calls, answering ISDU reads from its own
+    ''' index store (unknown index: error 80 11) when the test says so.</summary>
+    Private Class MasterLink
+        Implements CI_LLI
+        Public Sent As New List(Of Byte())
+        Public Answered As Integer = 0
+        Public Store As New Dictionary(Of Integer, Byte())
+        Private Rec As CI_LLI.LLI_ReceiveCon
+
+        Public Sub AnswerNext()
+            Dim f() As Byte = Sent(Answered)
+            Answered += 1
+            Dim reply() As Byte
+            Dim index As Integer = f(5) + 256 * f(6)
+            If f(3) = 2 AndAlso Store.ContainsKey(index) Then
+                reply = {CByte(6 + Store(index).Length), 0, 2, 9, f(4), CByte(Store(index).Length)}
+                reply = reply.Concat(Store(index)).ToArray
+            Else
+                reply = {7, 0, 2, 6, f(4), &H80, &H11}
+            End If
+            Rec("COM7", reply, CI.eError.ok)
+        End Sub
+
+        Public Function LLI_Connect(CommRef As String, baudrate As UInteger, ProtocolRevision As String, drec As CI_LLI.LLI_ReceiveCon, ddis As CI_LLI.LLI_DisconnectCon) As CI.eError Implements CI_LLI.LLI_Connect
+            Rec = drec
+            Return CI.eError.success
+        End Function
+        Public Function LLI_SendReq(CommRef As String, ByRef Data() As Byte) As CI.eError Implements CI_LLI.LLI_SendReq
+            Sent.Add(Data.ToArray)
+            Return CI.eError.success
+        End Function
+        Public Function LLI_IsConnected(CommRef As String) As Boolean Implements CI_LLI.LLI_IsConnected
+            Return Not IsNothing(Rec)
+        End Function
+        Public Sub LLI_Disconnect(CommRef As String) Implements CI_LLI.LLI_Disconnect
+        End Sub
+        Public Sub LLI_GetMasterInfoReq(CommRef As String, d As CI_LLI.LLI_GetMasterInfoCon) Implements CI_LLI.LLI_GetMasterInfoReq
+        End Sub
+        Public Sub LLI_MasterDiscoveryGetReq(CommRef As String, ByRef IOLMasters As CI_LLI.clsMasterDiscoveryList, d As CI_LLI.LLI_MasterDiscoveryGetCon) Implements CI_LLI.LLI_MasterDiscoveryGetReq
+        End Sub
+        Public Sub LLI_MasterDiscoverySetReq(CommRef As String, ByRef DiscoverySet As CI_LLI.clsMasterDiscoverySet, d As CI_LLI.LLI_MasterDiscoverySetCon) Implements CI_LLI.LLI_MasterDiscoverySetReq
+        End Sub
+        Public Sub LLI_MasterDiscoveryBlinkReq(CommRef As String, d As CI_LLI.LLI_MasterDiscoveryBlinkCon) Implements CI_LLI.LLI_MasterDiscoveryBlinkReq
+        End Sub
+        Public Function Open() As Boolean Implements CI_LLI.Open
+            Return True
+        End Function
+        Public Function Install() As Boolean Implements CI_LLI.Install
+            Return True
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub Isdu_SecondRequestWaitsForFirstAnswer_ErrorCodePassedOn()
+        Dim link As New MasterLink
+        link.Store(&H10) = System.Text.Encoding.ASCII.GetBytes("ACME")
+        Dim usb As New IOLDT_CIUSB.clsCI_USB("COM7", 0, DirectCast(link, CI_LLI), "V2")
+        Dim connectErr As CI.eError = CI.eError.Loading
+        usb.IOL_ConnectReq("COM7", 921600, 3, Sub(ByRef e As CI.eError) connectErr = e, Nothing, Nothing)
+        Assert.Equal(CI.eError.success, connectErr)
+
+        Dim got As New List(Of String)
+        Dim cb As CI.IOL_ReadCon = Sub(p As UInteger, i As Integer, s As Integer, ByRef d() As Byte, ByRef code As UShort, ByRef e As CI.eError) _
+            got.Add(p & "/" & Hex(i) & ":" & System.Text.Encoding.ASCII.GetString(d) & ":" & Hex(code))
+        usb.IOL_ReadReq(1, &H10, 0, cb)
+        usb.IOL_ReadReq(1, &H1234, 2, cb)
+        ' One request on the wire; the index goes little-endian after the port.
+        Assert.Equal(1, link.Sent.Count)
+        Assert.Equal(New Byte() {8, 0, 2, 2, 1, &H10, 0, 0}, link.Sent(0))
+
+        link.AnswerNext()
+        Assert.Equal({"1/10:ACME:0"}, got)
+        Assert.Equal(New Byte() {8, 0, 2, 2, 1, &H34, &H12, 2}, link.Sent(1))
+        link.AnswerNext()
+        Assert.Equal({"1/10:ACME:0", "1/1234::8011"}, got)
+    End Sub
+
+    <Fact>
+    Public Sub Connect_PortThatCannotOpen_ReportsDeviceNotAvailable()
+        Dim lli As New IOLDT_CIUSB.clsLLI_USB(Nothing, Nothing)
+        Dim usb As New IOLDT_CIUSB.clsCI_USB("/dev/ttyIOLDT-none", 0, DirectCast(lli, CI_LLI), "V2")
+        Dim connectErr As CI.eError = CI.eError.success
+        usb.IOL_ConnectReq("/dev/ttyIOLDT-none", 921600, 3, Sub(ByRef e As CI.eError) connectErr = e, Nothing, Nothing)
+        Assert.Equal(CI.eError.errDeviceNotAvailable, connectErr)
+        Assert.False(usb.IOL_IsConnected())
+        Dim frame() As Byte = {5, 0, 2, &HE, 0}
+        Assert.Equal(CI.eError.errDeviceDisconnected, lli.LLI_SendReq("/dev/ttyIOLDT-none", frame))
+    End Sub
+
+    <Fact>
+    Public Sub MasterInfoAnswer_GivesCatalogStyleIdsAndRevisions()
+        Dim lli As New IOLDT_CIUSB.clsLLI_USB(Nothing, Nothing)
+        Dim info As CI_LLI.clsMasterInfo = Nothing
+        lli.LLI_GetMasterInfoReq("COM3", Sub(ByRef cr As String, ByRef mi As CI_LLI.clsMasterInfo, ByRef e As CI.eError) info = mi)
+        ' The serial port thread hands each telegram to the LLI's Receive.
+        Dim answer() As Byte = {20, 0, 2, &H67, 0, Asc("1"), Asc("2"), Asc("0"), Asc("S"), Asc("E"), 0, &H1, &H4F, 0, 0, 1, Asc("1"), 3, Asc("0"), 1}
+        GetType(IOLDT_CIUSB.clsLLI_USB).GetMethod("Receive", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Invoke(lli, New Object() {"COM3", answer, CI.eError.ok})
+        Assert.Equal("0x014F", info.VendorId)
+        Assert.Equal("0x000001", info.DeviceId)
+        Assert.Equal("1.2.0", info.RevisionFirmware)
+        Assert.Equal("1.3.0", info.RevisionIOLStack)
+        Assert.Equal("SE", info.DeviceTypeUSBV1)
+        Assert.Equal(1, info.MasterConfigState)
+    End Sub
+End Class
