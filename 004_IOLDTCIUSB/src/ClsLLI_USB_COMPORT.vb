@@ -3,8 +3,7 @@ Option Explicit On
 Imports System.Threading
 Imports System.IO.Ports
 
-Imports IOLDT_CI.CI
-Imports IOLDT_CI.CI_LLI
+Imports IOLDT_CI
 Imports IOLDT_C.modCommon
 
 Public Class ClsLLI_USB_COMPORT
@@ -18,7 +17,7 @@ Public Class ClsLLI_USB_COMPORT
     Private vUsbCommRevision As String
 
 
-    Sub New(ByVal CommRef As String, ByVal baudrate As UInteger, ByVal UsbCommRevision As String, ByRef d As LLI_ReceiveCon, ByRef dis As LLI_DisconnectCon)
+    Sub New(ByVal CommRef As String, ByVal baudrate As UInteger, ByVal UsbCommRevision As String, ByRef d As CI_LLI.LLI_ReceiveCon, ByRef dis As CI_LLI.LLI_DisconnectCon)
 
         MyBase.New()
 
@@ -59,7 +58,9 @@ Public Class ClsLLI_USB_COMPORT
         ComPort.DataBits = 8
 
         ComPort.Parity = Parity.None
-        ComPort.ParityReplace = CByte(Asc("?"))
+        ' ParityReplace, ReceivedBytesThreshold and DiscardNull are set to their defaults; Mono
+        ' does not implement their setters, so there they keep the defaults they already have.
+        Try : ComPort.ParityReplace = CByte(Asc("?")) : Catch ex As NotImplementedException : End Try
 
         ComPort.StopBits = StopBits.One
         ComPort.Handshake = Handshake.None
@@ -67,13 +68,13 @@ Public Class ClsLLI_USB_COMPORT
         ComPort.ReadBufferSize = 128000
         ComPort.ReadTimeout = SerialPort.InfiniteTimeout
 
-        ComPort.ReceivedBytesThreshold = 1
+        Try : ComPort.ReceivedBytesThreshold = 1 : Catch ex As NotImplementedException : End Try
 
         ComPort.RtsEnable = False
         ComPort.WriteBufferSize = 200
         ComPort.WriteTimeout = SerialPort.InfiniteTimeout
 
-        ComPort.DiscardNull = False
+        Try : ComPort.DiscardNull = False : Catch ex As NotImplementedException : End Try
         ComPort.DtrEnable = False
 
         ' Set before Open and cleared again if Open or the thread start throws.
@@ -88,7 +89,7 @@ Public Class ClsLLI_USB_COMPORT
             ThreadState = 1
 
             ' --- generate a thread to cyclically receive new data
-            Dim myNewThread As New Thread(AddressOf ThreadProc)
+            Dim myNewThread As New Thread(AddressOf ThreadProc) With {.IsBackground = True}
 
             myNewThread.Start()
 
@@ -206,8 +207,8 @@ Public Class ClsLLI_USB_COMPORT
 
 
         Public ReceiveBuffer(300) As Byte
-        Public ReceiveBlock As LLI_ReceiveCon
-        Public Disconnect As LLI_DisconnectCon
+        Public ReceiveBlock As CI_LLI.LLI_ReceiveCon
+        Public Disconnect As CI_LLI.LLI_DisconnectCon
         Public BlockReceived As Boolean = False
 
         Public Baudrate As UInteger = 921600
@@ -324,9 +325,10 @@ Public Class ClsLLI_USB_COMPORT
 
                             Mut.WaitOne()
 
-                            ' --- read the first telegram
+                            ' --- read the first telegram (a 5-byte telegram has no more bytes; a read of
+                            ' none would wait for the next byte under Mono)
                             Try
-                                ComPort.Read(myUSBPort.ReceiveBuffer, 5, myUSBPort.Length - 5)
+                                If myUSBPort.Length > 5 Then ComPort.Read(myUSBPort.ReceiveBuffer, 5, myUSBPort.Length - 5)
                             Catch ex As Exception
                                 Mut.ReleaseMutex()  '   jetzt wieder senden erlauben
                                 Exit Do
@@ -412,7 +414,7 @@ _Cont:  '       <--   goto target
                 End Try
 
                 DeviceOpened = False
-                Call myUSBPort.Disconnect(myUSBPort.CommRef, eError.ReceiveFail)
+                Call myUSBPort.Disconnect(myUSBPort.CommRef, CI.eError.ReceiveFail)
 
             Case 2
 
