@@ -171,11 +171,11 @@ Partial Public Class clsDevice
     Public ReadOnly Property Instance(ByVal index As Integer, ByVal varType As IOLDT_DC.clsDeviceType.eVarType) As clsVariableInstance
         Get
             Select Case varType
-                Case IOLDT_DC.clsDeviceType.eVarType.variable
+                Case IOLDT_DC.clsDeviceType.eVarType.ISDU
                     Return VariableInstance(index)
-                Case IOLDT_DC.clsDeviceType.eVarType.processdatain
+                Case IOLDT_DC.clsDeviceType.eVarType.Inputs
                     Return ProcessDataInputInstance
-                Case IOLDT_DC.clsDeviceType.eVarType.processdataout
+                Case IOLDT_DC.clsDeviceType.eVarType.Outputs
                     Return ProcessDataOutputInstance
                 Case Else
                     Return Nothing
@@ -221,8 +221,8 @@ Partial Public Class clsDevice
             For vicnt As Integer = 0 To VariableInstances.Length - 1
                 If VariableInstanceItemValues(i).index = VariableInstances(vicnt).varType.index Then
                     If VariableInstanceItemValues(i).subindex > 0 Then
-                        If VariableInstances(vicnt).varType.Datatype.ComplexDataTypeT = IOLDT_DC.clsDeviceType.eComplexDataType.array Or _
-                           VariableInstances(vicnt).varType.Datatype.ComplexDataTypeT = IOLDT_DC.clsDeviceType.eComplexDataType.record Then
+                        If VariableInstances(vicnt).varType.Datatype.ComplexDataTypeT = IOLDT_DC.clsDeviceType.eComplexDataType.ArrayT Or _
+                           VariableInstances(vicnt).varType.Datatype.ComplexDataTypeT = IOLDT_DC.clsDeviceType.eComplexDataType.RecordT Then
                             'Record
                             For j As Integer = 0 To VariableInstances(vicnt).varType.Datatype.RecordItem.Length - 1
                                 If VariableInstanceItemValues(i).subindex = VariableInstances(vicnt).varType.Datatype.RecordItem(j).subindex Then
@@ -663,7 +663,7 @@ Partial Public Class clsDevice
     ''' Any difference in count means at least one read-write variable is empty.
     ''' </summary>
     Public Function CheckEmptyRW() As clsUpDownload.eErr Implements Device_Interface.CheckEmptyRW
-        Dim rwAll As Device_Interface.sVarList() = GetVariableListForTransfer(Device_Interface.eVarListType.rw)
+        Dim rwAll As Device_Interface.sVarList() = GetVariableListForTransfer(Device_Interface.eVarListType.rw_withEmpty)
         Dim rwWoEmpty As Device_Interface.sVarList() = GetVariableListForTransfer(Device_Interface.eVarListType.rw_withoutEmpty)
         If rwAll.Length = rwWoEmpty.Length Then
             Return clsUpDownload.eErr.ok
@@ -702,7 +702,7 @@ Partial Public Class clsDevice
     End Property
 
     Public Function Upload() As clsUpDownload.eErr Implements Device_Interface.Upload
-        Upload = UDL.Upload(Device_Interface.eVarListType.none, Nothing)
+        Upload = UDL.Upload(Device_Interface.eVarListType.readable, Nothing)
     End Function
 
     Public Function UploadDynamic() As clsUpDownload.eErr Implements Device_Interface.UploadDynamic
@@ -729,4 +729,87 @@ Partial Public Class clsDevice
             MyMaster.PDAccess = value
         End Set
     End Property
+
+    ''' <summary>
+    ''' The transfer list of one type. Without a list passed in, it starts from the variable
+    ''' references of the current role's menus. Record items of variables without subindex access
+    ''' go as the whole variable, and repeated index/subindex pairs are sent once.
+    ''' </summary>
+    Public Function GetVariableListForTransfer(ByVal VariableListType As Device_Interface.eVarListType, Optional ByRef varlist() As Device_Interface.sVarList = Nothing) As Device_Interface.sVarList() Implements Device_Interface.GetVariableListForTransfer
+        If IsNothing(varlist) Then varlist = GetVarReferences()
+        For i As Integer = 0 To varlist.Length - 1
+            Dim e As Device_Interface.sVarList = GetVariableForTransfer(varlist(i).index, varlist(i).subindex)
+            If e.subindex > 0 And Not e.subindexAccessSupported Then e = GetVariableForTransfer(e.index, 0)
+            Dim rd As Boolean = e.accessRights = IOLDT_DC.clsIODD.eAccessRights.ro Or e.accessRights = IOLDT_DC.clsIODD.eAccessRights.rw
+            Dim wr As Boolean = e.accessRights = IOLDT_DC.clsIODD.eAccessRights.wo Or e.accessRights = IOLDT_DC.clsIODD.eAccessRights.rw
+            Select Case VariableListType
+                Case Device_Interface.eVarListType.readable : e.delete = Not rd
+                Case Device_Interface.eVarListType.rw_withoutEmpty : e.delete = Not (rd And wr) Or e.state = e_VariableState.empty
+                Case Device_Interface.eVarListType.rw_withEmpty : e.delete = Not (rd And wr)
+                Case Device_Interface.eVarListType.wo : e.delete = rd Or Not wr
+                Case Device_Interface.eVarListType.changed : e.delete = Not wr Or e.state <> e_VariableState.changed
+                Case Device_Interface.eVarListType.dynamic : e.delete = Not rd Or Not e.dynamic
+                Case Device_Interface.eVarListType.writeError : e.delete = e.state <> e_VariableState.writeerror
+            End Select
+            For j As Integer = 0 To i - 1
+                If varlist(j).index = e.index And varlist(j).subindex = e.subindex And Not varlist(j).delete Then e.delete = True
+            Next j
+            varlist(i) = e
+        Next i
+        ClearVarList(varlist)
+        Return varlist
+    End Function
+
+    ''' <summary>
+    ''' One transfer entry. A record item's access right restriction narrows the variable's right.
+    ''' The whole value of a record or array takes the state of its first item that is empty,
+    ''' changed or failed to write, else that of its first item. An unknown index has no rights.
+    ''' </summary>
+    Public Function GetVariableForTransfer(ByVal Index As Integer, ByVal Subindex As Integer) As Device_Interface.sVarList Implements Device_Interface.GetVariableForTransfer
+        Dim e As New Device_Interface.sVarList
+        e.index = Index
+        e.subindex = Subindex
+        Dim VI As clsVariableInstance = VariableInstance(Index)
+        If IsNothing(VI) OrElse IsNothing(VI.Value(Subindex)) Then Return e
+        e.accessRights = VI.varType.accessRights
+        e.subindexAccessSupported = VI.varType.Datatype.subindexAccessSupported
+        e.dynamic = VI.varType.dynamic
+        e.modifiesOtherVariables = VI.varType.modifiesOtherVariables
+        e.state = VI.Value(Subindex).State
+        If Subindex > 0 Then
+            For Each RI As IOLDT_DC.clsDeviceType.clsRecordItem In VI.varType.Datatype.RecordItem
+                If RI.subindex = Subindex And RI.accessRightRestriction <> IOLDT_DC.clsIODD.eAccessRights.none Then e.accessRights = RI.accessRightRestriction
+            Next RI
+        ElseIf VI.IsComplexDataType Then
+            e.state = VI.Value.InstanceItemValues(1).State
+            For Each IV As clsVariableInstanceItemValue In VI.Value.InstanceItemValues.Skip(1)
+                If IV.State = e_VariableState.empty Or IV.State = e_VariableState.changed Or IV.State = e_VariableState.writeerror Then
+                    e.state = IV.State
+                    Exit For
+                End If
+            Next IV
+        End If
+        Return e
+    End Function
+
+    ''' <summary>
+    ''' Appends the variables and record items a menu references, and those of the menus it
+    ''' references, one level deeper each.
+    ''' </summary>
+    Private Sub GetMenu(ByRef vl() As Device_Interface.sVarList, ByVal menuIdx As Integer, ByVal level As Integer)
+        With DeviceType.ProfileBody.DeviceFunction
+            If IsNothing(.UserInterface.MenuCollection(menuIdx).UIRef) Then Exit Sub
+            For Each R As IOLDT_DC.clsDeviceType.clsUIRef In .UserInterface.MenuCollection(menuIdx).UIRef
+                If R.type = IOLDT_DC.clsIODD.eUIRef.MenuRef Then
+                    For m As Integer = 0 To .UserInterface.MenuCollection.Length - 1
+                        If .UserInterface.MenuCollection(m).id = R.menuId Then GetMenu(vl, m, level + 1)
+                    Next m
+                ElseIf Not IsNothing(.GetVariable(R.variableId)) Then
+                    ReDim Preserve vl(vl.Length)
+                    vl(vl.Length - 1).index = .GetVariable(R.variableId).index
+                    If R.type = IOLDT_DC.clsIODD.eUIRef.UIRecordItemRef Then vl(vl.Length - 1).subindex = R.subindex
+                End If
+            Next R
+        End With
+    End Sub
 End Class

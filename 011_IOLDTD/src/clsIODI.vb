@@ -204,7 +204,7 @@ Partial Public Class clsIODI
         Dim Var As clsDeviceType.clsVariable
         Dim si As Integer
         Dim RecordItem As clsDeviceType.clsVariable
-        Dim RI As clsDeviceType.clsVariable
+        Dim RI As clsDeviceType.clsRecordItem
         If InStr(ItemName, ".") > 0 Then
             VarName = Mid(ItemName, 1, InStr(ItemName, ".") - 1)
             ' Everything after the first dot is the item name: "A.B.C" searches for an item
@@ -215,7 +215,7 @@ Partial Public Class clsIODI
             ' Index is set before the type check, so it already holds the variable's index
             ' when no_record is returned.
             Index = Var.index
-            If Var.Datatype.ComplexDataTypeT <> clsDeviceType.eComplexDataType.record Then Return IOLDT_IODI.iIODI.eIODIError.no_record
+            If Var.Datatype.ComplexDataTypeT <> clsDeviceType.eComplexDataType.RecordT Then Return IOLDT_IODI.iIODI.eIODIError.no_record
             For si = 0 To Var.Datatype.RecordItem.Length - 1
                 RI = Var.Datatype.RecordItem(si)
                 ' TextId must match exactly, including case.
@@ -238,7 +238,7 @@ Partial Public Class clsIODI
             RecordItem = vDev.DeviceType.ProfileBody.DeviceFunction.GetVariable(VarName)
             If IsNothing(RecordItem) Then Return IOLDT_IODI.iIODI.eIODIError.Variable_Not_Found
             Index = RecordItem.index
-            If RecordItem.Datatype.ComplexDataTypeT <> clsDeviceType.eComplexDataType.arrayT Then Return IOLDT_IODI.iIODI.eIODIError.no_array
+            If RecordItem.Datatype.ComplexDataTypeT <> clsDeviceType.eComplexDataType.ArrayT Then Return IOLDT_IODI.iIODI.eIODIError.no_array
             ' n may equal the item count: with 3 items "Arr(3)" passes and "Arr(4)" is
             ' rejected.
             If Val(ss) > RecordItem.Datatype.RecordItem.Length Then Return IOLDT_IODI.iIODI.eIODIError.Recorditem_Not_Found
@@ -388,5 +388,114 @@ Partial Public Class clsIODI
             WriteVariableDirectErr = 999
         End If
     End Sub
+
+    ''' <summary>
+    ''' Reads the value the instance holds, after fetching it from the device when ReadFromDevice
+    ''' is set. A device error marks the item (or the whole value) as a read error.
+    ''' </summary>
+    Public Function ReadVariable(ByVal Index As Integer, ByVal Subindex As Integer, ByRef ItemValue As iIODI.clsItemValue, ByVal ReadFromDevice As Boolean) As iIODI.eIODIError Implements iIODI.ReadVariable
+        If IsNothing(vDev.VariableInstance(Index)) Then Return iIODI.eIODIError.Variable_Not_Found
+        Dim IVs As clsVariableInstanceValue = vDev.VariableInstance(Index).Value
+        If IsNothing(IVs(Subindex)) Then Return iIODI.eIODIError.Recorditem_Not_Found
+        If ReadFromDevice Then
+            If Not ParComm() Then Return iIODI.eIODIError.timeout
+            ReadVariable_Flag = False
+            vDev.DCI.IOL_ReadReq(Index, Subindex, AddressOf ReadVariable1)
+            For i As Integer = 0 To 250
+                If ReadVariable_Flag Then Exit For
+                System.Windows.Forms.Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Next
+            If Not ReadVariable_Flag Then Return iIODI.eIODIError.timeout
+            If ReadVariable_IOLEC <> 0 And Subindex = 0 Then
+                IVs.PutInstanceReadError(ReadVariable_IOLEC)
+            ElseIf ReadVariable_IOLEC <> 0 Then
+                IVs(Subindex).State = e_VariableState.readerror
+                IVs(Subindex).Err = ReadVariable_IOLEC
+            ElseIf Subindex = 0 Then
+                IVs.PutInstanceBytes(ReadVariable_Data)
+            Else
+                IVs(Subindex).PutBytes(ReadVariable_Data)
+            End If
+        End If
+        ItemValue.value = If(IVs(Subindex).Value, "")
+        ItemValue.state = IVs(Subindex).State
+        ItemValue.Err = IVs(Subindex).Err
+        Return iIODI.eIODIError.no_error
+    End Function
+
+    ''' <summary>
+    ''' Puts the value into the instance as changed. Direct writes go to the device at once (a
+    ''' record item of a variable without subindex access as the whole variable) and, unless
+    ''' DisableAutoUpload is set, read back the device's values when the variable modifies others.
+    ''' </summary>
+    Public Function WriteVariable(ByVal Index As Integer, ByVal Subindex As Integer, ByRef ItemValue As String, ByVal direct As Boolean, Optional ByVal DisableAutoUpload As Boolean = False) As iIODI.eIODIError Implements iIODI.WriteVariable
+        Dim VI As clsVariableInstance = vDev.VariableInstance(Index)
+        If IsNothing(VI) Then Return iIODI.eIODIError.Variable_Not_Found
+        If IsNothing(VI.Value(Subindex)) Then Return iIODI.eIODIError.Recorditem_Not_Found
+        VI.Value(Subindex).Value = ItemValue
+        VI.Value(Subindex).State = e_VariableState.changed
+        If direct Then
+            Dim whole As Boolean = Subindex = 0 Or Not VI.subindexAccessSupported
+            Dim e As UShort = WriteVariable(Index, If(whole, 0, Subindex), If(whole, VI.Value.GetInstanceBytes, VI.Value(Subindex).GetBytes))
+            If e = 999 Then Return iIODI.eIODIError.timeout
+            VI.Value(Subindex).PutState(e)
+            If e <> 0 Then Return iIODI.eIODIError.Var_Modify_access_deniedError
+            If VI.varType.modifiesOtherVariables And Not DisableAutoUpload Then vDev.Upload()
+        End If
+        If Not IsNothing(vParameterChanged) Then vParameterChanged.Invoke()
+        Return iIODI.eIODIError.no_error
+    End Function
+
+    ''' <summary>
+    ''' A command is a button value written to the device at once.
+    ''' </summary>
+    Public Function Command(ByVal Index As Integer, ByVal Subindex As Integer, ByRef ItemValue As String, Optional ByVal DisableAutoUpload As Boolean = False) As iIODI.eIODIError Implements iIODI.Command
+        Return WriteVariable(Index, Subindex, ItemValue, True, DisableAutoUpload)
+    End Function
+
+    ''' <summary>
+    ''' Reads inputs and outputs from the device (about 420 ms each at most) and decodes them into
+    ''' the process data instances; the items are their values, whole value first.
+    ''' </summary>
+    Public Function ReadProcessData() As iIODI.clsProcessData Implements iIODI.ReadProcessData
+        Dim PD As New iIODI.clsProcessData
+        ReadProcessData_Data = Nothing
+        vDev.DCI.IOL_ReadProcessDataInputsReq(AddressOf ReadProcessDataIn)
+        WaitProcessData()
+        PD.Inputs = ReadProcessData_Data
+        PD.PDInputValid = ReadProcessData_Flag
+        PD.InputItems = ProcessDataItems(vDev.ProcessDataInputInstance, PD.Inputs)
+        ReadProcessData_Data = Nothing
+        vDev.DCI.IOL_ReadProcessDataOutputsReq(AddressOf ReadProcessDataOut)
+        WaitProcessData()
+        PD.Outputs = ReadProcessData_Data
+        PD.PDOutputValid = ReadProcessData_Flag
+        PD.OutputItems = ProcessDataItems(vDev.ProcessDataOutputInstance, PD.Outputs)
+        Return PD
+    End Function
+    Private Sub WaitProcessData()
+        For i As Integer = 0 To 20
+            If Not IsNothing(ReadProcessData_Data) Then Exit For
+            Threading.Thread.Sleep(20)
+        Next
+    End Sub
+    Private Function ProcessDataItems(ByVal VI As clsVariableInstance, ByVal data() As Byte) As String()
+        If IsNothing(VI) OrElse IsNothing(data) Then Return Nothing
+        VI.Value.PutInstanceBytes(data)
+        Return VI.Value.InstanceItemValues.Select(Function(IV) IV.Value).ToArray
+    End Function
+
+    ''' <summary>
+    ''' The items in the order ReadProcessData gives them (whole value first) are put into the
+    ''' output instance, encoded and written.
+    ''' </summary>
+    Public Function WriteProcessDataOutput(ByVal OutputItems() As String, ByVal PDvalid As Boolean) As iIODI.eIODIError Implements iIODI.WriteProcessDataOutput
+        Dim IVs() As clsVariableInstanceItemValue = vDev.ProcessDataOutputInstance.Value.InstanceItemValues
+        For i As Integer = 0 To Math.Min(OutputItems.Length, IVs.Length) - 1
+            IVs(i).Value = OutputItems(i)
+        Next
+        Return WriteProcessDataOutput(vDev.ProcessDataOutputInstance.Value.GetInstanceBytes, PDvalid)
+    End Function
 
 End Class

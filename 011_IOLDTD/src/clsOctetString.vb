@@ -114,8 +114,8 @@ Public Class clsOctetString
     ''' "10,255", which GetOctets reads back.
     ''' </summary>
     Function PutBytes(ByRef bytes() As Byte, ByRef value As String) As Datatype_Interface.eDataReadError Implements Datatype_Interface.PutBytes
-        If vDT.fixedLength > bytes.Length Then Return eDataReadError.lenUnderRun
-        If vDT.fixedLength < bytes.Length Then Return eDataReadError.lenOverRun
+        If vDT.fixedLength > bytes.Length Then Return Datatype_Interface.eDataReadError.lenUnderRun
+        If vDT.fixedLength < bytes.Length Then Return Datatype_Interface.eDataReadError.lenOverRun
 
         Dim sTemp As String
         sTemp = ""
@@ -128,7 +128,7 @@ Public Class clsOctetString
         Next
 
         value = sTemp.ToString
-        Return eDataReadError.ok
+        Return Datatype_Interface.eDataReadError.ok
     End Function
 
     Function PutRowData(ByVal input As String, ByRef xmlValue As String) As Datatype_Interface.eUIInputError Implements Datatype_Interface.PutRowData
@@ -142,11 +142,11 @@ Public Class clsOctetString
         If IsNothing(arrOctets) = False Then
             ' The number of octets must match fixedLength, and the value is stored in the 0x hex
             ' form.
-            If vDT.fixedLength <> arrOctets.Length Then Return eUIInputError.notValid
+            If vDT.fixedLength <> arrOctets.Length Then Return Datatype_Interface.eUIInputError.notValid
             xmlValue = GetValueUI(inputValue, "", "", "")
-            Return eUIInputError.ok
+            Return Datatype_Interface.eUIInputError.ok
         Else
-            Return eUIInputError.notValid
+            Return Datatype_Interface.eUIInputError.notValid
         End If
     End Function
 

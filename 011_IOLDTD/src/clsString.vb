@@ -15,9 +15,9 @@ Public Class clsString
         If IsNothing(Value) = True Then Return Nothing
         Dim b As Byte()
         Select Case vDT.encoding
-            Case clsIODD.eEncoding.ASCIIEncoding
+            Case clsIODD.eEncoding.USASCII
                 b = Text.Encoding.ASCII.GetBytes(Value)
-            Case clsIODD.eEncoding.UTF8Encoding
+            Case clsIODD.eEncoding.UTF8
                 b = Text.Encoding.UTF8.GetBytes(Value)
             Case Else
                 ReDim b(-1)
@@ -49,17 +49,17 @@ Public Class clsString
     Function PutBytes(ByRef bytes() As Byte, ByRef value As String) As Datatype_Interface.eDataReadError Implements Datatype_Interface.PutBytes
         ' Only longer input is rejected. Shorter data is decoded as it is, and zero padding bytes
         ' become NUL characters in the value.
-        If vDT.fixedLength < bytes.Length Then Return eDataReadError.lenOverRun
+        If vDT.fixedLength < bytes.Length Then Return Datatype_Interface.eDataReadError.lenOverRun
 
         Select Case vDT.encoding
-            Case clsIODD.eEncoding.ASCIIEncoding
+            Case clsIODD.eEncoding.USASCII
                 value = New String(Text.Encoding.ASCII.GetChars(bytes, 0, bytes.Length))
-            Case clsIODD.eEncoding.UTF8Encoding
+            Case clsIODD.eEncoding.UTF8
                 value = New String(Text.Encoding.UTF8.GetChars(bytes, 0, bytes.Length))
             Case Else
                 value = ""
         End Select
-        Return eDataReadError.ok
+        Return Datatype_Interface.eDataReadError.ok
     End Function
 
     Function PutRowData(ByVal input As String, ByRef xmlValue As String) As Datatype_Interface.eUIInputError Implements Datatype_Interface.PutRowData
@@ -73,7 +73,7 @@ Public Class clsString
         ' UTF-8 and length 4, "abcdé" (6 bytes) becomes "abcd". Any encoding other than UTF-8 is
         ' measured as ASCII.
         Do
-            If vDT.encoding = clsIODD.eEncoding.UTF8Encoding Then
+            If vDT.encoding = clsIODD.eEncoding.UTF8 Then
                 bytes = Text.Encoding.UTF8.GetBytes(value)
             Else
                 bytes = Text.Encoding.ASCII.GetBytes(value)
@@ -85,7 +85,7 @@ Public Class clsString
                 value = Mid(value, 1, value.Length - 1)
             End If
         Loop While bytes.Length > vDT.fixedLength
-        Return eUIInputError.ok
+        Return Datatype_Interface.eUIInputError.ok
     End Function
 
     Function GetInitial() As String Implements Datatype_Interface.GetInitial

@@ -57,8 +57,8 @@ Public Class clsTime
     End Function
 
     Function PutBytes(ByRef bytes() As Byte, ByRef value As String) As Datatype_Interface.eDataReadError Implements Datatype_Interface.PutBytes
-        If 8 * 8 > bytes.Length Then Return eDataReadError.lenUnderRun
-        If 8 * 8 < bytes.Length Then Return eDataReadError.lenOverRun
+        If 8 * 8 > bytes.Length Then Return Datatype_Interface.eDataReadError.lenUnderRun
+        If 8 * 8 < bytes.Length Then Return Datatype_Interface.eDataReadError.lenOverRun
 
         Dim newDate As DateTime
 
@@ -102,7 +102,7 @@ Public Class clsTime
         ret = newDate.Year & "-" & Right("0" & newDate.Month, 2) & "-" & Right("0" & newDate.Day, 2) & " " & Right("0" & newDate.Hour, 2) & ":" & Right("0" & newDate.Minute, 2) & ":" & Right("0" & newDate.Second, 2)
         If millisSec > 0 Then ret &= "." & Right("00" & millisSec, 3)
         value = ret
-        Return eDataReadError.ok
+        Return Datatype_Interface.eDataReadError.ok
     End Function
 
     Function PutRowData(ByVal input As String, ByRef xmlValue As String) As Datatype_Interface.eUIInputError Implements Datatype_Interface.PutRowData
@@ -110,7 +110,7 @@ Public Class clsTime
     End Function
     Function PutValueUI(ByVal inputValue As String, ByRef xmlValue As String, ByVal displayFormat As String, ByVal gradient As String, ByVal offset As String) As Datatype_Interface.eUIInputError Implements Datatype_Interface.PutValueUI
 
-        Return eUIInputError.notValid
+        Return Datatype_Interface.eUIInputError.notValid
     End Function
 
     Function GetInitial() As String Implements Datatype_Interface.GetInitial

@@ -115,8 +115,8 @@ Public Class clsTimeSpan
     End Function
 
     Function PutBytes(ByRef bytes() As Byte, ByRef value As String) As Datatype_Interface.eDataReadError Implements Datatype_Interface.PutBytes
-        If 8 * 8 > bytes.Length Then Return eDataReadError.lenUnderRun
-        If 8 * 8 < bytes.Length Then Return eDataReadError.lenOverRun
+        If 8 * 8 > bytes.Length Then Return Datatype_Interface.eDataReadError.lenUnderRun
+        If 8 * 8 < bytes.Length Then Return Datatype_Interface.eDataReadError.lenOverRun
         Dim dblTemp As Double
         dblTemp = 0
         For i = 0 To 3
@@ -134,7 +134,7 @@ Public Class clsTimeSpan
         ' At most three decimals, with a dot separator and no trailing zeros, so the bytes above
         ' give "PT12.5S".
         value = "PT" & dblTemp.ToString("0.###", x) & "S"
-        Return eDataReadError.ok
+        Return Datatype_Interface.eDataReadError.ok
     End Function
 
     Function PutRowData(ByVal input As String, ByRef xmlValue As String) As Datatype_Interface.eUIInputError Implements Datatype_Interface.PutRowData
@@ -142,7 +142,7 @@ Public Class clsTimeSpan
     End Function
     Function PutValueUI(ByVal inputValue As String, ByRef xmlValue As String, ByVal displayFormat As String, ByVal gradient As String, ByVal offset As String) As Datatype_Interface.eUIInputError Implements Datatype_Interface.PutValueUI
 
-        Return eUIInputError.notValid
+        Return Datatype_Interface.eUIInputError.notValid
     End Function
 
     Function GetInitial() As String Implements Datatype_Interface.GetInitial

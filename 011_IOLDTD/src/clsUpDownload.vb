@@ -218,4 +218,74 @@ Partial Public Class clsUpDownload
         If (err <> CI.eError.no_error) Or (IOL_ErrorCode <> 0) Then SyncFlag = eErr.ParamUploadEndFailed Else SyncFlag = eErr.ok
     End Sub
 
+    ''' <summary>
+    ''' Writes every listed variable to the device. For devices not at revision V1_0_1 that
+    ''' support blockParameter, the writes are bracketed by writing 3 (download start) and then 5
+    ''' (download store, with data storage) or 4 (download end) to index 2 subindex 0. Each write's
+    ''' result goes to the variable's state; a lost connection or a timeout ends the download.
+    ''' </summary>
+    Public Function Download(ByVal VarListType As Device_Interface.eVarListType) As eErr
+        If UpDownActive = True And UpDownActiveOverride = False Then Return eErr.busy
+        Dim pVarList() As Device_Interface.sVarList = vD.GetVariableListForTransfer(VarListType)
+        If pVarList.Length = 0 Then Return If(VarListType = Device_Interface.eVarListType.changed, eErr.noChangedValues, eErr.noValues)
+        If ParComm() = False Then Return eErr.noConnection
+        UpDownActive = True
+        P.Init(1, pVarList.Length)
+        Dim block As Boolean = vD.DeviceType.IOLCommNetProfile.IOLRevision <> iIODI.eIOLRevision.V1_0_1 And vD.DeviceType.ProfileBody.DeviceFunction.Features.blockParameter
+        Dim res As eErr = eErr.ok
+        If block Then res = WriteAndWait(2, 0, New Byte() {3}, AddressOf Download1)
+        For i As Integer = 0 To pVarList.Length - 1
+            If res <> eErr.ok Then Exit For
+            Progress(P.Value)
+            Dim IVs As clsVariableInstanceValue = vD.VariableInstance(pVarList(i).index).Value
+            res = WriteAndWait(pVarList(i).index, pVarList(i).subindex, If(pVarList(i).subindex = 0, IVs.GetInstanceBytes, IVs(pVarList(i).subindex).GetBytes), AddressOf Download2)
+        Next
+        If block And res = eErr.ok Then res = WriteAndWait(2, 0, New Byte() {If(vD.DeviceType.ProfileBody.DeviceFunction.Features.dataStorage, 5, 4)}, AddressOf Download3)
+        Progress(0)
+        UpDownActive = False
+        Return res
+    End Function
+    Private Function WriteAndWait(ByVal Index As Integer, ByVal Subindex As Integer, ByVal data() As Byte, ByVal d As CI.IOL_WriteCon) As eErr
+        SyncFlag = eErr.waiting
+        vD.DCI.IOL_WriteReq(Index, Subindex, data, d)
+        For time As Integer = 600 To 0 Step -1
+            System.Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(10)
+            If SyncFlag <> eErr.waiting Then Return SyncFlag
+        Next
+        Return eErr.TimeOut
+    End Function
+    ''' <summary>
+    ''' The device's answer to one variable write marks the written slots (all of them for the
+    ''' whole value); a transport error ends the download.
+    ''' </summary>
+    Private Sub Download2(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef IOL_ErrorCode As UInt16, ByRef err As CI.eError)
+        If err <> CI.eError.no_error Then
+            SyncFlag = eErr.noConnection
+            Exit Sub
+        End If
+        For Each IV As clsVariableInstanceItemValue In vD.VariableInstance(Index).Value.InstanceItemValues
+            If subindex = 0 Or IV.subindex = subindex Then IV.PutState(IOL_ErrorCode)
+        Next
+        SyncFlag = eErr.ok
+    End Sub
+    ''' <summary>
+    ''' Puts one read answer into the variable: a device or transport error marks it (or the item)
+    ''' as a read error. A transport error gives TimeOut, which moves on to the next variable.
+    ''' </summary>
+    Private Sub Upload1(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef data() As Byte, ByRef IOL_ErrorCode As UInt16, ByRef err As CI.eError)
+        Dim IVs As clsVariableInstanceValue = vD.VariableInstance(Index).Value
+        If (err <> CI.eError.no_error Or IOL_ErrorCode <> 0) And subindex = 0 Then
+            IVs.PutInstanceReadError(IOL_ErrorCode)
+        ElseIf err <> CI.eError.no_error Or IOL_ErrorCode <> 0 Then
+            IVs(subindex).State = e_VariableState.readerror
+            IVs(subindex).Err = IOL_ErrorCode
+        ElseIf subindex = 0 Then
+            IVs.PutInstanceBytes(data)
+        Else
+            IVs(subindex).PutBytes(data)
+        End If
+        SyncFlag = If(err = CI.eError.no_error, eErr.ok, eErr.TimeOut)
+    End Sub
+
 End Class

@@ -27,7 +27,7 @@ Partial Public Class clsVariableInstance
     Public ReadOnly Property IsComplexDataType() As Boolean
         Get
             ' Only Single counts as simple. Records and arrays both report True.
-            If varType.Datatype.ComplexDataTypeT = clsDeviceType.eComplexDataType.[Single] Then Return False Else Return True
+            If varType.Datatype.ComplexDataTypeT = clsDeviceType.eComplexDataType.SimpleDataTypeT Then Return False Else Return True
         End Get
     End Property
     Public ReadOnly Property subindexAccessSupported() As Boolean
@@ -53,4 +53,19 @@ Partial Public Class clsVariableInstance
             Return vValue
         End Get
     End Property
+
+    ''' <summary>
+    ''' A slot with a default value from the IODD (the variable's, or for records and arrays each
+    ''' item's) starts initial with it; the others, and the whole-record slot, start empty.
+    ''' </summary>
+    Private Sub InitDefaultValue()
+        Dim IVs() As clsVariableInstanceItemValue = vDefaultValue.InstanceItemValues
+        For i As Integer = 0 To IVs.Length - 1
+            Dim def As String = If(IsComplexDataType, If(i = 0, Nothing, varType.Datatype.RecordItem(i - 1).defaultValue), varType.defaultValue)
+            If Not String.IsNullOrEmpty(def) Then
+                IVs(i).Value = def
+                IVs(i).State = e_VariableState.initial
+            End If
+        Next
+    End Sub
 End Class

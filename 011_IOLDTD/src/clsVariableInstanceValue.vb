@@ -21,15 +21,14 @@ Partial Public Class clsVariableInstanceValue
                     DT = var.Datatype.RecordItem(i).SimpleDatatype
                     vInstanceItemValue(i + 1) = New clsVariableInstanceItemValue(DT, var.Datatype.RecordItem(i).subindex, var.index)
                 Next
-            Case IOLDT_DC.clsDeviceType.eComplexDataType.SimpleDatatype
+            Case IOLDT_DC.clsDeviceType.eComplexDataType.SimpleDataTypeT
                 ReDim vInstanceItemValue(0)
                 DT = var.Datatype.SimpleDataType
                 vInstanceItemValue(0) = New clsVariableInstanceItemValue(DT, 0, var.index)
 
             Case Else
-                ' Other complex types get no slots, and every member that walks the slots needs
-                ' them.
-                vInstanceItemValue = Nothing
+                ' Other complex types (a device without that process data) get no slots.
+                ReDim vInstanceItemValue(-1)
         End Select
     End Sub
 
@@ -196,7 +195,7 @@ Partial Public Class clsVariableInstanceValue
         Next
         Select Case vVar.Datatype.ComplexDataTypeT
 
-            Case IOLDT_DC.clsDeviceType.eComplexDataType.SimpleDatatype
+            Case IOLDT_DC.clsDeviceType.eComplexDataType.SimpleDataTypeT
                 readError = vInstanceItemValue(0).PutBytes(bytes)
                 If readError <> Datatype_Interface.eDataReadError.ok Then
                     vInstanceItemValue(0).State = e_VariableState.readerror
@@ -280,5 +279,34 @@ Partial Public Class clsVariableInstanceValue
             vInstanceItemValue(i).State = e_VariableState.readerror
             vInstanceItemValue(i).Err = IOL_ErrorCode
         Next
+    End Sub
+
+    ''' <summary>
+    ''' The bytes of the whole value: a simple value's own, or for records and arrays each item
+    ''' put at its bit offset into a buffer of the datatype's bit length (empty items stay zero).
+    ''' </summary>
+    Private Function ReadBytesFromVar() As Byte()
+        If vVar.Datatype.ComplexDataTypeT = IOLDT_DC.clsDeviceType.eComplexDataType.SimpleDataTypeT Then Return vInstanceItemValue(0).GetBytes
+        If vInstanceItemValue.Length = 0 Then Return Nothing
+        Dim bytes((vVar.Datatype.bitlength + 7) \ 8 - 1) As Byte
+        For i As Integer = 0 To vVar.Datatype.RecordItem.Length - 1
+            Dim data() As Byte = vInstanceItemValue(i + 1).GetBytes
+            If Not IsNothing(data) Then PutBitStringToBytes(bytes, data, CInt(vVar.Datatype.RecordItem(i).bitOffset), vInstanceItemValue(i + 1).GetBitLength)
+        Next
+        Return bytes
+    End Function
+
+    ''' <summary>
+    ''' Decodes record item i (slot i + 1) from its bit field; a field outside the data is a
+    ''' length underrun.
+    ''' </summary>
+    Private Sub WriteBytesToVar_RecordItem(ByRef bytes() As Byte, ByVal i As Integer)
+        Dim data() As Byte = GetBitStringFromBytes(bytes, CInt(vVar.Datatype.RecordItem(i).bitOffset), vInstanceItemValue(i + 1).GetBitLength)
+        If IsNothing(data) Then
+            vInstanceItemValue(i + 1).State = e_VariableState.readerror
+            vInstanceItemValue(i + 1).Err = &H8034
+        Else
+            vInstanceItemValue(i + 1).PutBytes(data)
+        End If
     End Sub
 End Class
