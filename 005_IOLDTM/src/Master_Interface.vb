@@ -2,7 +2,6 @@ Imports IOLDT_D
 Imports IOLDT_C
 Imports IOLDT_CI
 Imports IOLDT_MC
-Imports IOLDT_IODI.iIODI
 
 ''' <summary>
 ''' This is the contract each IO-Link master implementation provides: identity data, port access by
@@ -79,7 +78,7 @@ End Enum
 
  Delegate Sub dlg_cmd_CheckConfig_CB()
 
- Delegate Sub dlg_ImportIODD(ByVal VID As Integer, ByVal DID As Integer, ByVal RID As eIOLRevision)
+ Delegate Sub dlg_ImportIODD(ByVal VID As Integer, ByVal DID As Integer, ByVal RID As IOLDT_IODI.iIODI.eIOLRevision)
 
  Delegate Sub dlg_Device_GUI_Close(ByRef D As Device_Interface)
 
@@ -177,7 +176,7 @@ End Enum
   '##ModelId=2B8DE3FC002D
   Public ConfiguredSerialNumber As String = ""
   '##ModelId=2B8DE40C0323
-  Public ConfiguredRevisionID As eIOLRevision = eIOLRevision.V1_1
+  Public ConfiguredRevisionID As IOLDT_IODI.iIODI.eIOLRevision = IOLDT_IODI.iIODI.eIOLRevision.V1_1
 
   Public Slot As Integer = 0
   Public SubSlot As Integer = 0
@@ -338,7 +337,7 @@ End Enum
    ConfiguredVendorID = Val(xLib.XmlGetValue(sXML, Path, "ConfiguredVendorID"))
    ConfiguredDeviceID = Val(xLib.XmlGetValue(sXML, Path, "ConfiguredDeviceID"))
    ConfiguredSerialNumber = xLib.XmlGetValue(sXML, Path, "ConfiguredSerialNumber")
-   ConfiguredRevisionID = System.Enum.Parse(GetType(eIOLRevision), _
+   ConfiguredRevisionID = System.Enum.Parse(GetType(IOLDT_IODI.iIODI.eIOLRevision), _
      xLib.XmlGetValue(sXML, Path, "ConfiguredRevisionID"))
 
    NbOfInputData = Val(xLib.XmlGetValue(sXML, Path, "NbOfInputData"))

@@ -1,21 +1,17 @@
 Imports IOLDT_C
 Imports IOLDT_D
 Imports IOLDT_DC
-Imports IOLDT_M.Master_Interface
-Imports IOLDT_IODI.iIODI
-Imports IOLDT_CI.CI
-Imports IOLDT_D.Device_Interface
 
 Public Class clsCheckIOLConfig
-    Private RP() As clsIOL_Master_Port
+    Private RP() As Master_Interface.clsIOL_Master_Port
     Private IOLM As Master_Interface
     Private CheckConfig1_Cnt As Integer
-    Private cmd_CheckConfig_CB As dlg_cmd_CheckConfig_CB
-    Private frmCheckIOLConfig_Open As dlg_frmCheckIOLConfig_Open
-    Private frmCheckIOLConfig_Show As dlg_frmCheckIOLConfig_Show
-    Private frmCheckIOLConfig_Takeover As dlg_frmCheckIOLConfig_TakeOver
-    Private frmDevice_Close As dlg_Device_GUI_Close
-    Private vUserRole As eUserRole
+    Private cmd_CheckConfig_CB As Master_Interface.dlg_cmd_CheckConfig_CB
+    Private frmCheckIOLConfig_Open As Master_Interface.dlg_frmCheckIOLConfig_Open
+    Private frmCheckIOLConfig_Show As Master_Interface.dlg_frmCheckIOLConfig_Show
+    Private frmCheckIOLConfig_Takeover As Master_Interface.dlg_frmCheckIOLConfig_TakeOver
+    Private frmDevice_Close As Master_Interface.dlg_Device_GUI_Close
+    Private vUserRole As Device_Interface.eUserRole
     Private vLanguage As String
 
     Private TimerContinue As New System.Timers.Timer
@@ -23,7 +19,7 @@ Public Class clsCheckIOLConfig
 
     Private DCtg_BL As DeviceCatalogBLInterface
 
-    Public Sub CheckConfig(ByRef pIOLM As Master_Interface, ByRef dlg1 As dlg_cmd_CheckConfig_CB, ByRef dlg2 As dlg_frmCheckIOLConfig_Open, ByRef dlg3 As dlg_frmCheckIOLConfig_Show, ByRef dlg4 As dlg_frmCheckIOLConfig_TakeOver, ByRef dlg5 As dlg_Device_GUI_Close, ByVal UserRole As eUserRole, ByVal Language As String, ByRef pDCtg_BL As DeviceCatalogBLInterface)
+    Public Sub CheckConfig(ByRef pIOLM As Master_Interface, ByRef dlg1 As Master_Interface.dlg_cmd_CheckConfig_CB, ByRef dlg2 As Master_Interface.dlg_frmCheckIOLConfig_Open, ByRef dlg3 As Master_Interface.dlg_frmCheckIOLConfig_Show, ByRef dlg4 As Master_Interface.dlg_frmCheckIOLConfig_TakeOver, ByRef dlg5 As Master_Interface.dlg_Device_GUI_Close, ByVal UserRole As Device_Interface.eUserRole, ByVal Language As String, ByRef pDCtg_BL As DeviceCatalogBLInterface)
         Dim i As Integer
 
         Me.vUserRole = UserRole
@@ -44,34 +40,34 @@ Public Class clsCheckIOLConfig
         CheckConfig1_Cnt = 0
         For i = 0 To RP.Length - 1
             Select Case IOLM.IOL_Master_Port(i).PortMode
-                Case eConfiguredMode.DISABLED, eConfiguredMode.IOL_MANUAL, eConfiguredMode.IOL_AUTOSTART
+                Case IOLDT_CI.CI.eConfiguredMode.DISABLED, IOLDT_CI.CI.eConfiguredMode.IOL_MANUAL, IOLDT_CI.CI.eConfiguredMode.IOL_AUTOSTART
                     CheckConfig1_Cnt = CheckConfig1_Cnt + 1
                 Case Else
             End Select
         Next
         For i = 0 To RP.Length - 1
             Select Case IOLM.IOL_Master_Port(i).PortMode
-                Case eConfiguredMode.DISABLED, eConfiguredMode.IOL_MANUAL, eConfiguredMode.IOL_AUTOSTART
+                Case IOLDT_CI.CI.eConfiguredMode.DISABLED, IOLDT_CI.CI.eConfiguredMode.IOL_MANUAL, IOLDT_CI.CI.eConfiguredMode.IOL_AUTOSTART
                     'IOL-Check part.1 <Configuration Check:  get_Mode>
                     IOLM.MCI.IOL_GetModeReq(CByte(i), AddressOf CheckConfig1)
                 Case Else
             End Select
         Next
     End Sub
-    Private Sub CheckConfig1(ByVal Port As UInteger, ByRef PortMode As clsPortMode, ByRef err As eError)
+    Private Sub CheckConfig1(ByVal Port As UInteger, ByRef PortMode As IOLDT_CI.CI.clsPortMode, ByRef err As IOLDT_CI.CI.eError)
         Dim i As Integer
         Dim ii As Integer
 
         'DeviceConnected Always
-        If err = eError.IOL_NO_ERROR Then
-            RP(Port) = New clsIOL_Master_Port
+        If err = IOLDT_CI.CI.eError.IOL_NO_ERROR Then
+            RP(Port) = New Master_Interface.clsIOL_Master_Port
 
             RP(Port).DeviceConnected = PortMode.DeviceConnected
             With RP(Port)
                 ' The IDs are taken only for a defined connection state. Otherwise
                 ' ConfiguredVendorID keeps its initial value, and a value of 0 excludes the port
                 ' from later reads.
-                If PortMode.DeviceConnected <> eDeviceConnected.UNDEFINED Then
+                If PortMode.DeviceConnected <> IOLDT_CI.CI.eDeviceConnected.UNDEFINED Then
                     .ConfiguredDeviceID = PortMode.DeviceId
                     .ConfiguredVendorID = PortMode.VendorId
                 End If
@@ -104,15 +100,15 @@ Public Class clsCheckIOLConfig
 
     End Sub
 
-    Private Sub CheckConfig2(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef data() As Byte, ByRef IOL_ErrorCode As UShort, ByRef err As eError)
+    Private Sub CheckConfig2(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef data() As Byte, ByRef IOL_ErrorCode As UShort, ByRef err As IOLDT_CI.CI.eError)
         Dim i As Integer
         Dim ii As Integer
 
         ' Only the first byte is used. Missing data, empty data or any error gives _UNKNOWN_.
-        If Not IsNothing(data) AndAlso (IOL_ErrorCode = 0 And err = eError.IOL_NO_ERROR And data.Length > 0) Then
-            RP(Port).ConfiguredRevisionID = CType(data(0), eIOLRevision)
+        If Not IsNothing(data) AndAlso (IOL_ErrorCode = 0 And err = IOLDT_CI.CI.eError.IOL_NO_ERROR And data.Length > 0) Then
+            RP(Port).ConfiguredRevisionID = CType(data(0), IOLDT_IODI.iIODI.eIOLRevision)
         Else
-            RP(Port).ConfiguredRevisionID = eIOLRevision._UNKNOWN_
+            RP(Port).ConfiguredRevisionID = IOLDT_IODI.iIODI.eIOLRevision._UNKNOWN_
         End If
 
         CheckConfig1_Cnt = CheckConfig1_Cnt - 1
@@ -130,18 +126,18 @@ Public Class clsCheckIOLConfig
         If CheckConfig1_Cnt = 0 Then Cont.CallContinue(AddressOf CheckConfig5)
     End Sub
 
-    Private Sub CheckConfig3(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef data() As Byte, ByRef IOL_ErrorCode As UShort, ByRef err As eError)
+    Private Sub CheckConfig3(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef data() As Byte, ByRef IOL_ErrorCode As UShort, ByRef err As IOLDT_CI.CI.eError)
         Dim pos As Integer
         Dim VendorId As UShort
         Dim DeviceId As UInteger
-        Dim RevisionId As eIOLRevision
+        Dim RevisionId As IOLDT_IODI.iIODI.eIOLRevision
         Dim DeviceType As clsDeviceType
         Dim i As Integer
-        Dim UnknownDevice As clsGenericDevice
+        Dim UnknownDevice As Device_Interface.clsGenericDevice
         Dim ii As Integer
         Dim iii As Integer
 
-        If (IOL_ErrorCode = 0 And err = eError.IOL_NO_ERROR) Then
+        If (IOL_ErrorCode = 0 And err = IOLDT_CI.CI.eError.IOL_NO_ERROR) Then
             RP(Port).ProductId = System.Text.Encoding.UTF8.GetChars(data)
             ' The product ID is cut at the first NUL character. InStr is 1-based, so for "AB"
             ' followed by NULs, pos is 3 and 2 characters are kept.
@@ -178,7 +174,7 @@ Public Class clsCheckIOLConfig
         Else
             ' A device that is not in the catalog becomes a generic device built from the identity
             ' read from the port.
-            UnknownDevice = New clsGenericDevice
+            UnknownDevice = New Device_Interface.clsGenericDevice
             UnknownDevice.vendorId = RP(Port).ConfiguredVendorID
             UnknownDevice.deviceId = RP(Port).ConfiguredDeviceID
             UnknownDevice.productId = RP(Port).ProductId
@@ -202,8 +198,8 @@ Public Class clsCheckIOLConfig
         If CheckConfig1_Cnt = 0 Then Cont.CallContinue(AddressOf CheckConfig5)
     End Sub
 
-    Private Sub CheckConfig4(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef data() As Byte, ByRef IOL_ErrorCode As UShort, ByRef err As eError)
-        If err = eError.IOL_NO_ERROR And IOL_ErrorCode = 0 Then
+    Private Sub CheckConfig4(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef data() As Byte, ByRef IOL_ErrorCode As UShort, ByRef err As IOLDT_CI.CI.eError)
+        If err = IOLDT_CI.CI.eError.IOL_NO_ERROR And IOL_ErrorCode = 0 Then
             RP(Port).ConfiguredSerialNumber = System.Text.Encoding.UTF8.GetChars(data)
         Else
             RP(Port).ConfiguredSerialNumber = ""
@@ -222,7 +218,7 @@ Public Class clsCheckIOLConfig
         frmCheckIOLConfig_Show.Invoke()
         ' The found devices are written into the master only when the user chooses takeover.
         ' cmd_CheckConfig_CB runs in every case.
-        If frmCheckIOLConfig_Takeover.Invoke = eTakeOver.takeover Then
+        If frmCheckIOLConfig_Takeover.Invoke = Master_Interface.eTakeOver.takeover Then
             Dim port As Integer, i As Integer
             Dim FoundDeviceFromStdCat As Boolean
             Dim ConfiguredVendorID As Integer
@@ -251,7 +247,7 @@ Public Class clsCheckIOLConfig
                                 'checked.3 <Compare Detail information and then move to Master.Master_Port > for ever, else exist only information in DB 
                                 TakeOver(IOLM.IOL_Master_Port(port), RP(port), port, IOLM, DCtg_BL)
                             End If
-                        ElseIf (IOLM.MasterConfigState And 6) = 0 Or IOLM.IOL_Master_Port(port).InspectionLevel = eInspectionLevel.NO_CHECK Then
+                        ElseIf (IOLM.MasterConfigState And 6) = 0 Or IOLM.IOL_Master_Port(port).InspectionLevel = IOLDT_CI.CI.eInspectionLevel.NO_CHECK Then
                             'close the Detail-GUI of Master-Port, if exist 
                             frmDevice_Close.Invoke(IOLM.IOL_Master_Port(port).Device)
                             'checked.3 <Compare Detail information and then move to Master.Master_Port > for ever, else exist only information in DB 
@@ -273,14 +269,14 @@ Public Class clsCheckIOLConfig
                     IOLM.IOL_Master_Port(port).Device = Nothing
                     'set default value
                     IOLM.IOL_Master_Port(port).ConfiguredDeviceID = 0
-                    IOLM.IOL_Master_Port(port).ConfiguredRevisionID = eIOLRevision._UNKNOWN_
+                    IOLM.IOL_Master_Port(port).ConfiguredRevisionID = IOLDT_IODI.iIODI.eIOLRevision._UNKNOWN_
                     IOLM.IOL_Master_Port(port).ConfiguredSerialNumber = "" '   As String
                     IOLM.IOL_Master_Port(port).ConfiguredVendorID = 0
-                    IOLM.IOL_Master_Port(port).DSconfigure = eDSConfigure.UNDEFINED ' As eDSConfigure
-                    IOLM.IOL_Master_Port(port).InspectionLevel = eInspectionLevel.NO_CHECK ' As eInspectionLevel
+                    IOLM.IOL_Master_Port(port).DSconfigure = IOLDT_CI.CI.eDSConfigure.UNDEFINED ' As IOLDT_CI.CI.eDSConfigure
+                    IOLM.IOL_Master_Port(port).InspectionLevel = IOLDT_CI.CI.eInspectionLevel.NO_CHECK ' As IOLDT_CI.CI.eInspectionLevel
                     IOLM.IOL_Master_Port(port).DSdata = ""
                     IOLM.IOL_Master_Port(port).SelectedVariantIndex = -1
-                    IOLM.IOL_Master_Port(port).DeviceConnected = eDeviceConnected.UNDEFINED
+                    IOLM.IOL_Master_Port(port).DeviceConnected = IOLDT_CI.CI.eDeviceConnected.UNDEFINED
                 End If
             Next
         End If
@@ -288,24 +284,24 @@ Public Class clsCheckIOLConfig
         cmd_CheckConfig_CB()
     End Sub
 
-    Public Sub TakeOver(ByRef MasterPort As clsIOL_Master_Port, ByRef NewMasterPort As clsIOL_Master_Port, ByVal port As Integer, ByRef IOLM As Master_Interface, ByRef pDCtg_BL As DeviceCatalogBLInterface)
+    Public Sub TakeOver(ByRef MasterPort As Master_Interface.clsIOL_Master_Port, ByRef NewMasterPort As Master_Interface.clsIOL_Master_Port, ByVal port As Integer, ByRef IOLM As Master_Interface, ByRef pDCtg_BL As DeviceCatalogBLInterface)
         Dim DevComm As Device_Comm_Interface
         Dim DeviceType As clsDeviceType
         Dim i As Integer
 
-        Dim Master As clsMyMaster
-        Dim UnknownDevice As clsGenericDevice
+        Dim Master As Device_Interface.clsMyMaster
+        Dim UnknownDevice As Device_Interface.clsGenericDevice
         Dim VendorId As UShort
         Dim DeviceId As UInteger
         Dim ProductId As String
-        Dim RevisionId As eIOLRevision
+        Dim RevisionId As IOLDT_IODI.iIODI.eIOLRevision
 
         ' TakeOver also replaces the catalog held by this instance. The user role and language
         ' still come from the last CheckConfig call.
         DCtg_BL = pDCtg_BL
 
         MasterPort.ConfiguredDeviceID = NewMasterPort.ConfiguredDeviceID
-        MasterPort.ConfiguredRevisionID = NewMasterPort.ConfiguredRevisionID  '  As eIOLRevision
+        MasterPort.ConfiguredRevisionID = NewMasterPort.ConfiguredRevisionID  '  As IOLDT_IODI.iIODI.eIOLRevision
         MasterPort.ConfiguredVendorID = NewMasterPort.ConfiguredVendorID ' As Integer
         MasterPort.ProductId = NewMasterPort.ProductId
         MasterPort.DeviceConnected = NewMasterPort.DeviceConnected
@@ -339,7 +335,7 @@ Public Class clsCheckIOLConfig
                     End If
                 Next
             End If
-            Master = New clsMyMaster(IOLM.MasterInstanceData.ProjectId, IOLM.MasterInstanceData.CommRef, IOLM.MasterType.GetDeviceName(), IOLM.IOL_Master_Port(port).PortName, IOLM.IOL_Master_Port(port).PinName, IOLM.IOL_Master_Port(port).id)
+            Master = New Device_Interface.clsMyMaster(IOLM.MasterInstanceData.ProjectId, IOLM.MasterInstanceData.CommRef, IOLM.MasterType.GetDeviceName(), IOLM.IOL_Master_Port(port).PortName, IOLM.IOL_Master_Port(port).PinName, IOLM.IOL_Master_Port(port).id)
             ' Unlike the preview in CheckConfig3, this device gets a communication object and a
             ' master descriptor for the port.
             MasterPort.Device = New clsDevice(DeviceType, Nothing, MasterPort.SelectedVariantIndex, DevComm, vUserRole, vLanguage, Master, DCtg_BL.StdEventCollection, DCtg_BL.StdErrorCollection)
@@ -348,13 +344,13 @@ Public Class clsCheckIOLConfig
             DevComm = New clsDeviceCom(MasterPort, IOLM.MCI, IOLM.MasterInstanceData.CommRef, port)
             MasterPort.SelectedVariantIndex = -1
 
-            UnknownDevice = New clsGenericDevice
+            UnknownDevice = New Device_Interface.clsGenericDevice
             UnknownDevice.vendorId = IOLM.IOL_Master_Port(port).ConfiguredVendorID
             UnknownDevice.deviceId = IOLM.IOL_Master_Port(port).ConfiguredDeviceID
             UnknownDevice.productId = IOLM.IOL_Master_Port(port).ProductId
             UnknownDevice.revisionId = IOLM.IOL_Master_Port(port).ConfiguredRevisionID
 
-            Master = New clsMyMaster(IOLM.MasterInstanceData.ProjectId, IOLM.MasterInstanceData.CommRef, UnknownDevice.GetGenericName, IOLM.IOL_Master_Port(port).PortName, IOLM.IOL_Master_Port(port).PinName, IOLM.IOL_Master_Port(port).id)
+            Master = New Device_Interface.clsMyMaster(IOLM.MasterInstanceData.ProjectId, IOLM.MasterInstanceData.CommRef, UnknownDevice.GetGenericName, IOLM.IOL_Master_Port(port).PortName, IOLM.IOL_Master_Port(port).PinName, IOLM.IOL_Master_Port(port).id)
             ' The generic device also gets a communication object, so it stays reachable through
             ' the port.
             MasterPort.Device = New clsDevice(Nothing, UnknownDevice, MasterPort.SelectedVariantIndex, DevComm, vUserRole, vLanguage, Master, DCtg_BL.StdEventCollection, DCtg_BL.StdErrorCollection)

@@ -1,4 +1,3 @@
-Imports IOLDT_CI.CI_LLI
 Imports IOLDT_IODI
 Imports IOLDT_D
 Imports IOLDT_CI
@@ -29,7 +28,7 @@ Public Class clsDeviceCom
     ''' <summary>
     ''' Only the reference string changes. The port number, CI and master port stay bound.
     ''' </summary>
-    Public Sub AssignNewCommRef(ByVal CommRef As String)
+    Public Sub AssignNewCommRef(ByVal CommRef As String) Implements Device_Comm_Interface.AssignNewCommRef
 
         vCommRef = CommRef
 
@@ -97,7 +96,7 @@ Public Class clsDeviceCom
     ''' The cached state is set before the callback runs, so a handler that reads
     ''' vMP.DeviceConnected sees the new value.
     ''' </summary>
-    Public Sub CommStateChanged(ByVal CommState As CI.eDeviceConnected)
+    Public Sub CommStateChanged(ByVal CommState As CI.eDeviceConnected) Implements Device_Comm_Interface.CommStateChanged
 
         vMP.DeviceConnected = CommState
 

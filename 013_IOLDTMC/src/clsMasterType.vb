@@ -435,6 +435,8 @@ Public Class clsMasterType
         ELNERO_USB
         ELNERO_UDP
         CS
+        ' A master addressed by its IP address that gives no master info (go-online skips it).
+        ethernet
     End Enum
     ''' <summary>
     ''' Any runtime error, such as Enum.Parse on a missing or unknown name or Val overflowing a Byte
