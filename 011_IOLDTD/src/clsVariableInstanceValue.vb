@@ -204,6 +204,7 @@ Partial Public Class clsVariableInstanceValue
                     vInstanceItemValue(0).Err = CByte(readError)
 
                 End If
+                Return readError
 
             Case IOLDT_DC.clsDeviceType.eComplexDataType.RecordT, IOLDT_DC.clsDeviceType.eComplexDataType.ArrayT
                 For i = 0 To vVar.Datatype.RecordItem.Length - 1
@@ -212,7 +213,8 @@ Partial Public Class clsVariableInstanceValue
             Case Else
                 Return Datatype_Interface.eDataReadError.outOfRange
         End Select
-        ' Records and arrays reach this point whatever their items decoded to.
+        ' Records and arrays reach this point whatever their items decoded to; a simple value
+        ' returned its own result above.
         Return Datatype_Interface.eDataReadError.ok
     End Function
 
@@ -231,7 +233,7 @@ Partial Public Class clsVariableInstanceValue
             Return Nothing
         End If
 
-        If bitOffset \ 8 + 1 > Bytes.Length OrElse ((bitOffset + bitlength - 1) \ 8 > Bytes.Length) Then
+        If bitOffset \ 8 + 1 > Bytes.Length OrElse ((bitOffset + bitlength - 1) \ 8 > Bytes.Length - 1) Then
             Return Nothing
         End If
         startOffset = bitOffset Mod 8
