@@ -252,7 +252,7 @@ Partial Public Class clsDevice
                 If VariableInstanceItemValues(i).index = VariableInstances(vicnt).varType.index Then
                     If VariableInstanceItemValues(i).subindex > 0 Then
                         'Record
-                        For item As Integer = 0 To VariableInstances(vicnt).varType.Datatype.RecordItem.Length - 1
+                        For item As Integer = 1 To VariableInstances(vicnt).varType.Datatype.RecordItem.Length
                             If VariableInstanceItemValues(i).subindex = VariableInstances(vicnt).Value.InstanceItemValues(item).subindex Then
                                 VariableInstances(vicnt).Value.InstanceItemValues(item).State = VariableInstanceItemValues(i).State
                                 VariableInstances(vicnt).Value.InstanceItemValues(item).Value = VariableInstanceItemValues(i).Value
@@ -535,21 +535,17 @@ Partial Public Class clsDevice
 
                     For Each viv As clsVariableInstanceItemValue In vi.Value.InstanceItemValues
                         ' Reset for every item, because the previous record item may have set
-                        ' AccRight to none.
+                        ' AccRight.
                         AccRight = var.accessRights
-                        ' Arrays take this path too. An item is left out when its record item has
-                        ' an access right restriction of none. An item with no matching record
-                        ' item keeps the variable's own right.
-                        If var.Datatype.ComplexDataTypeT <> IOLDT_DC.clsDeviceType.eComplexDataType.none Then
+                        ' Arrays take this path too. A record item's access right restriction
+                        ' replaces the variable's right; an item without one (none) or with no
+                        ' matching record item keeps the variable's own right.
+                        If var.Datatype.ComplexDataTypeT = IOLDT_DC.clsDeviceType.eComplexDataType.RecordT Or var.Datatype.ComplexDataTypeT = IOLDT_DC.clsDeviceType.eComplexDataType.ArrayT Then
                             'Record
                             For Each record As IOLDT_DC.clsDeviceType.clsRecordItem In var.Datatype.RecordItem
                                 If record.subindex = viv.subindex Then
-                                    If record.accessRightRestriction <> IOLDT_DC.clsIODD.eAccessRights.none Then
-                                        Exit For 'Zugriff auf den Datentyp erlaubt
-                                    Else
-                                        AccRight = IOLDT_DC.clsIODD.eAccessRights.none 'Zugriff auf den Datentyp nicht erlaubt
-                                        Exit For
-                                    End If
+                                    If record.accessRightRestriction <> IOLDT_DC.clsIODD.eAccessRights.none Then AccRight = record.accessRightRestriction
+                                    Exit For
                                 End If
                             Next record
                         End If

@@ -47,6 +47,26 @@ Public Class DeviceTests
     End Sub
 
     <Fact>
+    Public Sub Device_SavedToTheProjectAndLoadedBack_KeepsItsValues()
+        Dim Cat As clsDeviceCatalog = SensorCatalog()
+        Dim D As Device_Interface = NewSensor(Cat)
+        Dim xml As String = Nothing
+        D.VariableInstance(65).Value(2).PutValueUI("1", xml, "", "", "")
+        Dim SW As New StringWriter
+        Using W As New System.Xml.XmlTextWriter(SW)
+            D.WriteAsXML(W)
+        End Using
+        ' Loaded as a project is: one item value per saved Item, found by its variable's index.
+        Dim Items() As clsVariableInstanceItemValue = XDocument.Parse(SW.ToString).Descendants("Item").Select(
+            Function(I) New clsVariableInstanceItemValue(Nothing, CUShort(I.@subindex), D.DeviceType.ProfileBody.DeviceFunction.GetVariable(I.Parent.@variableID).index) With
+                {.Value = I.@value, .State = [Enum].Parse(GetType(e_VariableState), I.@state)}).ToArray
+        Dim Loaded As Device_Interface = NewSensor(Cat)
+        Assert.True(Loaded.PutRWVariableInstanceItemValues(Items))
+        Assert.Equal({"-5", "1"}, {Loaded.VariableInstance(65).Value(1).Value, Loaded.VariableInstance(65).Value(2).Value})
+        Assert.Equal(e_VariableState.database, Loaded.VariableInstance(65).Value(2).State)
+    End Sub
+
+    <Fact>
     Public Sub Values_SetThroughTheUI_EncodeToBytesAndBack()
         Dim D As Device_Interface = NewSensor(SensorCatalog())
         Dim xml As String = Nothing
