@@ -36,6 +36,9 @@ Public Class clsInteger
             resultBytes(i) = CByte(templong And &HFF&)
             templong = templong >> 8
         Next i
+        ' Bits above bitLength are cleared, as PutBytes sign-extends from bit bitLength-1: with
+        ' 12 bits, -2 gives 0F FE.
+        If vDT.bitLength Mod 8 > 0 Then resultBytes(0) = resultBytes(0) And CByte(2 ^ (vDT.bitLength Mod 8) - 1)
 
         Return resultBytes
     End Function

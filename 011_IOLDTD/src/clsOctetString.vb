@@ -123,7 +123,7 @@ Public Class clsOctetString
             If i < bytes.Length - 1 Then
                 sTemp += bytes(i) & ","
             Else
-                sTemp += bytes(i)
+                sTemp &= bytes(i)
             End If
         Next
 

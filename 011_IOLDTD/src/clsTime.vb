@@ -24,14 +24,14 @@ Public Class clsTime
         Dim origin As DateTime = DateTime.Parse("1900-01-01 0:00:00 AM")
 
         Dim secondsSinceOrigin As Long = DateDiff(DateInterval.Second, origin, val)
-        Dim fraction As Long = val.Millisecond
+        ' The milliseconds as a fraction of 2^32, rounded up so that PutBytes reads them back.
+        Dim fraction As Long = Math.Ceiling(val.Millisecond * 2 ^ 32 / 1000)
 
         For i = 0 To 3
             b(3 - i) = secondsSinceOrigin And &HFFL
             secondsSinceOrigin = secondsSinceOrigin >> 8
         Next
         For i = 0 To 3
-            ' The millisecond count (0 to 999) is written as it is.
             b(7 - i) = fraction And &HFFL
             fraction = fraction >> 8
         Next
@@ -57,8 +57,8 @@ Public Class clsTime
     End Function
 
     Function PutBytes(ByRef bytes() As Byte, ByRef value As String) As Datatype_Interface.eDataReadError Implements Datatype_Interface.PutBytes
-        If 8 * 8 > bytes.Length Then Return Datatype_Interface.eDataReadError.lenUnderRun
-        If 8 * 8 < bytes.Length Then Return Datatype_Interface.eDataReadError.lenOverRun
+        If 8 > bytes.Length Then Return Datatype_Interface.eDataReadError.lenUnderRun
+        If 8 < bytes.Length Then Return Datatype_Interface.eDataReadError.lenOverRun
 
         Dim newDate As DateTime
 

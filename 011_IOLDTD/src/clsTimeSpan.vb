@@ -115,8 +115,8 @@ Public Class clsTimeSpan
     End Function
 
     Function PutBytes(ByRef bytes() As Byte, ByRef value As String) As Datatype_Interface.eDataReadError Implements Datatype_Interface.PutBytes
-        If 8 * 8 > bytes.Length Then Return Datatype_Interface.eDataReadError.lenUnderRun
-        If 8 * 8 < bytes.Length Then Return Datatype_Interface.eDataReadError.lenOverRun
+        If 8 > bytes.Length Then Return Datatype_Interface.eDataReadError.lenUnderRun
+        If 8 < bytes.Length Then Return Datatype_Interface.eDataReadError.lenOverRun
         Dim dblTemp As Double
         dblTemp = 0
         For i = 0 To 3

@@ -23,6 +23,29 @@ Public Class DeviceTests
         Return New clsDeviceCatalog(Repo, clsText.e_Language.en)
     End Function
 
+    ''' <summary>
+    ''' A 1.1 IODD with one variable of each simple type, stamped by clsCRC: checking it with a
+    ''' wrong stamp hands back the CRC the stamp needs.
+    ''' </summary>
+    Private Shared Function TypesCatalog() As clsDeviceCatalog
+        Dim Vars As String = String.Join("", {"70|BooleanT|", "71|Float32T|", "72|StringT|fixedLength=""4"" encoding=""US-ASCII""", "73|OctetStringT|fixedLength=""3""",
+                                             "74|TimeT|", "75|TimeSpanT|", "76|IntegerT|bitLength=""12"""}.Select(
+            Function(V) String.Format("<Variable id=""V_{0}"" index=""{0}"" accessRights=""rw""><Datatype xsi:type=""{1}"" {2}/><Name textId=""T""/></Variable>", V.Split("|"c))))
+        Dim Text As String = "<?xml version=""1.0"" encoding=""utf-8""?><IODevice xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns=""http://www.io-link.com/IODD/2010/10"">" &
+            "<DocumentInfo version=""V1.0"" releaseDate=""2020-01-01""/><ProfileBody><DeviceIdentity vendorId=""888"" vendorName=""IOLDT Test"" deviceId=""4712""><DeviceName textId=""T""/>" &
+            "<DeviceVariantCollection><DeviceVariant productId=""TY-1""><Name textId=""T""/><Description textId=""T""/></DeviceVariant></DeviceVariantCollection></DeviceIdentity>" &
+            "<DeviceFunction><Features blockParameter=""false"" dataStorage=""false""/><VariableCollection><StdVariableRef id=""V_DirectParameters_1""/>" & Vars & "</VariableCollection>" &
+            "<ProcessDataCollection><ProcessData id=""PD1""><ProcessDataOut id=""PDout"" bitLength=""8""><Datatype xsi:type=""UIntegerT"" bitLength=""8""/><Name textId=""T""/></ProcessDataOut></ProcessData></ProcessDataCollection>" &
+            "</DeviceFunction></ProfileBody><CommNetworkProfile xsi:type=""IOLinkCommNetworkProfileT"" iolinkRevision=""V1.1""><TransportLayers><PhysicalLayer bitrate=""COM2""/></TransportLayers></CommNetworkProfile>" &
+            "<ExternalTextCollection><PrimaryLanguage xml:lang=""en""><Text id=""T"" value=""Types""/></PrimaryLanguage></ExternalTextCollection><Stamp crc=""{0}""><Checker name=""IOLDT"" version=""V1.0""/></Stamp></IODevice>"
+        Dim Stamped = Function(C As String) System.Text.Encoding.UTF8.GetBytes(String.Format(Text, C))
+        Dim CRC As UInt32 = 0
+        Call New clsCRC().CheckCRC(Stamped("1"), CRC)
+        Dim Repo As String = NewFolder()
+        File.WriteAllBytes(Path.Combine(Repo, "IOLDT-Types-20200101-IODD1.1.xml"), Stamped(CRC.ToString))
+        Return New clsDeviceCatalog(Repo, clsText.e_Language.en)
+    End Function
+
     Private Shared Function NewSensor(ByVal Cat As DeviceCatalogBLInterface) As clsDevice
         Dim DT As clsDeviceType = Cat.DeviceType(888US, 4711UI, IOLDT_IODI.iIODI.eIOLRevision.V11)
         Dim My As New Device_Interface.clsMyMaster("PRJ_M_00000042", "127.0.0.1", "Master", "X1", "4", 1)
@@ -83,6 +106,27 @@ Public Class DeviceTests
         Assert.Equal({"300", "0"}, {Config(1).Value, Config(2).Value})
         Assert.Equal(e_VariableState.device, Config(1).State)
         Assert.Equal({&H1, &H2C, &H0}, Config.GetInstanceBytes)
+    End Sub
+
+    <Fact>
+    Public Sub Values_OfEachSimpleType_EncodeToDeviceBytesAndBack()
+        Dim Cat As clsDeviceCatalog = TypesCatalog()
+        Dim BL As DeviceCatalogBLInterface = Cat
+        Dim D As New clsDevice(BL.DeviceType(888US, 4712UI, IOLDT_IODI.iIODI.eIOLRevision.V11), Nothing, 0, Nothing, Device_Interface.eUserRole.SpecialistRole, "en", Nothing, BL.StdEventCollection, BL.StdErrorCollection)
+        ' index, value, device bytes, the value read back from those bytes
+        Dim Rows = {(70, "true", {&HFF}, "true"), (71, "1.5", {&H3F, &HC0, 0, 0}, "1.5"), (72, "AB", {&H41, &H42, 0, 0}, "AB" & vbNullChar & vbNullChar),
+                    (73, "10,0xff,7", {10, 255, 7}, "10,255,7"), (74, "2020-01-01 12:00:00.500", {&HE1, &HB7, &H8, &H40, &H80, 0, 0, 0}, "2020-01-01 12:00:00.500"),
+                    (75, "PT12.5S", {0, 0, 0, 12, &H80, 0, 0, 0}, "PT12.5S"), (76, "-2", {&HF, &HFE}, "-2")}
+        For Each R In Rows
+            Dim IV As clsVariableInstanceItemValue = D.VariableInstance(R.Item1).Value(0)
+            IV.Value = R.Item2
+            Assert.Equal(R.Item3.Select(Function(B) CByte(B)).ToArray, IV.GetBytes)
+            Assert.Equal(Datatype_Interface.eDataReadError.ok, IV.PutBytes(IV.GetBytes))
+            Assert.Equal(R.Item4, IV.Value)
+        Next
+        ' Process data out is there this time: one byte.
+        D.ProcessDataOutputInstance.Value(0).Value = "200"
+        Assert.Equal({&HC8}, D.ProcessDataOutputInstance.Value.GetInstanceBytes)
     End Sub
 
     <Fact>
