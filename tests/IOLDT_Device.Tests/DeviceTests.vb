@@ -180,6 +180,16 @@ Public Class DeviceTests
         M.SetNbOfPorts(8)
         Assert.Equal({"X2", "2"}, {M.IOL_Master_Port(5).PortName, M.IOL_Master_Port(5).ModuleName})
         Assert.Null(M.IOL_Master_Port(8))
+        ' A port saved with the project and loaded back.
+        Dim SW As New StringWriter
+        Using W As New System.Xml.XmlTextWriter(SW)
+            M.IOL_Master_Port(5).WriteAsXML(W)
+        End Using
+        Dim Loaded As New Master_Interface.clsIOL_Master_Port
+        Loaded.ReadFromXML(SW.ToString, "Port")
+        Assert.Equal({"X2", "2", "5"}, {Loaded.PortName, Loaded.ModuleName, Loaded.id.ToString})
+        Assert.Equal(CI.eConfiguredMode.IOLINK_PO, Loaded.PortMode)
+        Assert.Equal(M.IOL_Master_Port(1).Physics.CommNetProfile, Loaded.Physics.CommNetProfile)
     End Sub
 
     <Fact>
