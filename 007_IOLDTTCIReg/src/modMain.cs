@@ -167,7 +167,7 @@ namespace IOLDT_TCI_Reg
                 }
 
                 Copyright = modCommon.xLib.XmlGetValue(ref XML, xPath, "Copyright");
-                if (Strings.InStr(Copyright, "ELNERO TE GmbH", Microsoft.VisualBasic.CompareMethod.Binary) == 0)
+                if (Strings.InStr(Copyright, "CALVEDEX GmbH", Microsoft.VisualBasic.CompareMethod.Binary) == 0)
                 {
                     return false;
                 }
