@@ -8,7 +8,10 @@ Public Class frmLogin
   ''' </summary>
   Public RequiredUser As Device_Interface.eUserRole = Device_Interface.eUserRole.Undefined
 
+  Private LoggedIn As Boolean
+
   Private Sub frmLogin_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    LoggedIn = False
     Texts.SetLanguage(Me)
     Me.Text = cTitel
 
@@ -61,11 +64,19 @@ Public Class frmLogin
     ' password box.
     If PW = tbPassword.Text Then
       Ini.UserRole = UserRole
+      LoggedIn = True
       Me.Close()
     Else
       MsgBox(msg("PasswordFailed", "Wrong password. Please ask your administrator and try again."), MsgBoxStyle.Critical)
       tbPassword.Focus()
     End If
+  End Sub
+
+  ''' <summary>
+  ''' Closed any other way than by a matching password (window close, Alt+F4): no role is left set.
+  ''' </summary>
+  Private Sub frmLogin_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    If Not LoggedIn Then Ini.UserRole = Device_Interface.eUserRole.Undefined
   End Sub
 
   Private Sub tbPassword_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles tbPassword.KeyPress

@@ -1,7 +1,4 @@
-Imports IOLDT_CI.CI_LLI
-Imports IOLDT_CIG
 Imports IOLDT_CI
-Imports IOLDT_D.CTypeDefinitions
 Imports IOLDT_D
 Imports IOLDT_GUI
 Imports IOLDT_P.clsProject
@@ -24,4 +21,25 @@ Module modMain
 	Public LLI_USB As IOLDT_CI.CI_LLI
 	Public Project As IOLDT_P.clsProject
 	Public FixedConfiguration As Boolean = False
+
+	''' <summary>
+	''' Creates what the main window works on: the data folders, the settings, both catalogs, the
+	''' two communication layers and an empty project.
+	''' </summary>
+	Public Sub Startup()
+		For Each F As String In {"", "\Temp", "\Devices", "\Devices\Master", "\Devices\IO-Link"}
+			My.Computer.FileSystem.CreateDirectory(IOLDT_C.modCommon.PathUserData & F)
+		Next
+		Ini = New IOLDT_P.clsIni
+		IOLDT_C.modCommon.Texts.Language = Ini.Language
+		Dim MC As New IOLDT_MC.clsMasterCatalog(IOLDT_C.modCommon.PathUserData & "\Devices\Master", Ini.Language)
+		MCtg_UI = MC
+		MCtg_BL = MC
+		Dim DC As New IOLDT_DC.clsDeviceCatalog(IOLDT_C.modCommon.PathUserData & "\Devices\IO-Link", Ini.IODDLanguage)
+		DCtg_UI = DC
+		DCtg_BL = DC
+		LLI_UDP = New IOLDT_CIUDP.clsLLI_UDP
+		LLI_USB = New IOLDT_CIUSB.clsLLI_USB(MCtg_UI, MCtg_BL)
+		Project = New IOLDT_P.clsProject(MCtg_BL, MCtg_UI, DCtg_BL, DCtg_UI, LLI_UDP, LLI_USB, IOLDT_C.modCommon.PathUserData & "\Devices", AddressOf IOLDT_C.modCommon.msg, Ini.Language.ToString)
+	End Sub
 End Module
