@@ -71,7 +71,7 @@ Public Class clsIni
       TCI_Debug = CBool(V("TCI_Debug", TCI_Debug))
       TCI_LastCall = V("TCI_LastCall", TCI_LastCall)
     Catch ex As Exception
-      WriteLog("Ini file not readable: " & ex.Message, normal)
+      WriteLog("Ini file not readable: " & ex.Message, eWriteLog.normal)
     End Try
   End Sub
 

@@ -76,10 +76,10 @@ Public Class clsProject
       IOLDT_C.modCommNetProfile.eFBCommNetProfile.CommNetProfileProfinet, _
       IOLDT_C.modCommNetProfile.eFBCommNetProfile.CommNetProfileEtherCAT
         Select Case MT.FieldbusInterface.MasterToolCommunication.type
-          Case IOLDT_MC.clsMasterType.eMasterToolCommunicationType.MasterToolCommunicationTypeUDP
+          Case IOLDT_MC.clsMasterType.eMasterToolCommunicationType.ELNERO_UDP
             LLI = LLI_UDP
             CI = New IOLDT_CIUDP.clsCI_UDP("", LLI, MT.FieldbusInterface.MasterToolCommunication.revision)
-          Case IOLDT_MC.clsMasterType.eMasterToolCommunicationType.MasterToolCommunicationTypeComServer
+          Case IOLDT_MC.clsMasterType.eMasterToolCommunicationType.CS
             LLI = Nothing
             ' Characters 3 and 4 of the device id are dropped: "12345678" becomes "125678".
             Dim DeviceID_Adaptered As String = Mid(DeviceID, 1, 2) & Mid(DeviceID, 5)
@@ -557,7 +557,7 @@ Public Class clsProject
               ' Variables with index 40 or 41 are not restored from the file. They keep the values
               ' the new device instance starts with.
               If Not (D.index = 40 Or D.index = 41) Then
-                Dim VarInst As IOLDT_D.clsVariableInstance = myMaster.IOL_Master_Port(PortID).Device.Instance(D.index, IOLDT_DC.clsDeviceType.eVarType.Standard)
+                Dim VarInst As IOLDT_D.clsVariableInstance = myMaster.IOL_Master_Port(PortID).Device.VariableInstance(D.index)
                 Dim nbItems As Integer = xLib.XmlGetNumberOfElements(sPrj, PP & "\Device\Variables\Variable(" & k & ")\Item")
                 Dim nbItem As Integer
                 For nbItem = 0 To nbItems - 1
@@ -810,7 +810,7 @@ InvalidFormat:
                                         Dim variableId As String = ""
                                         Dim V As IOLDT_DC.clsDeviceType.clsVariable = DeviceType.ProfileBody.DeviceFunction.GetVariable(variableId)
                                         If Not (V.index = 40 Or V.index = 41) Then
-                                            Dim VarInst As IOLDT_D.clsVariableInstance = myMaster.IOL_Master_Port(PortID).Device.Instance(V.index, IOLDT_DC.clsDeviceType.eVarType.Standard)
+                                            Dim VarInst As IOLDT_D.clsVariableInstance = myMaster.IOL_Master_Port(PortID).Device.VariableInstance(V.index)
                                             Dim nbItems As Integer = 0
                                             Dim nbItem As Integer
                                             For nbItem = 0 To nbItems - 1

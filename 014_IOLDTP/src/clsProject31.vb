@@ -473,7 +473,7 @@ Public Class clsProject31
                     ' ConfiguredRevisionID = &H11 apply. LoadProjectFile never reads
                     ' ConfiguredRevisionID, so it always keeps that default.
                     ReDim Preserve .IOL_Master_Ports(m)
-                    .IOL_Master_Ports(m) = New s_IOL_Master_Ports
+                    .IOL_Master_Ports(m) = New s_Device.s_IOL_Master_Ports
                     Dim i$ = iMod & "(" & m & ")"
                     .IOL_Master_Ports(m).IOLname = xLib.XmlGetValue(Ctg, i, "IOLname")
                     .IOL_Master_Ports(m).IOLtext = xLib.XmlGetValue(Ctg, i, "IOLtext")
