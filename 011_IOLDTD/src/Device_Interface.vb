@@ -17,6 +17,12 @@ Public Interface Device_Interface
         MaintenanceRole
         ObservationRole
         NotAccepted
+        ' The names the main program and the vendor readers use. No role (login cancelled) is
+        ' not 0, so it never counts as a specialist.
+        Specialist = SpecialistRole : eEngineer = SpecialistRole : configuration = SpecialistRole
+        Maintenance = MaintenanceRole : MaintenanceEngineer = MaintenanceRole
+        Observer = ObservationRole : [Operator] = ObservationRole : Operator_ = ObservationRole : Customer = ObservationRole
+        Undefined = NotAccepted : [None] = NotAccepted
     End Enum
 
     'Interfaces relating to a connected device

@@ -83,7 +83,7 @@ Public Class clsProject
             LLI = Nothing
             ' Characters 3 and 4 of the device id are dropped: "12345678" becomes "125678".
             Dim DeviceID_Adaptered As String = Mid(DeviceID, 1, 2) & Mid(DeviceID, 5)
-            CI = New IOLDT_CICS.clsCI_CS(DF.CommunicationServerProgID, VendorID, DeviceID_Adaptered, DF.NameOfStation, IOLDT_CI.CI.eBuscategory.busCategoryDPV1)
+            CI = New IOLDT_CICS.clsCI_CS(DF.CommunicationServerProgID, DeviceID_Adaptered, VendorID, DF.NameOfStation, IOLDT_CI.CI.eBuscategory.busCategoryDPV1)
           Case Else
             LLI = Nothing
             CI = Nothing
@@ -97,7 +97,7 @@ Public Class clsProject
         ' For this profile the vendor id comes from the master type, not from the VendorID
         ' argument.
         Dim VendorID_Adaptered As String = MT.DeviceIdentity.vendorId
-        CI = New IOLDT_CICS.clsCI_CS(DF.CommunicationServerProgID, VendorID_Adaptered, DeviceID_Adaptered, DF.NameOfStation, IOLDT_CI.CI.eBuscategory.busCategoryMC)
+        CI = New IOLDT_CICS.clsCI_CS(DF.CommunicationServerProgID, DeviceID_Adaptered, VendorID_Adaptered, DF.NameOfStation, IOLDT_CI.CI.eBuscategory.busCategoryMC)
       Case Else
         LLI = Nothing
         CI = Nothing

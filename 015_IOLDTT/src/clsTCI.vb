@@ -3,7 +3,6 @@ Option Strict On
 
 Imports IOLDT_C.modCommon
 Imports IOLDT_C.modCommNetProfile
-Imports IOLDT_CI.CI_LLI
 Imports IOLDT_DC
 Imports IOLDT_M
 Imports IOLDT_MC
