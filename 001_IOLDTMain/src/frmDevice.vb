@@ -356,10 +356,10 @@ Public Class frmDevice
         If Not IsNothing(vD.DeviceType) Then
             Select Case TSWriteMode.SelectedIndex
                 Case 0
-                    vD.WriteMode = IOLDT_D.Device_Interface.eWriteMode.direct
-                Case 1
                     vD.WriteMode = IOLDT_D.Device_Interface.eWriteMode.block
-                    ' Switching to block mode writes any pending changed values at once.
+                Case 1
+                    vD.WriteMode = IOLDT_D.Device_Interface.eWriteMode.direct
+                    ' Switching to direct mode writes any pending changed values at once.
                     If TSWrite.Visible Then TSWrite_Click(Nothing, Nothing)
             End Select
         End If

@@ -1,5 +1,4 @@
 Imports IOLDT_C.modCommon
-Imports IOLDT_D.Device_Interface
 Imports System.Xml
 Imports System.IO
 
@@ -219,7 +218,7 @@ Public Class frmMain
             If LoginAge.TotalSeconds >= Ini.PWTime * 60 Then
                 frmLogin.RequiredUser = Ini.UserRole
                 frmLogin.ShowDialog()
-                If Ini.UserRole = eUserRole.None Then End
+                If Ini.UserRole = IOLDT_D.Device_Interface.eUserRole.None Then End
             End If
         End If
 
@@ -234,9 +233,9 @@ Public Class frmMain
                     Ini.Write_Ini()
                 End If
                 If Ini.TCI_Installation Then
-                    Dim ctci As New IOLDT_T.clsTCI(Ini)
+                    TCI = New IOLDT_T.clsTCI(Ini)
 
-                    If Not ctci.ReadTPF(Ini.TCI_LastCall) Then
+                    If Not TCI.ReadTPF(Ini.TCI_LastCall) Then
                         MsgBox("No debug information from last TCI invocation call", MsgBoxStyle.Critical)
                         End
                     End If
@@ -342,7 +341,7 @@ Public Class frmMain
         If Ini.DisableLogin Then
             MS_Options_LoginState.Visible = False
         End If
-        If Ini.UserRole <> eUserRole.Specialist Then
+        If Ini.UserRole <> IOLDT_D.Device_Interface.eUserRole.Specialist Then
             MS_Options_UserMan.Visible = False
         End If
 
@@ -385,19 +384,19 @@ Public Class frmMain
     Private Sub SetUserText()
         DoNothing = True
         Select Case Ini.UserRole
-            Case eUserRole.Operator
+            Case IOLDT_D.Device_Interface.eUserRole.Operator
                 MS_CB_UserRole.SelectedIndex = 2
                 MS_CB_UserRole.Text = "Operator"
-            Case eUserRole.MaintenanceEngineer
+            Case IOLDT_D.Device_Interface.eUserRole.MaintenanceEngineer
                 MS_CB_UserRole.SelectedIndex = 1
                 MS_CB_UserRole.Text = "Maintenance"
-            Case eUserRole.Specialist
+            Case IOLDT_D.Device_Interface.eUserRole.Specialist
                 MS_CB_UserRole.SelectedIndex = 0
                 MS_CB_UserRole.Text = "Specialist"
             Case Else
                 MS_CB_UserRole.Text = "-----"
         End Select
-        MS_Options_UserMan.Visible = (Ini.UserRole = eUserRole.Specialist)
+        MS_Options_UserMan.Visible = (Ini.UserRole = IOLDT_D.Device_Interface.eUserRole.Specialist)
         DoNothing = False
     End Sub
     ''' <summary>
@@ -497,7 +496,7 @@ Public Class frmMain
             ' The variant index is decoded from the catalog node key. The same index then picks
             ' the ProductId from the variant collection.
             CMasterI.IOL_Master_Port(PortNo).SelectedVariantIndex = nodekey.GetCodesFromNode(CatalogKey).VariantIndex
-            Dim MyMaster As New clsMyMaster(CMasterI.MasterInstanceData.ProjectId, "", CMasterI.MasterType.GetDeviceName, CMasterI.IOL_Master_Port(PortNo).PortName, CMasterI.IOL_Master_Port(PortNo).PinName, CMasterI.IOL_Master_Port(PortNo).id)
+            Dim MyMaster As New IOLDT_D.Device_Interface.clsMyMaster(CMasterI.MasterInstanceData.ProjectId, "", CMasterI.MasterType.GetDeviceName, CMasterI.IOL_Master_Port(PortNo).PortName, CMasterI.IOL_Master_Port(PortNo).PinName, CMasterI.IOL_Master_Port(PortNo).id)
             Dim Dcom As New IOLDT_M.clsDeviceCom(CMasterI.IOL_Master_Port(PortNo), CMasterI.MCI, CMasterI.MasterInstanceData.CommRef, CMasterI.IOL_Master_Port(PortNo).id)
             With CMasterI.IOL_Master_Port(PortNo)
                 .Device = New IOLDT_D.clsDevice(CurrentDeviceType, Nothing, CMasterI.IOL_Master_Port(PortNo).SelectedVariantIndex, Dcom, Ini.UserRole, Ini.Language.ToString, MyMaster, DCtg_BL.StdEventCollection, DCtg_BL.StdErrorCollection)
@@ -511,7 +510,7 @@ Public Class frmMain
 
                 ' Inspection level is raised only when not in fixed configuration and the
                 ' portcfgInvalid bit of MasterConfigState is clear.
-                If Not (FixedConfiguration Or (CMasterI.MasterConfigState And IOLDT_M.Master_Interface.eMasterConfigState.portcfgInvalid) > 0) Then
+                If Not (FixedConfiguration Or (CMasterI.MasterConfigState And IOLDT_CI.CI.eMasterConfigState.plcConfigured) > 0) Then
                     CMasterI.IOL_Master_Port(PortNo).InspectionLevel = IOLDT_CI.CI.eInspectionLevel.CompatibleOrIdentical
                 End If
             End With
@@ -788,7 +787,7 @@ Public Class frmMain
     End Sub
 
     Private Delegate Sub dlg_frmDevice1_Open(ByRef D As IOLDT_D.Device_Interface, ByVal UserRole As IOLDT_D.Device_Interface.eUserRole)
-    Private Sub frmDevice1_Open(ByRef D As IOLDT_D.Device_Interface, ByVal UserRole As eUserRole)
+    Private Sub frmDevice1_Open(ByRef D As IOLDT_D.Device_Interface, ByVal UserRole As IOLDT_D.Device_Interface.eUserRole)
 
         ' Called from other threads as well. Invoke reruns this method synchronously on the UI
         ' thread.
@@ -1104,9 +1103,9 @@ Public Class frmMain
     ''' </summary>
     Private Function HelpFile() As String
         Select Case Ini.Language
-            Case IOLDT_C.clsText.e_Language.English
+            Case IOLDT_C.clsText.e_Language.en
                 Return CheckHelpFile("IO-Link Device Tool - EN.pdf", "IO-Link Device Tool - EN.pdf")
-            Case IOLDT_C.clsText.e_Language.German
+            Case IOLDT_C.clsText.e_Language.de
                 Return CheckHelpFile("IO-Link Device Tool - DE.pdf", "IO-Link Device Tool - DE.pdf")
         End Select
         Return "IO-Link Device Tool - EN.pdf"
@@ -1124,9 +1123,9 @@ Public Class frmMain
     Private Sub MS_CB_UserRole_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MS_CB_UserRole.SelectedIndexChanged
         ' Set while code itself changes the combo.
         If DoNothing Then Exit Sub
-        ' The item index is cast directly to eUserRole, so the combo order and the eUserRole
+        ' The item index is cast directly to IOLDT_D.Device_Interface.eUserRole, so the combo order and the IOLDT_D.Device_Interface.eUserRole
         ' numbering must agree.
-        LoginStatus(CType(MS_CB_UserRole.SelectedIndex, eUserRole))
+        LoginStatus(CType(MS_CB_UserRole.SelectedIndex, IOLDT_D.Device_Interface.eUserRole))
         ' Device windows receive the new role and are closed. Master windows are reopened to apply
         ' it.
         For Each CMDI As clsMDI In frmCollection
@@ -1155,14 +1154,14 @@ Public Class frmMain
     ''' The login dialog appears only once PWTime minutes have passed since ExitTime. A cancelled or
     ''' failed login (None) keeps the previous role. With login disabled, the role changes at once.
     ''' </summary>
-    Private Sub LoginStatus(ByVal RequiredUser As eUserRole)
+    Private Sub LoginStatus(ByVal RequiredUser As IOLDT_D.Device_Interface.eUserRole)
         DoNothing = True
-        Dim LoginusrrBefor As eUserRole = Ini.UserRole
+        Dim LoginusrrBefor As IOLDT_D.Device_Interface.eUserRole = Ini.UserRole
         If Not Ini.DisableLogin Then
             If (Now - Ini.ExitTime).TotalSeconds >= Ini.PWTime * 60 Then
                 frmLogin.RequiredUser = RequiredUser
                 frmLogin.ShowDialog()
-                If Ini.UserRole = eUserRole.None Then
+                If Ini.UserRole = IOLDT_D.Device_Interface.eUserRole.None Then
                     Ini.UserRole = LoginusrrBefor
                 End If
 
@@ -1217,13 +1216,13 @@ Public Class frmMain
         End If
     End Sub
     Private Sub MS_Options_EN_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MS_Options_EN.Click
-        If Ini.Language <> IOLDT_C.clsText.e_Language.English Then
-            SetLanguageOptions(IOLDT_C.clsText.e_Language.English)
+        If Ini.Language <> IOLDT_C.clsText.e_Language.en Then
+            SetLanguageOptions(IOLDT_C.clsText.e_Language.en)
         End If
     End Sub
     Private Sub MS_Options_DE_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MS_Options_DE.Click
-        If Ini.Language <> IOLDT_C.clsText.e_Language.German Then
-            SetLanguageOptions(IOLDT_C.clsText.e_Language.German)
+        If Ini.Language <> IOLDT_C.clsText.e_Language.de Then
+            SetLanguageOptions(IOLDT_C.clsText.e_Language.de)
         End If
     End Sub
 
@@ -1236,10 +1235,10 @@ Public Class frmMain
         Ini.Language = Language
         Ini.IODDLanguage = Language
         Select Case Ini.Language
-            Case IOLDT_C.clsText.e_Language.English
+            Case IOLDT_C.clsText.e_Language.en
                 MS_Options_DE.Checked = False
                 MS_Options_EN.Checked = True
-            Case IOLDT_C.clsText.e_Language.German
+            Case IOLDT_C.clsText.e_Language.de
                 MS_Options_DE.Checked = True
                 MS_Options_EN.Checked = False
         End Select

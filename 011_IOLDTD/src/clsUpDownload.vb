@@ -26,6 +26,11 @@ Partial Public Class clsUpDownload
         busy = 11                   ' Is returned if another up- or download is already running
         waiting = 255
         retrigger = 256
+        ' The names the device window uses. Nothing here returns the two cancel values.
+        None = ok : NoVariablesRW = noValues : NothingVariablesRW = blockContainsEmpty
+        BlockParameterizationFailed = blockParamFailed : BlockParameterizationDLStartFailed = ParamDownloadStartFailed
+        UploadStartFailed = ParamUploadStartFailed : UploadEndFailed = ParamUploadEndFailed
+        Canceled = 12 : Canceled_Variable_State = 13
 
     End Enum
 

@@ -31,6 +31,18 @@ Public Class clsTCI
         Device
         Subsystem
         All
+        ' A tool call: the devices selected in the engineering tool.
+        T = Device
+    End Enum
+
+    ''' <summary>
+    ''' The CreateProject bits as the main window reports them.
+    ''' </summary>
+    Public Enum eCreateProjectWarning As Integer
+        TPF = eCreateProject.globalError
+        GSD = eCreateProject.GSDError Or eCreateProject.MasterConfigError
+        IOLM = eCreateProject.noIOLM
+        Ignore = eCreateProject.noSelected
     End Enum
 #End Region
 

@@ -83,7 +83,7 @@ Namespace Global.IOLDT_GUI
                 MsgBox(msg("CatalogInUse", "The entry is used in the project and cannot be deleted."), MsgBoxStyle.Exclamation, cTitel)
                 Return False
             End If
-            Dim Done As Boolean = If(Left(Key, 2) = "M_", MCtg_UI, DCtg_UI).DeleteDeviceType(Key)
+            Dim Done As Boolean = If(Strings.Left(Key, 2) = "M_", MCtg_UI, DCtg_UI).DeleteDeviceType(Key)
             ReloadCatalog()
             Return Done
         End Function

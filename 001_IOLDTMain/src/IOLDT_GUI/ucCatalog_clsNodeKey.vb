@@ -24,7 +24,7 @@ Namespace Global.IOLDT_GUI
         Public Function GetCodesFromNode(ByVal NodeKey As String) As clsCodes
             Dim C As New clsCodes
             Dim p As Integer = InStr(NodeKey, "_V")
-            C.CatalogKey = If(p > 0, Left(NodeKey, p - 1), NodeKey)
+            C.CatalogKey = If(p > 0, Strings.Left(NodeKey, p - 1), NodeKey)
             If p > 0 Then C.VariantIndex = CInt(Val(Mid(NodeKey, p + 2)))
             C.DeviceType = If(Left(NodeKey, 2) = "M_", eDeviceType.IOmodule, eDeviceType.LogicalDevice)
             Return C

@@ -57,7 +57,7 @@ Namespace Global.IOLDT_GUI
                 Dim MN As TreeNode = Tree.Nodes.Add(Key, "( " & Val(Mid(Key, 12)) & " ) " & M.MasterType.GetDeviceName)
                 For r As Integer = 0 To M.GetNbOfPorts - 1
                     Dim P As IOLDT_M.Master_Interface.clsIOL_Master_Port = M.IOL_Master_Port_byRow(r)
-                    MN.Nodes.Add(Key & "_P" & Right("000" & P.id, 3), P.PortName & " " & P.DeviceName)
+                    MN.Nodes.Add(Key & "_P" & Strings.Right("000" & P.id, 3), P.PortName & " " & P.DeviceName)
                 Next
             Next
             Tree.ExpandAll()
@@ -101,7 +101,7 @@ Namespace Global.IOLDT_GUI
         Private Sub Tree_DragDrop(ByVal sender As Object, ByVal e As DragEventArgs) Handles Tree.DragDrop
             Dim N As TreeNode = Tree.GetNodeAt(Tree.PointToClient(New Point(e.X, e.Y)))
             Dim Key As String = CStr(e.Data.GetData(GetType(String)))
-            If Not IsNothing(N) AndAlso N.Name.Length = 19 AndAlso Left(Key, 2) = "D_" Then ChangeDevice(Key, N.Name, False)
+            If Not IsNothing(N) AndAlso N.Name.Length = 19 AndAlso Strings.Left(Key, 2) = "D_" Then ChangeDevice(Key, N.Name, False)
         End Sub
     End Class
 End Namespace
