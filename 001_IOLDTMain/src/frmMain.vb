@@ -1145,6 +1145,8 @@ Public Class frmMain
     ''' Text that matches no item is reset to the current role.
     ''' </summary>
     Private Sub MS_CB_UserRole_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MS_CB_UserRole.TextChanged
+        ' Mono raises TextChanged before the combo holds the designer's text; no role exists yet.
+        If DoNothing Then Exit Sub
         For Each str As String In MS_CB_UserRole.Items
             If str = MS_CB_UserRole.Text Then Exit Sub
         Next
