@@ -13,6 +13,14 @@ namespace IOLDT_TCI_Reg
     /// </summary>
     public class clsRegistry
     {
+        /// <summary>
+        /// Registry key names do not depend on case (Mono's registry hands them back in lower case).
+        /// </summary>
+        public static bool SameName(string a, string b)
+        {
+            return string.Equals(a, b, StringComparison.OrdinalIgnoreCase);
+        }
+
         public enum eDeviceType
         {
             PN,
@@ -116,7 +124,7 @@ namespace IOLDT_TCI_Reg
                                 RegistryKey lastkey = Registry.LocalMachine.OpenSubKey(@"Software\PROFIBUS International\TCI\PN-Devices\" + RegistryIDstr + @"\" + DeviceStr, false);
                                 // modCommon.GetFile is applied to the full key name, so the
                                 // comparison uses only the last part of the path.
-                                if (modCommon.GetFile(lastkey.Name) == GUID)
+                                if (SameName(modCommon.GetFile(lastkey.Name), GUID))
                                 {
                                     // enter it to the array.
                                     Content.PN_Devices = Content.PN_Devices.Concat(new string[] { RegistryIDstr }).ToArray();
@@ -145,7 +153,7 @@ namespace IOLDT_TCI_Reg
                             foreach (string DeviceStr in Devices)
                             {
                                 RegistryKey lastkey = Registry.LocalMachine.OpenSubKey(@"Software\PROFIBUS International\TCI\DP-Devices\" + RegistryIDstr + @"\" + DeviceStr, false);
-                                if (modCommon.GetFile(lastkey.Name) == GUID)
+                                if (SameName(modCommon.GetFile(lastkey.Name), GUID))
                                 {
                                     // enter it to the array.
                                     Content.DP_Devices = Content.DP_Devices.Concat(new string[] { RegistryIDstr }).ToArray();
@@ -272,7 +280,7 @@ namespace IOLDT_TCI_Reg
 
                 foreach (string ID in DeviceIDs)
                 {
-                    if (ID == id)
+                    if (SameName(ID, id))
                     {
                         RegistryKey DeviceKey = Registry.LocalMachine.OpenSubKey(@"Software\PROFIBUS International\TCI\" + DeviceEntry + @"\" + ID, true);
                         string[] GUIDs = DeviceKey.GetSubKeyNames();
@@ -284,7 +292,7 @@ namespace IOLDT_TCI_Reg
                         foreach (string RegGUID in GUIDs)
                         {
                             // check that GUID
-                            if (RegGUID == GUID)
+                            if (SameName(RegGUID, GUID))
                             {
                                 DeviceKey.DeleteSubKey(RegGUID);
                                 IDempty = true;
@@ -431,7 +439,7 @@ namespace IOLDT_TCI_Reg
                 foreach (string ActualGUID in GUIDs)
                 {
                     // check if GUID is the one we are looking for.
-                    if (ActualGUID == GUID)
+                    if (SameName(ActualGUID, GUID))
                     {
                         key.DeleteSubKey(GUID);
                         GUIDDeleted = true;

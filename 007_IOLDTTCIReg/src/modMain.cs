@@ -62,7 +62,7 @@ namespace IOLDT_TCI_Reg
                     Present = false;
                     foreach (string newID in rcf.PN_Devices)
                     {
-                        if (newID == ID)
+                        if (clsRegistry.SameName(newID, ID))
                         {
                             Present = true;
                         }
@@ -80,7 +80,7 @@ namespace IOLDT_TCI_Reg
                     Present = false;
                     foreach (string newID in rcf.DP_Devices)
                     {
-                        if (newID == ID)
+                        if (clsRegistry.SameName(newID, ID))
                         {
                             Present = true;
                         }

@@ -252,7 +252,9 @@ Public Class clsTCI
         Dim ii As Integer
         Dim NewMaster As Boolean = False
 
-        For m = 0 To Project.GetNbOfMasters - 1
+        ' Backwards, so deleting a master does not shift the ones still to be checked.
+        For m = Project.GetNbOfMasters - 1 To 0 Step -1
+            NewMaster = False
             Master = Project.GetMaster(m)
             ' Every master is deselected first. MergeProject selects again only the masters the
             ' handoff file marks as selected.
