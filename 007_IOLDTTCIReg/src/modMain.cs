@@ -62,7 +62,7 @@ namespace IOLDT_TCI_Reg
                     Present = false;
                     foreach (string newID in rcf.PN_Devices)
                     {
-                        if (newID == ID)
+                        if (clsRegistry.SameName(newID, ID))
                         {
                             Present = true;
                         }
@@ -80,7 +80,7 @@ namespace IOLDT_TCI_Reg
                     Present = false;
                     foreach (string newID in rcf.DP_Devices)
                     {
-                        if (newID == ID)
+                        if (clsRegistry.SameName(newID, ID))
                         {
                             Present = true;
                         }
@@ -167,7 +167,7 @@ namespace IOLDT_TCI_Reg
                 }
 
                 Copyright = modCommon.xLib.XmlGetValue(ref XML, xPath, "Copyright");
-                if (Strings.InStr(Copyright, "ELNERO TE GmbH", Microsoft.VisualBasic.CompareMethod.Binary) == 0)
+                if (Strings.InStr(Copyright, "CALVEDEX GmbH", Microsoft.VisualBasic.CompareMethod.Binary) == 0)
                 {
                     return false;
                 }

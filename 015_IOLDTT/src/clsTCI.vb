@@ -3,7 +3,6 @@ Option Strict On
 
 Imports IOLDT_C.modCommon
 Imports IOLDT_C.modCommNetProfile
-Imports IOLDT_CI.CI_LLI
 Imports IOLDT_DC
 Imports IOLDT_M
 Imports IOLDT_MC
@@ -32,6 +31,18 @@ Public Class clsTCI
         Device
         Subsystem
         All
+        ' A tool call: the devices selected in the engineering tool.
+        T = Device
+    End Enum
+
+    ''' <summary>
+    ''' The CreateProject bits as the main window reports them.
+    ''' </summary>
+    Public Enum eCreateProjectWarning As Integer
+        TPF = eCreateProject.globalError
+        GSD = eCreateProject.GSDError Or eCreateProject.MasterConfigError
+        IOLM = eCreateProject.noIOLM
+        Ignore = eCreateProject.noSelected
     End Enum
 #End Region
 
@@ -241,7 +252,9 @@ Public Class clsTCI
         Dim ii As Integer
         Dim NewMaster As Boolean = False
 
-        For m = 0 To Project.GetNbOfMasters - 1
+        ' Backwards, so deleting a master does not shift the ones still to be checked.
+        For m = Project.GetNbOfMasters - 1 To 0 Step -1
+            NewMaster = False
             Master = Project.GetMaster(m)
             ' Every master is deselected first. MergeProject selects again only the masters the
             ' handoff file marks as selected.
