@@ -1110,8 +1110,8 @@ Public Class ClsCatalog
                         Do Until gevonden = True
                             aktCat = GetIOLDeviceFromCatalogByID(iod.DeviceIdentity.vendorId, iod.DeviceIdentity.deviceId, "")
                             If IsNothing(aktCat) Then Exit Do
-                            Dim ttGactT As Boolean = Mid(aktCat.CatalogInfo.IODD_Files(0).IODD, 1, 11) = "ELNERO-Generic"
-                            Dim ttGactN As Boolean = Mid(FInfos(i).Name, 1, 11) = "ELNERO-Generic"
+                            Dim ttGactT As Boolean = Mid(aktCat.CatalogInfo.IODD_Files(0).IODD, 1, 14) = "ELNERO-Generic"
+                            Dim ttGactN As Boolean = Mid(FInfos(i).Name, 1, 14) = "ELNERO-Generic"
                             If ttGactT And Not ttGactN Then
                                 'das neue Geraet FInfo(i) offenbart sich als entgueltiger Ersatz fuer das ELNERO-Generic
                                 'das aktuelle ELNERO-generic wird aus dem Katalog herausgenommen
@@ -1266,7 +1266,7 @@ Public Class ClsCatalog
                 If Skip Then
                     Dim Dev As s_Device = Ctg.GetIOLDeviceFromCatalogByID(iod.DeviceIdentity.vendorId, iod.DeviceIdentity.deviceId, "")
                     If IsNothing(Dev) Then
-                        CopyAllIODDFiles(Datei, iod, System.Windows.Forms.Application.StartupPath & "\Devices \IO-Link")
+                        CopyAllIODDFiles(Datei, iod, System.Windows.Forms.Application.StartupPath & "\Devices\IO-Link")
                     Else
 
 
@@ -1283,7 +1283,7 @@ Public Class ClsCatalog
                             Else
                                 If MsgBox(msg("ImportSameDate") & " '" & GetFile(Datei) & "'", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
                                     DeleteIOLD(Dev.Name)
-                                    CopyAllIODDFiles(Datei, iod, System.Windows.Forms.Application.StartupPath & "\Devices \IO-Link")
+                                    CopyAllIODDFiles(Datei, iod, System.Windows.Forms.Application.StartupPath & "\Devices\IO-Link")
 
                                     'Update IODD_Elements of all found devices in Topology
                                     If Not IsNothing(Project.Devices) Then
@@ -1301,15 +1301,15 @@ Public Class ClsCatalog
                                 End If
                             End If ' If nSecs = 0
                         ElseIf Dev.CatalogInfo.IODD_Files(0).IODD Like "ELNERO-Generic*" Then
-                            Kill(System.Windows.Forms.Application.StartupPath & "\Devices \IO-Link\ELNERO-Generic-" & Dev.CatalogInfo.VendorId & "-" & Dev.CatalogInfo.DeviceId & "*")
-                            CopyAllIODDFiles(Datei, iod, System.Windows.Forms.Application.StartupPath & "\Devices \IO-Link")
+                            Kill(System.Windows.Forms.Application.StartupPath & "\Devices\IO-Link\ELNERO-Generic-" & Dev.CatalogInfo.VendorId & "-" & Dev.CatalogInfo.DeviceId & "*")
+                            CopyAllIODDFiles(Datei, iod, System.Windows.Forms.Application.StartupPath & "\Devices\IO-Link")
                         Else
                             ' For a differently named file of the same device, a higher format
                             ' rank or a later name stamp wins. Otherwise the catalog copy is kept.
                             If FVersion(GetFile(Datei)) > FVersion(Dev.CatalogInfo.IODD_Files(0).IODD) Then
-                                CopyAllIODDFiles(Datei, iod, System.Windows.Forms.Application.StartupPath & "\Devices \IO-Link")
+                                CopyAllIODDFiles(Datei, iod, System.Windows.Forms.Application.StartupPath & "\Devices\IO-Link")
                             ElseIf FDate(GetFile(Datei)) > FDate(Dev.CatalogInfo.IODD_Files(0).IODD) Then
-                                CopyAllIODDFiles(Datei, iod, System.Windows.Forms.Application.StartupPath & "\Devices \IO-Link")
+                                CopyAllIODDFiles(Datei, iod, System.Windows.Forms.Application.StartupPath & "\Devices\IO-Link")
                             Else
                                 MsgBox(msg("NewerIODDExists"), MsgBoxStyle.Exclamation)
                             End If
@@ -1586,7 +1586,7 @@ Again:
         Dim Dev As s_Device = GetDeviceFromCatalog(NodeName, "IOL")
         If IsNothing(Dev) Then Exit Sub
 
-        Dim DPath As String = System.Windows.Forms.Application.StartupPath & "\Devices \IO-Link"
+        Dim DPath As String = System.Windows.Forms.Application.StartupPath & "\Devices\IO-Link"
         Dim IOD As s_IODD_File
         For Each IOD In Dev.CatalogInfo.IODD_Files
 

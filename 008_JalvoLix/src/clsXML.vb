@@ -1,14 +1,14 @@
 Public Class clsXML
     Dim XmlInfo As clsXMLInfo
-    Dim sXMLlen As Integer = 0
+    Dim sXMLlast As String = Nothing
 
     Public Function XmlGetValue(ByRef sXML As String, ByVal Path As String, ByVal ReturnAttribute As String) As String
         Dim Element As String
-        ' The parsed index is reused between calls and rebuilt only when sXML.Length differs from
-        ' the length last parsed.
-        If sXMLlen <> sXML.Length Then
+        ' The parsed index is reused between calls and rebuilt only when sXML differs from the text
+        ' last parsed.
+        If Not (Object.ReferenceEquals(sXMLlast, sXML) OrElse String.Equals(sXMLlast, sXML)) Then
             XmlInfo = New clsXMLInfo(sXML)
-            sXMLlen = sXML.Length
+            sXMLlast = sXML
         End If
         Element = XmlInfo.GetValue(Path, ReturnAttribute)
         Return Element
@@ -16,9 +16,9 @@ Public Class clsXML
 
     Public Function XmlGetNumberOfElements(ByRef sXML As String, ByVal Path As String) As Integer
         Dim Element As String
-        If sXMLlen <> sXML.Length Then
+        If Not (Object.ReferenceEquals(sXMLlast, sXML) OrElse String.Equals(sXMLlast, sXML)) Then
             XmlInfo = New clsXMLInfo(sXML)
-            sXMLlen = sXML.Length
+            sXMLlast = sXML
         End If
         Element = CStr(XmlInfo.GetNumberOfElements(Path))
         XmlGetNumberOfElements = CInt(Element)

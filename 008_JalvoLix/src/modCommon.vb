@@ -124,10 +124,10 @@ Module modCommon
     Function GetFile(FileWithPath As String) As String
         Dim I As Integer
 
-        ' With no backslash the loop ends with I = 0, so the whole string is returned.
-        ' "C:\a\b.xml" gives "b.xml", and a trailing backslash gives "".
+        ' With no separator ("\" or "/") the loop ends with I = 0, so the whole string is returned.
+        ' "C:\a\b.xml" gives "b.xml", and a trailing separator gives "".
         For I = Len(FileWithPath) To 1 Step -1
-            If Mid(FileWithPath, I, 1) = "\" Then Exit For
+            If Mid(FileWithPath, I, 1) = "\" Or Mid(FileWithPath, I, 1) = "/" Then Exit For
         Next
 
         GetFile = Mid(FileWithPath, I + 1, Len(FileWithPath))
@@ -136,10 +136,10 @@ Module modCommon
 
     Function GetPath(Datei As String) As String
 
-        ' Only Nothing is checked here. The input must contain a backslash. "C:\a\b.xml" gives
-        ' "C:\a".
+        ' Only Nothing is checked here. The input must contain a separator ("\" or "/").
+        ' "C:\a\b.xml" gives "C:\a".
         If IsNothing(Datei) Then Return ""
-        While Right(Datei, 1) <> "\"
+        While Right(Datei, 1) <> "\" And Right(Datei, 1) <> "/"
             Datei = Left(Datei, Len(Datei) - 1)
         End While
         Datei = Left(Datei, Len(Datei) - 1)
