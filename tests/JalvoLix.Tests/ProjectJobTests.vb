@@ -1,0 +1,90 @@
+Imports JalvoLix
+
+''' <summary>
+''' The rules the main window's project and catalog jobs rest on, through the program's own
+''' classes (the program's text file sits beside the test assembly, as beside the exe).
+''' </summary>
+Public Class ProjectJobTests
+
+    <Fact>
+    Public Sub RecentProjectsKeepNewestFirstAndAtMostFive()
+        Dim ini As New ClsIni
+        For i = 1 To 6
+            ini.AddLastOpen("p" & i & ".xml")
+        Next
+        Assert.Equal({"p6.xml", "p5.xml", "p4.xml", "p3.xml", "p2.xml"}, ini.DTini.ProjectsLastOpen)
+        ini.AddLastOpen("p3.xml")
+        Assert.Equal({"p3.xml", "p6.xml", "p5.xml", "p4.xml", "p2.xml"}, ini.DTini.ProjectsLastOpen)
+        ini.DeleteLastOpen(1)
+        Assert.Equal({"p3.xml", "p5.xml", "p4.xml", "p2.xml"}, ini.DTini.ProjectsLastOpen)
+    End Sub
+
+    <Fact>
+    Public Sub StampCheckAcceptsTheWrittenStampAndRefusesAChangedFile()
+        Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-crc-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Try
+            Dim src = Path.Combine(dir, "src.xml"), iodd = Path.Combine(dir, "Test-Device-20200101-IODD1.0.1.xml")
+            File.WriteAllText(src, "<?xml version=""1.0"" encoding=""utf-8""?>" & vbLf &
+                "<IODevice xmlns=""http://www.io-link.com/IODD/2009/11""><DocumentInfo version=""1.0.1"" />" & vbLf &
+                "<Stamp crc=""""><Checker name=""x"" version=""V1"" /></Stamp></IODevice>" & vbLf)
+            Dim crcWritten As UInteger
+            Dim crc As New clsCRC
+            Assert.Equal(clsErr.Code.ok, crc.WriteStamp(src, iodd, False, crcWritten, True))
+            Dim crcRead As UInteger
+            Assert.Equal(clsErr.Code.ok, crc.CheckCRC(iodd, crcRead))
+            Assert.Equal(crcWritten, crcRead)
+
+            File.WriteAllText(iodd, File.ReadAllText(iodd).Replace("version=""1.0.1""", "version=""1.0.2"""))
+            Assert.Equal(clsErr.Code.crcError, crc.CheckCRC(iodd, crcRead))
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub XmlReaderTellsApartTwoTextsOfTheSameLength()
+        Dim x As New clsXML
+        Dim a = "<A v=""1"" />", b = "<A v=""2"" />"
+        Assert.Equal("1", x.XmlGetValue(a, "A", "v"))
+        Assert.Equal("2", x.XmlGetValue(b, "A", "v"))
+    End Sub
+
+    <Fact>
+    Public Sub FileAndFolderOfAPathFromAFileDialog()
+        Assert.Equal("/tmp/p/Project.xml".Substring(7), modCommon.GetFile("/tmp/p/Project.xml"))
+        Assert.Equal("/tmp/p", modCommon.GetPath("/tmp/p/Project.xml"))
+        Assert.Equal("C:\p", modCommon.GetPath("C:\p\Project.xml"))
+    End Sub
+
+    <Fact>
+    Public Sub SavedProjectOpensAgainWithTheSameTopology()
+        Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-prj-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Try
+            Dim file = Path.Combine(dir, "MyProject_001.xml")
+            modCommon.Project = New clsProject With {.ProjectRelatedPath = file}
+            Dim cpu As New clsProject.s_Device
+            cpu.Path.CPU = "CPU_PC_014F_USBIOLM#1"
+            cpu.Path.Name = cpu.Path.CPU
+            cpu.CatalogInfo.VendorId = "335"
+            cpu.CatalogInfo.ProductName = "ELNERO USB IO-Link Master"
+            cpu.Config.SerialNumber = "COM3"
+            ReDim cpu.IOL_Master_Ports(0)
+            cpu.IOL_Master_Ports(0) = New clsProject.s_Device.s_IOL_Master_Ports
+            modCommon.Project.Devices = {cpu}
+            modCommon.Project.WriteProjectFile()
+
+            modCommon.Project = New clsProject
+            Assert.Equal(0, modCommon.Project.LoadProjectFile(file))
+            Dim back = modCommon.Project.GetDevice("CPU_PC_014F_USBIOLM#1")
+            Assert.NotNull(back)
+            Assert.Equal("335", back.CatalogInfo.VendorId)
+            Assert.Equal("COM3", back.Config.SerialNumber)
+            Assert.Single(modCommon.Project.Devices)
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+End Class
