@@ -352,8 +352,8 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub LoginStatus(ByVal RequiredUser As Integer)
-        ' Suppresses the user combo's SelectedIndexChanged while SetUserText rewrites its text.
-        ' Otherwise the change would start another login.
+        ' Suppresses the user combo's SelectedIndexChanged while the login runs. Otherwise a
+        ' change would start another login.
         DoNoTSB_User_SelectedIndexChanged = True
         Dim oldUser As clsDevice.e_UserRole
         oldUser = INI.DTini.User
@@ -364,13 +364,14 @@ Partial Public Class frmMain
             INI.DTini.User = oldUser
         End If
         MenueControl()
-        Call SetUserText()
 
         ' The device tool is reopened so it is rebuilt for the role now in effect.
         If IsNothing(DTIO) = False Then
             Öffne_DeviceTool(Project.GetSelectedDevice)
         End If
         DoNoTSB_User_SelectedIndexChanged = False
+        ' SetUserText guards the combo itself while it writes; under the flag above it would skip.
+        Call SetUserText()
     End Sub
 
 #Region "Info"
