@@ -304,7 +304,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub SetTSMctg(ByVal Actuate As Boolean, ByVal Delete As Boolean, ByVal InsertDevice As Boolean, ByVal InsertFolder As Boolean, ByVal InsertInstance As Boolean, ByVal EditInstance As Boolean, ByVal Rename As Boolean)
-        ContextMenuStripCatalog.Items("TSMctg_Delete").Visible = Delete
+        ContextMenuStripCatalog.Items("TSMCtg_Delete").Visible = Delete
     End Sub
 
     Private Sub TSMCtg_Delete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSMCtg_Delete.Click

@@ -148,10 +148,10 @@ Module modCommon
 
     Function GetPathWithSlash(Datei As String) As String
 
-        ' Same cut as GetPath but keeps the separator: "C:\a\b.xml" gives "C:\a\". Without a
-        ' backslash the result is "".
-        If InStr(Datei, "\") = 0 Then Return ""
-        While Right(Datei, 1) <> "\"
+        ' Same cut as GetPath but keeps a separator: "C:\a\b.xml" gives "C:\a\". Without a
+        ' separator ("\" or "/") the result is "".
+        If InStr(Datei, "\") = 0 And InStr(Datei, "/") = 0 Then Return ""
+        While Right(Datei, 1) <> "\" And Right(Datei, 1) <> "/"
             Datei = Left(Datei, Len(Datei) - 1)
         End While
         Datei = Left(Datei, Len(Datei) - 1)
