@@ -1,0 +1,143 @@
+Imports JalvoLix
+
+''' <summary>
+''' Jobs of the main window run from its menus and trees in the running program, on input the
+''' test makes (see GuiSession). Points are in the main window's coordinates.
+''' </summary>
+Public Class MainWindowJobTests
+
+    ''' <summary>A device description of the test's own, stamped by the program's own stamp writer.</summary>
+    Private Shared Function WriteIODD(dir As String) As String
+        Dim src = Path.Combine(dir, "src.xml"), iodd = Path.Combine(dir, "Test-Sensor-20200101-IODD1.0.1.xml")
+        File.WriteAllText(src, "<?xml version=""1.0"" encoding=""utf-8""?>
+<IODevice xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns=""http://www.io-link.com/IODD/2009/11"">
+  <DocumentInfo version=""1.0.1"" releaseDate=""2020-01-01"" copyright="""" />
+  <ProfileBody>
+    <DeviceIdentity vendorId=""335"" vendorName=""ELNERO TE GmbH"" deviceId=""4711"">
+      <VendorText textId=""TI_VendorText"" />
+      <DeviceFamily textId=""TI_DeviceFamily"" />
+      <DeviceVariantCollection>
+        <DeviceVariant productId=""TS-1"">
+          <ProductName textId=""TI_ProductName"" />
+          <ProductText textId=""TI_ProductText"" />
+        </DeviceVariant>
+      </DeviceVariantCollection>
+    </DeviceIdentity>
+  </ProfileBody>
+  <Stamp crc=""""><Checker name=""x"" version=""V1"" /></Stamp>
+  <CommNetworkProfile xsi:type=""IOLinkCommNetworkProfileT"" iolinkRevision=""V1.0"">
+    <TransportLayers><PhysicalLayer physics=""2"" baudrate=""COM2"" minCycleTime=""2300"" sioSupported=""true"" /></TransportLayers>
+  </CommNetworkProfile>
+  <ExternalTextCollection>
+    <PrimaryLanguage xml:lang=""en"">
+      <Text id=""TI_VendorText"" value=""ELNERO TE GmbH"" />
+      <Text id=""TI_DeviceFamily"" value=""Test sensors"" />
+      <Text id=""TI_ProductName"" value=""Test Sensor TS-1"" />
+      <Text id=""TI_ProductText"" value=""A sensor for the test"" />
+    </PrimaryLanguage>
+  </ExternalTextCollection>
+</IODevice>
+")
+        Dim crc As UInteger
+        Assert.Equal(clsErr.Code.ok, New clsCRC().WriteStamp(src, iodd, False, crc, True))
+        File.Delete(src)
+        Return iodd
+    End Function
+
+    Private Shared Sub Import(s As GuiSession, file As String)
+        s.Click(88, 14)     ' Options
+        s.Click(184, 120)   ' Import device description
+        Assert.NotNull(s.WaitForWindow("^File name:$"))
+        s.XDoTool("type --delay 20 """ & file & """")
+        s.XDoTool("key Return")
+        Assert.True(s.WaitForNoWindow("^File name:$"))
+    End Sub
+
+    <Fact>
+    Public Sub ImportedDeviceDescriptionIsCopiedThenDeletedAndABrokenStampIsRefused()
+        Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-iodd-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Using s As New GuiSession
+            Try
+                Dim iodd = WriteIODD(dir)
+                Dim copied = Path.Combine(s.AppDir, "Devices", "IO-Link", Path.GetFileName(iodd))
+                Dim catalog = Path.Combine(s.AppDir, "Devices", "IO-Link Device Tool Catalog.xml")
+                s.InstallDemoAndLogIn()
+
+                Import(s, iodd)
+                Assert.True(File.Exists(copied))
+                Assert.Contains("Test Sensor TS-1", File.ReadAllText(catalog))
+
+                s.WidenCatalog()
+                s.Click(1105, 390, 3)   ' the device in the catalog tree, context menu
+                s.Click(1034, 402)      ' Delete
+                Assert.False(File.Exists(copied))
+                Assert.DoesNotContain("Test Sensor TS-1", File.ReadAllText(catalog))
+
+                File.WriteAllText(iodd, File.ReadAllText(iodd).Replace("A sensor for the test", "A changed sensor"))
+                Import(s, iodd)
+                Assert.NotNull(s.WaitForWindow("^OK$"))    ' the program's import error message
+                s.XDoTool("key Return")
+                Assert.False(File.Exists(copied))
+                Assert.True(s.AppRunning)
+            Finally
+                Directory.Delete(dir, True)
+            End Try
+        End Using
+    End Sub
+
+    Private Shared Sub ChangeLogin(s As GuiSession, password As String)
+        s.Click(88, 14)     ' Options
+        s.Click(138, 68)    ' Change login
+        Assert.NotNull(s.WaitForWindow("^Log In$"))
+        s.Click(601, 349)   ' Maintenance
+        s.Click(635, 425)   ' Password
+        s.XDoTool("type --delay 20 " & password)
+        s.XDoTool("key Return")
+    End Sub
+
+    <Fact>
+    Public Sub LoginChangeRefusesAWrongPasswordAndTakesTheRightOne()
+        Using s As New GuiSession
+            s.InstallDemoAndLogIn()
+            Assert.NotNull(s.WaitForWindow("^Operator$"))   ' the role in the toolbar
+
+            ChangeLogin(s, "wrong")
+            Assert.NotNull(s.WaitForWindow("^OK$"))    ' the wrong-password message
+            s.XDoTool("key Return")
+            s.Click(507, 469)   ' Cancel: the role stays
+            Assert.True(s.WaitForNoWindow("^Log In$"))
+            Assert.NotNull(s.WaitForWindow("^Operator$"))
+            Assert.Equal("", s.XDoTool("search --name ""^Maintenance$"""))
+
+            ChangeLogin(s, "maintain")                        ' the INI's Maintenance password
+            Assert.True(s.WaitForNoWindow("^Log In$"))
+            Assert.NotNull(s.WaitForWindow("^Maintenance$"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PCInterfaceDraggedOntoTheTopologyOpensItsPanel()
+        Using s As New GuiSession
+            s.InstallDemoAndLogIn()
+            s.WidenCatalog()
+            s.Drag(1094, 230, 102, 395)     ' ELNERO USB IO-Link Master onto the empty topology
+            Assert.NotNull(s.WaitForWindow("^Search interfaces$"))  ' the master's panel
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LanguageGermanRelabelsTheMainWindow()
+        Using s As New GuiSession
+            s.InstallDemoAndLogIn()
+            s.Click(88, 14)                 ' Options
+            s.Hover(126, 39)                ' Language
+            s.Hover(365, 39)
+            s.Click(393, 63)                ' German
+            Assert.NotNull(s.WaitForWindow("^Katalog$"))
+            Assert.NotNull(s.WaitForWindow("^Topologie$"))
+            Assert.NotNull(s.WaitForWindow("^Bediener$"))
+        End Using
+    End Sub
+
+End Class
