@@ -7,7 +7,7 @@ Imports JalvoLix
 Public Class MainWindowJobTests
 
     ''' <summary>A device description of the test's own, stamped by the program's own stamp writer.</summary>
-    Private Shared Function WriteIODD(dir As String) As String
+    Friend Shared Function WriteIODD(dir As String) As String
         Dim src = Path.Combine(dir, "src.xml"), iodd = Path.Combine(dir, "Test-Sensor-20200101-IODD1.0.1.xml")
         File.WriteAllText(src, "<?xml version=""1.0"" encoding=""utf-8""?>
 <IODevice xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns=""http://www.io-link.com/IODD/2009/11"">
@@ -23,6 +23,12 @@ Public Class MainWindowJobTests
         </DeviceVariant>
       </DeviceVariantCollection>
     </DeviceIdentity>
+    <DeviceFunction>
+      <VariableCollection>
+        <StdVariableRef id=""V_VendorName"" />
+        <StdVariableRef id=""V_ProductName"" />
+      </VariableCollection>
+    </DeviceFunction>
   </ProfileBody>
   <Stamp crc=""""><Checker name=""x"" version=""V1"" /></Stamp>
   <CommNetworkProfile xsi:type=""IOLinkCommNetworkProfileT"" iolinkRevision=""V1.0"">

@@ -87,4 +87,20 @@ Public Class ProjectJobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub DeviceDescriptionReadsWithTheShippedStandardDefinitions()
+        Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-read-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Try
+            modCommon.TempPath = Path.Combine(dir, "temp")
+            Dim dev As New clsDevice
+            Assert.Equal(clsErr.Code.ok, dev.IODDRead(MainWindowJobTests.WriteIODD(dir)).Code)
+            Dim v = dev.GetVariable("V_ProductName")
+            Assert.Equal(18, CInt(v.index))
+            Assert.Equal("Product name", dev.GetText(v.Name.textId))
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
 End Class
