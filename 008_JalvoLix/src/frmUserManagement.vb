@@ -30,16 +30,16 @@ Public Class frmUserManagement
     End Sub
 
     Private Sub cmdExit0_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExit0.Click
-        Hide()
+        Close()
     End Sub
     Private Sub cmdExit1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExit1.Click
-        Hide()
+        Close()
     End Sub
     Private Sub cmdExit2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExit2.Click
-        Hide()
+        Close()
     End Sub
     Private Sub cmdExit3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExit3.Click
-        Hide()
+        Close()
     End Sub
 
     Private Sub cmdQuit0_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdQuit0.Click
@@ -78,7 +78,7 @@ Public Class frmUserManagement
         INI.DTini.PW_Time = UpDownTime.Value
         'write ini file
         INI.Write_Ini()
-        Hide()
+        Close()
     End Sub
 
     Private Sub cbPwHide1_CheckedChanged_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbPwHide1.CheckedChanged
