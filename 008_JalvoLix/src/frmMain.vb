@@ -578,7 +578,8 @@ Partial Public Class frmMain
 
     Private Sub TSM_Exit_Click(sender As Object, e As EventArgs) Handles TSM_Exit.Click
         If Beenden() Then
-            ' Application.Exit raises FormClosing, so Beenden runs again before End.
+            ' Application.Exit raises FormClosing; Beenden has run already, so it is not asked again.
+            RemoveHandler Me.FormClosing, AddressOf frmMain_FormClosing
             Application.Exit()
             End
         End If
