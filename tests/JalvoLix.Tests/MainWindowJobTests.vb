@@ -123,6 +123,35 @@ Public Class MainWindowJobTests
     End Sub
 
     <Fact>
+    Public Sub ExitAsksToSaveOnceAndSaveAsRefusesADeviceDescriptionName()
+        Using s As New GuiSession
+            s.InstallDemoAndLogIn()
+            s.Click(28, 14)     ' File
+            s.Click(83, 134)    ' Properties
+            s.Click(588, 94)    ' Project name
+            s.XDoTool("type --delay 20 ""My Plant""")
+            s.Click(28, 14)
+            s.Click(60, 163)    ' Exit
+            Assert.NotNull(s.WaitForWindow("^Yes$"))    ' Save the project?
+            s.XDoTool("key Return")
+            Assert.NotNull(s.WaitForWindow("^Save project$"))
+            s.XDoTool("key ctrl+a")
+            s.XDoTool("type --delay 20 Plant-IODD1.0.1.xml")
+            s.XDoTool("key Return")
+            Assert.NotNull(s.WaitForWindow("^OK$"))     ' the name is reserved for device descriptions
+            s.XDoTool("key Return")
+            Assert.NotNull(s.WaitForWindow("^Yes$"))    ' Exit without saving?
+            s.XDoTool("key Return")
+            For i = 1 To 40
+                If Not s.AppRunning Then Exit For
+                System.Threading.Thread.Sleep(250)
+            Next
+            Assert.False(s.AppRunning)
+            Assert.Empty(Directory.GetFiles(Path.Combine(s.AppDir, "Projects")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PCInterfaceDraggedOntoTheTopologyOpensItsPanel()
         Using s As New GuiSession
             s.InstallDemoAndLogIn()

@@ -20,6 +20,30 @@ Public Class ProjectJobTests
     End Sub
 
     <Fact>
+    Public Sub UserManagementKeepsThePasswordsAndValidityTimeInTheIni()
+        Dim iniFile = Path.Combine(Path.GetDirectoryName(GetType(ClsIni).Assembly.Location), "IO-Link Device Tool INI.xml")
+        Dim f As New frmUserManagement
+        Try
+            f.init()
+            f.tbPw1.Text = "op1" : f.tbPwW1.Text = "op1"
+            f.tbPw2.Text = "mt2" : f.tbPwW2.Text = "mt2"
+            f.tbPw3.Text = "sp3" : f.tbPwW3.Text = "sp3"
+            f.UpDownTime.Value = 5
+            f.Show()
+            f.cmdQuit0.PerformClick()
+            Assert.False(f.Visible)
+
+            Dim back As New ClsIni
+            back.Read_Ini()
+            Assert.Equal({"op1", "mt2", "sp3"}, {back.DTini.PW_ObserverRole, back.DTini.PW_MaintenanceRole, back.DTini.PW_SpecialistRole})
+            Assert.Equal(5L, back.DTini.PW_Time)
+        Finally
+            f.Dispose()
+            File.Delete(iniFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub StampCheckAcceptsTheWrittenStampAndRefusesAChangedFile()
         Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-crc-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
@@ -82,6 +106,35 @@ Public Class ProjectJobTests
             Assert.Equal("335", back.CatalogInfo.VendorId)
             Assert.Equal("COM3", back.Config.SerialNumber)
             Assert.Single(modCommon.Project.Devices)
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ProjectPropertiesEditedInThePanelAreShownAgainAfterReopening()
+        Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-prop-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Try
+            Dim file = Path.Combine(dir, "MyProject_001.xml")
+            ' The panel's boxes write into the project (not opened, so the main window's menu,
+            ' absent here, is not updated); the open change record is the last one.
+            modCommon.Project = New clsProject With {.ProjectRelatedPath = file, .Changes = {New clsProject.s_Change}}
+            Using panel As New ucProjectProperties
+                panel.tb_ProjectName.Text = "My Plant"
+                panel.tb_Description.Text = "Line 4 sensors"
+                panel.tb_c_Author.Text = "Rev"
+            End Using
+            modCommon.Project.WriteProjectFile()
+
+            modCommon.Project = New clsProject
+            Assert.Equal(0, modCommon.Project.LoadProjectFile(file))
+            Using panel As New ucProjectProperties
+                panel.Open()
+                Assert.Equal("My Plant", panel.tb_ProjectName.Text)
+                Assert.Equal("Line 4 sensors", panel.tb_Description.Text)
+                Assert.Equal("Rev", panel.tb_c_Author.Text)
+            End Using
         Finally
             Directory.Delete(dir, True)
         End Try

@@ -17,6 +17,18 @@ Public Class StartTests
             Assert.NotNull(s.WaitForWindow("^Catalog$"))
             Assert.NotNull(s.WaitForWindow("^Topology$"))
             Assert.True(s.AppRunning)
+
+            ' Help > Info: the splash in click mode, with the version (demo) and the build date,
+            ' stays past the start's 2 s until it is clicked.
+            s.Click(211, 14)
+            s.Click(238, 68)
+            Assert.NotNull(s.WaitForWindow("^frmStart1$"))
+            Assert.NotNull(s.WaitForWindow("^1\.0\.0   demo$"))
+            Assert.NotNull(s.WaitForWindow("^20[0-9][0-9]-[0-9]+-[0-9]+$"))
+            System.Threading.Thread.Sleep(2500)
+            Assert.NotEqual("", s.XDoTool("search --name ""^frmStart1$"""))
+            s.Click(467, 291)
+            Assert.True(s.WaitForNoWindow("^frmStart1$"))
         End Using
     End Sub
 
