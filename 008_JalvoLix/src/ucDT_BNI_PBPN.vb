@@ -67,7 +67,7 @@ Public Class ucDT_BNI_PBPN
         Texts.SetLanguage(Name, Me)
     End Sub
 
-    Private Sub TabControl1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TabControl1.SelectedIndexChanged
+    Protected Overridable Sub TabControl1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TabControl1.SelectedIndexChanged
         frmMain.vDT_PBPN_SelectedTab = TabControl1.SelectedTab.Name
     End Sub
 End Class
