@@ -407,16 +407,7 @@ Partial Public Class clsIODI
                 Threading.Thread.Sleep(20)
             Next
             If Not ReadVariable_Flag Then Return iIODI.eIODIError.timeout
-            If ReadVariable_IOLEC <> 0 And Subindex = 0 Then
-                IVs.PutInstanceReadError(ReadVariable_IOLEC)
-            ElseIf ReadVariable_IOLEC <> 0 Then
-                IVs(Subindex).State = e_VariableState.readerror
-                IVs(Subindex).Err = ReadVariable_IOLEC
-            ElseIf Subindex = 0 Then
-                IVs.PutInstanceBytes(ReadVariable_Data)
-            Else
-                IVs(Subindex).PutBytes(ReadVariable_Data)
-            End If
+            IVs.PutReadResult(Subindex, ReadVariable_IOLEC <> 0, ReadVariable_IOLEC, ReadVariable_Data)
         End If
         ItemValue.value = If(IVs(Subindex).Value, "")
         ItemValue.state = IVs(Subindex).State

@@ -280,16 +280,7 @@ Partial Public Class clsUpDownload
     ''' </summary>
     Private Sub Upload1(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef data() As Byte, ByRef IOL_ErrorCode As UInt16, ByRef err As CI.eError)
         Dim IVs As clsVariableInstanceValue = vD.VariableInstance(Index).Value
-        If (err <> CI.eError.no_error Or IOL_ErrorCode <> 0) And subindex = 0 Then
-            IVs.PutInstanceReadError(IOL_ErrorCode)
-        ElseIf err <> CI.eError.no_error Or IOL_ErrorCode <> 0 Then
-            IVs(subindex).State = e_VariableState.readerror
-            IVs(subindex).Err = IOL_ErrorCode
-        ElseIf subindex = 0 Then
-            IVs.PutInstanceBytes(data)
-        Else
-            IVs(subindex).PutBytes(data)
-        End If
+        IVs.PutReadResult(subindex, err <> CI.eError.no_error Or IOL_ErrorCode <> 0, IOL_ErrorCode, data)
         SyncFlag = If(err = CI.eError.no_error, eErr.ok, eErr.TimeOut)
     End Sub
 

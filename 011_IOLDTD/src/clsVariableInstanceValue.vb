@@ -284,6 +284,23 @@ Partial Public Class clsVariableInstanceValue
     End Sub
 
     ''' <summary>
+    ''' Stores what a read returned, for the whole value (subindex 0) or one item: the device's error
+    ''' code when the read failed, else the bytes.
+    ''' </summary>
+    Public Sub PutReadResult(ByVal subindex As Integer, ByVal Failed As Boolean, ByVal IOL_ErrorCode As UShort, ByRef data() As Byte)
+        If Failed And subindex = 0 Then
+            PutInstanceReadError(IOL_ErrorCode)
+        ElseIf Failed Then
+            vInstanceItemValue(subindex).State = e_VariableState.readerror
+            vInstanceItemValue(subindex).Err = IOL_ErrorCode
+        ElseIf subindex = 0 Then
+            PutInstanceBytes(data)
+        Else
+            vInstanceItemValue(subindex).PutBytes(data)
+        End If
+    End Sub
+
+    ''' <summary>
     ''' The bytes of the whole value: a simple value's own, or for records and arrays each item
     ''' put at its bit offset into a buffer of the datatype's bit length (empty items stay zero).
     ''' </summary>
