@@ -840,12 +840,12 @@ Public Class clsCI_UDP_Comm
     End Function
 
     ''' <summary>
-    ''' SETCOMMAND: [5] command, [6] cycle time code.
+    ''' SETCOMMAND: [5] cycle time code, [6] command (as in JalvoLix's set-mode telegram).
     ''' </summary>
     Public Function IOL_SetCommandReq(Port As UInteger, Command As IOLDT_CI.CI.eCommand, CycleTime As UInteger, d As IOLDT_CI.CI.IOL_SetCommandCon) As IOLDT_CI.CI.eError
         d_IOL_SetCommandCon = d
         Dim Code As Byte = (New IOLDT_CI.CI.clsPortMode).GetCycleTimeCode(CInt(CycleTime))
-        Return PrepareRetry(New Byte() {7, 0, 2, &H1, CByte(Port), CByte(Command), Code}, Port, cRetries)
+        Return PrepareRetry(New Byte() {7, 0, 2, &H1, CByte(Port), Code, CByte(Command)}, Port, cRetries)
     End Function
 
     ''' <summary>

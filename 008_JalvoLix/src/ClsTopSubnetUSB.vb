@@ -144,7 +144,7 @@ Public Class ClsTopSubnetUSB
                     myUSBPort = New CUSBPort()
                     Master.Add(0, dev)
                     myUSBPort.themaster = dev
-                    If Mid(.Config.SerialNumber, 1, 3) = "COM" Then
+                    If Mid(.Config.SerialNumber, 1, 3) = "COM" OrElse SerialPort.GetPortNames.Contains(.Config.SerialNumber) Then
                         myUSBPort.isVirtualComPort = True
                     Else
                         myUSBPort.isVirtualComPort = False
@@ -211,16 +211,16 @@ Public Class ClsTopSubnetUSB
         ComPort.BaudRate = myUSBPort.Baudrate
         ComPort.DataBits = 8
         ComPort.Parity = Parity.None
-        ComPort.ParityReplace = 63
+        Try : ComPort.ParityReplace = 63 : Catch ex As NotImplementedException : End Try ' Mono has no setter; the default stays
         ComPort.StopBits = StopBits.One
         ComPort.Handshake = Handshake.None
         ComPort.ReadBufferSize = 4096
         ComPort.ReadTimeout = -1
-        ComPort.ReceivedBytesThreshold = 1
+        Try : ComPort.ReceivedBytesThreshold = 1 : Catch ex As NotImplementedException : End Try
         ComPort.RtsEnable = False
         ComPort.WriteBufferSize = 200
         ComPort.WriteTimeout = -1
-        ComPort.DiscardNull = False
+        Try : ComPort.DiscardNull = False : Catch ex As NotImplementedException : End Try
         ComPort.DtrEnable = False
         myUSBPort.DeviceOpened = True
         ComPort.Close()

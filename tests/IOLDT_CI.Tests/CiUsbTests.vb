@@ -114,36 +114,36 @@ End Class
 Public Class CiUsbSerialTests
     <Fact>
     Public Sub SerialMaster_MasterInfoIsduReadWrite_OverThePort()
-        Dim master As New PtyMaster
-        master.Store("1/16") = System.Text.Encoding.ASCII.GetBytes("ACME")
-        Dim lli As CI_LLI = New IOLDT_CIUSB.clsLLI_USB(Nothing, Nothing)
-        Dim usb As New IOLDT_CIUSB.clsCI_USB(master.PortName, 0, lli, "V2")
-        Dim connectErr As CI.eError = CI.eError.Loading
-        usb.IOL_ConnectReq(master.PortName, 921600, 3, Sub(ByRef e As CI.eError) connectErr = e, Nothing, Nothing)
-        Assert.Equal(CI.eError.success, connectErr)
-        Assert.True(usb.IOL_IsConnected())
+        Dim port As String = StandIn.PortName(1)
+        Using master As New StandIn("--pty", port, "1:0x7FFE:0x000001")
+            Dim lli As CI_LLI = New IOLDT_CIUSB.clsLLI_USB(Nothing, Nothing)
+            Dim usb As New IOLDT_CIUSB.clsCI_USB(port, 0, lli, "V2")
+            Dim connectErr As CI.eError = CI.eError.Loading
+            usb.IOL_ConnectReq(port, 921600, 3, Sub(ByRef e As CI.eError) connectErr = e, Nothing, Nothing)
+            Assert.Equal(CI.eError.success, connectErr)
+            Assert.True(usb.IOL_IsConnected())
 
-        Dim answers As New Concurrent.BlockingCollection(Of String)
-        usb.IOL_GetMasterInfoReq(Sub(ByRef mi As CI_LLI.clsMasterInfo, ByRef e As CI.eError) answers.Add(mi.VendorId & " " & mi.DeviceId & " " & mi.RevisionFirmware))
-        Dim rc As CI.IOL_ReadCon = Sub(p As UInteger, i As Integer, s As Integer, ByRef d() As Byte, ByRef code As UShort, ByRef e As CI.eError) _
-            answers.Add(System.Text.Encoding.ASCII.GetString(d) & ":" & Hex(code))
-        Dim Answer = Function() As String
-                         Dim a As String = Nothing
-                         Return If(answers.TryTake(a, 3000), a, "no answer")
-                     End Function
-        ' A master of type SE that reports device 0 is device 0x000001.
-        Assert.Equal("0x014F 0x000001 1.2.0", Answer())
-        usb.IOL_ReadReq(1, 16, 0, rc)
-        Assert.Equal("ACME:0", Answer())
-        usb.IOL_ReadReq(1, 24, 0, rc)
-        Assert.Equal(":8011", Answer())
-        ' The 5-byte write confirmation is taken at once, not after the next telegram.
-        Dim w() As Byte = System.Text.Encoding.ASCII.GetBytes("AB")
-        usb.IOL_WriteReq(1, 24, 0, w, Sub(p As UInteger, i As Integer, s As Integer, ByRef code As UShort, ByRef e As CI.eError) answers.Add("written " & Hex(code)))
-        Assert.Equal("written 0", Answer())
-        usb.IOL_ReadReq(1, 24, 0, rc)
-        Assert.Equal("AB:0", Answer())
-        usb.IOL_DisconnectReq()
-        Assert.False(usb.IOL_IsConnected())
+            Dim answers As New Concurrent.BlockingCollection(Of String)
+            usb.IOL_GetMasterInfoReq(Sub(ByRef mi As CI_LLI.clsMasterInfo, ByRef e As CI.eError) answers.Add(mi.VendorId & " " & mi.DeviceId & " " & mi.RevisionFirmware))
+            Dim rc As CI.IOL_ReadCon = Sub(p As UInteger, i As Integer, s As Integer, ByRef d() As Byte, ByRef code As UShort, ByRef e As CI.eError) _
+                answers.Add(System.Text.Encoding.ASCII.GetString(d) & ":" & Hex(code))
+            Dim Answer = Function() As String
+                             Dim a As String = Nothing
+                             Return If(answers.TryTake(a, 3000), a, "no answer")
+                         End Function
+            Assert.Equal("0x7FFF 0x000043 1.3.0", Answer())
+            usb.IOL_ReadReq(1, 16, 0, rc)
+            Assert.Equal("Vendor 0x7FFE:0", Answer())
+            usb.IOL_ReadReq(1, 24, 0, rc)
+            Assert.Equal(":8011", Answer())
+            ' The 5-byte write confirmation is taken at once, not after the next telegram.
+            Dim w() As Byte = System.Text.Encoding.ASCII.GetBytes("AB")
+            usb.IOL_WriteReq(1, 24, 0, w, Sub(p As UInteger, i As Integer, s As Integer, ByRef code As UShort, ByRef e As CI.eError) answers.Add("written " & Hex(code)))
+            Assert.Equal("written 0", Answer())
+            usb.IOL_ReadReq(1, 24, 0, rc)
+            Assert.Equal("AB:0", Answer())
+            usb.IOL_DisconnectReq()
+            Assert.False(usb.IOL_IsConnected())
+        End Using
     End Sub
 End Class

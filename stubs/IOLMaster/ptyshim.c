@@ -1,6 +1,7 @@
-/* Test helper: a pseudo-terminal has no modem lines, and Mono's SerialPort fails when it sets
-   DTR/RTS (TIOCM* ioctls). Preloaded into the test host, this answers those calls as a serial
-   port without lines would and passes every other ioctl on. */
+/* Stand-in helper, preloaded into a program that opens the stand-in's pseudo-terminal with
+   Mono's SerialPort: a pty has no modem lines, and Mono's SerialPort fails when it sets DTR/RTS
+   (TIOCM* ioctls). This answers those calls as a serial port without lines would and passes
+   every other ioctl on. */
 #define _GNU_SOURCE
 #include <dlfcn.h>
 #include <stdarg.h>

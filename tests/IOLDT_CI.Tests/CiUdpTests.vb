@@ -1,0 +1,54 @@
+''' <summary>
+''' IOLDT_CIUDP against the master stand-in on a loopback address of its own: the scan finds it,
+''' the CI goes online, reads its master info and a device's parameters; no master gives the
+''' connect timeout. The tool side listens on UDP port 2000 (one clsLLI_UDP for the process).
+''' </summary>
+Public Class CiUdpTests
+    Private Shared ReadOnly Lli As New Lazy(Of IOLDT_CIUDP.clsLLI_UDP)(
+        Function()
+            Dim l As New IOLDT_CIUDP.clsLLI_UDP
+            l.Open()
+            Return l
+        End Function)
+
+    <Fact>
+    Public Sub Scan_FindsTheMaster_CiGoesOnlineAndReadsTheDevice()
+        Using master As New StandIn("--udp", "127.0.0.2", "1:0x7FFE:0x000001")
+            Dim found As New Concurrent.BlockingCollection(Of CI_LLI.clsMasterDiscoveryList)
+            Lli.Value.LLI_MasterDiscoveryGetReq("127.0.0.2", New CI_LLI.clsMasterDiscoveryList, Sub(l As CI_LLI.clsMasterDiscoveryList) found.Add(l))
+            Dim list As CI_LLI.clsMasterDiscoveryList = Nothing
+            Assert.True(found.TryTake(list, 5000))
+            Dim m As CI_LLI.clsMasterDiscoveryGet = Assert.Single(list.MasterDiscoveryGet)
+            Assert.Equal({"127.0.0.2", "0x7FFF", "0x000042", "1.3.0"}, {m.IPAddress, m.VendorID, m.DeviceID, m.Version})
+
+            Dim udp As New IOLDT_CIUDP.clsCI_UDP(m.IPAddress, CType(Lli.Value, CI_LLI), "V3")
+            Dim answers As New Concurrent.BlockingCollection(Of String)
+            Dim Answer = Function() As String
+                             Dim a As String = Nothing
+                             Return If(answers.TryTake(a, 3000), a, "no answer")
+                         End Function
+            udp.IOL_ConnectReq(m.IPAddress, 0, 3, Sub(ByRef e As CI.eError) answers.Add("connect " & CInt(e)), Nothing, Nothing)
+            Assert.Equal("connect 0", Answer())
+            udp.IOL_GetMasterInfoReq(Sub(ByRef mi As CI_LLI.clsMasterInfo, ByRef e As CI.eError) answers.Add(mi.VendorId & " " & mi.DeviceId & " " & mi.MasterConfigState))
+            Assert.Equal("0x7FFF 0x000042 32", Answer())
+            Dim rc As CI.IOL_ReadCon = Sub(p As UInteger, i As Integer, s As Integer, ByRef d() As Byte, ByRef code As UShort, ByRef e As CI.eError) _
+                answers.Add(BitConverter.ToString(d) & ":" & Hex(code))
+            udp.IOL_ReadReq(1, 0, 0, rc)
+            Assert.Equal("00-00-14-00-11-10-08-7F-FE-00-00-01-00-00-00-00:0", Answer())
+            udp.IOL_ReadReq(1, 24, 0, rc)
+            Assert.Equal(":8011", Answer())
+            udp.IOL_DisconnectReq()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Connect_NoMasterAtTheAddress_TimesOut()
+        Dim udp As New IOLDT_CIUDP.clsCI_UDP("127.0.0.3", CType(Lli.Value, CI_LLI), "V3")
+        Dim result As New Concurrent.BlockingCollection(Of CI.eError)
+        udp.IOL_ConnectReq("127.0.0.3", 0, 3, Sub(ByRef e As CI.eError) result.Add(e), Sub(ByRef e As CI.eError) result.Add(e), Nothing)
+        Dim err As CI.eError
+        Assert.True(result.TryTake(err, 8000))
+        Assert.Equal(CI.eError.timeout, err)
+        Assert.False(udp.IOL_IsConnected())
+    End Sub
+End Class

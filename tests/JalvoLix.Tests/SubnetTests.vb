@@ -1,0 +1,51 @@
+Imports JalvoLix
+
+''' <summary>
+''' JalvoLix's master subnets (UDP: ClsTopSubnetTCP, serial: ClsTopSubnetUSB) against the master
+''' stand-in: the master reads the identity of the device on a port from its index 0.
+''' </summary>
+Public Class SubnetTests
+
+    ''' <summary>A project with one master below one CPU, reached under SerialNumber.</summary>
+    Private Shared Function MasterOn(ByVal subnet As ClsTopSubnet, ByVal SerialNumber As String) As ClsTopMasterUSB
+        Dim T As New clsProject
+        Dim D As New clsProject.s_Device
+        D.Path.Name = "CPU" : D.Config.SerialNumber = SerialNumber
+        T.Devices = {D}
+        subnet.InitializeTopology(T, New ClsTopCPU With {.Name = "CPU"}, D)
+        Return CType(subnet.GetDevice(Nothing), ClsTopMasterUSB)
+    End Function
+
+    <Fact>
+    Public Sub UdpMaster_ReadsTheDeviceIdentity_MissingIndexGivesTheError()
+        Using New StandIn("--udp", "127.0.0.4", "2:0x7FFE:0x000102")
+            Dim subnet As New ClsTopSubnetTCP
+            Dim m As ClsTopMasterUSB = MasterOn(subnet, "127.0.0.4")
+            Try
+                Assert.True(m.GoOnline())
+                Dim c As clsProject.s_Device.s_IOL_Master_Ports = m.GetConfig(2)
+                Assert.Equal({"32766", "258", "2000"}, {c.Pin4.VendorID, c.Pin4.DeviceID, c.Pin4.MinCycleTime})
+                Assert.Null(m.ReadParameter(2, 24, 0))
+                Assert.Equal(ClsIIolinkCommunication.eIOL_Error.IOL_ERROR_INDEX_NOT_AVAILABLE, m.LastComError)
+            Finally
+                subnet.GoOffline("127.0.0.4")
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SerialMaster_OnAPortNameTheSystemLists_ReadsTheDeviceIdentity()
+        Dim port As String = StandIn.PortName(4)
+        Using New StandIn("--pty", port, "0:0x7FFE:0x000103")
+            Dim subnet As New ClsTopSubnetUSB
+            Dim m As ClsTopMasterUSB = MasterOn(subnet, port)
+            Try
+                Assert.True(m.GoOnline())
+                Dim c As clsProject.s_Device.s_IOL_Master_Ports = m.GetConfig(0)
+                Assert.Equal({"32766", "259"}, {c.Pin4.VendorID, c.Pin4.DeviceID})
+            Finally
+                subnet.GoOffline(port)
+            End Try
+        End Using
+    End Sub
+End Class
