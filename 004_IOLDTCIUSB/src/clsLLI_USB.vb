@@ -187,8 +187,16 @@ Public Class clsLLI_USB
         ' with the "USB\VID_2843" prefix that match no catalog name are listed as not supported.
         ' The confirmation is called once, after all devices are checked.
         LLI_MasterDiscoveryGetCon = d
-        Dim objQuery As New ManagementClass("Win32_PnPEntity")
-        Dim objCol As ManagementObjectCollection = objQuery.GetInstances
+        Dim objCol As ManagementObjectCollection
+        Try
+            Dim objQuery As New ManagementClass("Win32_PnPEntity")
+            objCol = objQuery.GetInstances
+        Catch ex As Exception
+            ' No WMI here (Mono): the ports the system lists are asked instead.
+            ProbeSerialPorts(IOLMasters)
+            d(IOLMasters)
+            Exit Sub
+        End Try
 
         For Each p As ManagementObject In objCol
             Dim _Name As String = ""
@@ -403,6 +411,48 @@ Public Class clsLLI_USB
         Next
         d(IOLMasters)
     End Sub
+    ''' <summary>
+    ''' Without WMI: opens each port SerialPort.GetPortNames lists (one already open is asked over
+    ''' its connection) and keeps those whose master-info answer is a serial master of the catalog.
+    ''' </summary>
+    Private Sub ProbeSerialPorts(ByRef IOLMasters As IOLDT_CI.CI_LLI.clsMasterDiscoveryList)
+        For Each port As String In System.IO.Ports.SerialPort.GetPortNames
+            Dim _err As IOLDT_CI.CI.eError = LLI_Connect(port, 0, "V2", AddressOf Receive, AddressOf Disconnect)
+            If _err <> IOLDT_CI.CI.eError.success And _err <> IOLDT_CI.CI.eError.errPortInUse Then
+                LLI_Disconnect(port)
+                Continue For
+            End If
+            vMasterInfoCR = ""
+            LLI_GetMasterInfoReq(port, AddressOf LLI_MasterDiscoveryGetReq1)
+            For j As Integer = 0 To 10
+                System.Threading.Thread.Sleep(20)
+                If vMasterInfoCR = port Then Exit For
+            Next
+            If _err = IOLDT_CI.CI.eError.success Then LLI_Disconnect(port)
+            If vMasterInfoCR <> port Then
+                LLI_GetMasterInfoCon = Nothing ' no answer: the next port gets the slot at once
+                Continue For
+            End If
+            vMasterInfoCR = ""
+            Dim masterMCTG As IOLDT_MC.clsMasterType = MCTG_BL.GetMasterType(vMasterInfo.VendorId, vMasterInfo.DeviceId)
+            If IsNothing(masterMCTG) OrElse masterMCTG.FieldbusInterface.type <> IOLDT_C.modCommNetProfile.eFBCommNetProfile.SerialComLayer Then Continue For
+            ReDim Preserve IOLMasters.MasterDiscoveryGet(IOLMasters.MasterDiscoveryGet.Length)
+            IOLMasters.MasterDiscoveryGet(IOLMasters.MasterDiscoveryGet.Length - 1) = New IOLDT_CI.CI_LLI.clsMasterDiscoveryGet
+            With IOLMasters.MasterDiscoveryGet(IOLMasters.MasterDiscoveryGet.Length - 1)
+                .UniqueDeviceIdentifier = port
+                .SerialNumber = IOLDT_C.modCommon.GetFile(port)
+                .ProductName = masterMCTG.GetDeviceName
+                .COMPort = port
+                .IPAddress = port
+                .VendorID = vMasterInfo.VendorId
+                .DeviceID = vMasterInfo.DeviceId
+                .Version = vMasterInfo.RevisionFirmware
+                .IOStackRevision = vMasterInfo.RevisionIOLStack
+                .MasterConfigStatus = vMasterInfo.MasterConfigState
+            End With
+        Next
+    End Sub
+
     ''' <summary>
     ''' Adds an entry without opening the port; a name without "COM" gives an empty port and IP
     ''' address.

@@ -113,11 +113,18 @@ End Class
 
 Public Class CiUsbSerialTests
     <Fact>
-    Public Sub SerialMaster_MasterInfoIsduReadWrite_OverThePort()
+    Public Sub SerialMaster_FoundByTheScan_MasterInfoIsduReadWrite_OverThePort()
         Dim port As String = StandIn.PortName(1)
         Using master As New StandIn("--pty", port, "1:0x7FFE:0x000001")
-            Dim lli As CI_LLI = New IOLDT_CIUSB.clsLLI_USB(Nothing, Nothing)
-            Dim usb As New IOLDT_CIUSB.clsCI_USB(port, 0, lli, "V2")
+            ' Without WMI the scan asks the ports the system lists and keeps the catalog's masters.
+            Dim MC As New IOLDT_MC.clsMasterCatalog(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Devices", "Master"), IOLDT_C.clsText.e_Language.en)
+            Dim lli As CI_LLI = New IOLDT_CIUSB.clsLLI_USB(MC, MC)
+            Dim found As CI_LLI.clsMasterDiscoveryList = Nothing
+            lli.LLI_MasterDiscoveryGetReq("", New CI_LLI.clsMasterDiscoveryList, Sub(l As CI_LLI.clsMasterDiscoveryList) found = l)
+            Dim m As CI_LLI.clsMasterDiscoveryGet = Assert.Single(found.MasterDiscoveryGet, Function(f) f.COMPort = port)
+            Assert.Equal({"0x7FFF", "0x000043", "IOLDT USB Master 4 Port"}, {m.VendorID, m.DeviceID, m.ProductName})
+
+            Dim usb As New IOLDT_CIUSB.clsCI_USB(port, 0, lli, MC.GetMasterType(m.VendorID, m.DeviceID).FieldbusInterface.MasterToolCommunication.revision)
             Dim connectErr As CI.eError = CI.eError.Loading
             usb.IOL_ConnectReq(port, 921600, 3, Sub(ByRef e As CI.eError) connectErr = e, Nothing, Nothing)
             Assert.Equal(CI.eError.success, connectErr)

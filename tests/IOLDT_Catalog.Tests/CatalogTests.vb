@@ -161,13 +161,14 @@ Public Class CatalogTests
 
         Dim Cat As New clsMasterCatalog(Repo, clsText.e_Language.de)
         Dim BL As MasterCatalogBLInterface = Cat
-        Assert.Single(BL.MasterTypes)
+        Assert.Equal(2, BL.MasterTypes.Length)
         Dim M As clsMasterType = BL.GetMasterType("0x7FFF", "0x000042")
         Assert.Same(M, BL.GetMasterType("M_0"))
         Assert.Equal(clsMasterType.eMasterToolCommunicationType.ELNERO_UDP, M.FieldbusInterface.MasterToolCommunication.type)
         Assert.Equal({0, 1, 2, 3}, M.IOModules.Single.IOModuleType.IOChannels.Select(Function(C) C.id).ToArray)
         Assert.Equal("IO-Link-Master mit 4 Ports über UDP", M.GetDeviceText)
-        Assert.Null(BL.GetMasterType("0x7FFF", "0x000043"))
+        Assert.Equal(clsMasterType.eMasterToolCommunicationType.ELNERO_USB, BL.GetMasterType("0x7FFF", "0x000043").FieldbusInterface.MasterToolCommunication.type)
+        Assert.Null(BL.GetMasterType("0x7FFF", "0x000044"))
 
         ' Import through the catalog UI into an empty repository, then delete.
         Dim Empty As String = NewFolder()
@@ -189,7 +190,7 @@ Public Class CatalogTests
         File.Copy(Path.Combine(DataDir("Master"), "IOLDT-BadHeader-20200101-IOLM1.3.xml"), Path.Combine(Repo, "IOLDT-BadHeader-20200101-IOLM1.3.xml"))
 
         Dim Cat As New clsMasterCatalog(Repo, clsText.e_Language.en)
-        Assert.Equal({"0x000042"}, Cat.MasterTypes.Select(Function(M) M.DeviceIdentity.deviceId).ToArray)
+        Assert.Equal({"0x000042", "0x000043"}, Cat.MasterTypes.Select(Function(M) M.DeviceIdentity.deviceId).ToArray)
         Assert.Null(Cat.GetMasterType("0x7FFE", "0x000043"))
     End Sub
 
