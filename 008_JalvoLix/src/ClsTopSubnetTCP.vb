@@ -152,16 +152,17 @@ Public Class ClsTopSubnetTCP
                 Next
             End If
         End If
-        If Me.InDataLength > 0 AndAlso m_Receive(0) < 5 Then
+        ' The telegram length is its first two bytes, low byte first.
+        Dim len As Integer = m_Receive(0) + 256 * m_Receive(1)
+        If Me.InDataLength > 0 AndAlso len < 5 Then
             Me.InDataLength = 0
         End If
-        If Me.InDataLength >= m_Receive(0) And Me.InDataLength > 0 Then
-            Dim t As Byte() = New Byte(m_Receive(0) - 1) {}
+        If Me.InDataLength >= len And Me.InDataLength > 0 Then
+            Dim t As Byte() = New Byte(len - 1) {}
 
-            For i = 0 To m_Receive(0) - 1
+            For i = 0 To len - 1
                 t(i) = m_Receive(i)
             Next
-            Dim len As Integer = m_Receive(0)
 
             For i = 0 To Me.InDataLength - len - 1
                 m_Receive(i) = m_Receive(i + len)

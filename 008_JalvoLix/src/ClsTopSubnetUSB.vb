@@ -97,7 +97,8 @@ Public Class ClsTopSubnetUSB
                                 ' Rest lesen
                                 '
                                 If myUSBPort.isVirtualComPort Then
-                                    ComPort.Read(myUSBPort.ReceiveBuffer, 5, myUSBPort.Length - 5)
+                                    ' a 5-byte telegram has no more bytes; a read of none would wait for the next byte under Mono
+                                    If myUSBPort.Length > 5 Then ComPort.Read(myUSBPort.ReceiveBuffer, 5, myUSBPort.Length - 5)
                                 Else
                                     lCount = FTDI.Read_Data_Bytes(myUSBPort.Handle, myUSBPort.ReceiveBuffer, 5, myUSBPort.Length - 5)
                                 End If

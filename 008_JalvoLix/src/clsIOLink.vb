@@ -184,7 +184,7 @@ Public Class ClsTHeader
         ' Length goes first, low byte then high byte, and counts the whole frame. With Length
         ' = 9 the loop below copies Data(0..3), giving 5 header bytes plus 4 data bytes.
         str = str + Chr(Length Mod 256)
-        str = str + Chr(Length / 256)
+        str = str + Chr(Length \ 256)
         str = str + Chr(Type)
         str = str + Chr(Command)
         str = str + Chr(Port)

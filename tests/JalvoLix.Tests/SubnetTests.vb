@@ -27,6 +27,13 @@ Public Class SubnetTests
                 Assert.Equal({"32766", "258", "2000"}, {c.Pin4.VendorID, c.Pin4.DeviceID, c.Pin4.MinCycleTime})
                 Assert.Null(m.ReadParameter(2, 24, 0))
                 Assert.Equal(ClsIIolinkCommunication.eIOL_Error.IOL_ERROR_INDEX_NOT_AVAILABLE, m.LastComError)
+                ' Telegrams of 128 bytes and more (a long parameter, the master's trace of it) keep
+                ' their length in two bytes.
+                m.IOLM_SetTraceFilter(TRACE_FRAME)
+                Dim v() As Byte = Enumerable.Range(0, 140).Select(Function(i) CByte(i)).ToArray
+                Assert.True(m.WriteParameter(2, 24, 0, v))
+                Assert.Contains("R: 95 00 02 03 02 18", m.ReadMessages())
+                Assert.Equal(v, m.ReadParameter(2, 24, 0))
             Finally
                 subnet.GoOffline("127.0.0.4")
             End Try
@@ -43,6 +50,8 @@ Public Class SubnetTests
                 Assert.True(m.GoOnline())
                 Dim c As clsProject.s_Device.s_IOL_Master_Ports = m.GetConfig(0)
                 Assert.Equal({"32766", "259"}, {c.Pin4.VendorID, c.Pin4.DeviceID})
+                Assert.True(m.WriteParameter(0, 24, 0, {1, 2}))
+                Assert.Equal(New Byte() {1, 2}, m.ReadParameter(0, 24, 0))
             Finally
                 subnet.GoOffline(port)
             End Try
