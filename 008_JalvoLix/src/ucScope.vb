@@ -36,38 +36,40 @@ Public Class ucScope
     Friend WithEvents tbA1min, tbA1max, tbA2min, tbA2max As TextBox
     Friend WithEvents Raster As PictureBox
     Friend lblChannel(3) As Label
+    Private pnlTop As New Panel With {.Dock = DockStyle.Top, .Height = 52}
 
     Public Sub New()
         Name = "ucScope"
+        ' The picture fills what the bar of buttons and the legend leave.
+        Raster = New PictureBox With {.Dock = DockStyle.Fill, .BackColor = Color.White, .BorderStyle = BorderStyle.FixedSingle,
+                                      .BackgroundImage = My.Resources.Raster, .BackgroundImageLayout = ImageLayout.Tile}
+        Controls.Add(Raster)
+        Controls.Add(pnlTop)
         cmdRun = NewButton(2, "Run")
         cmdPause = NewButton(68, "Pause")
         cmdHalt = NewButton(134, "Halt")
         cmdConfig = NewButton(210, "")
         cmdConfig.Width = 120
-        Controls.Add(New Label With {.Left = 340, .Top = 8, .Width = 20, .Text = "A1", .ForeColor = ChannelPens(0).Color})
-        Controls.Add(New Label With {.Left = 450, .Top = 8, .Width = 20, .Text = "A2", .ForeColor = ChannelPens(1).Color})
+        pnlTop.Controls.Add(New Label With {.Left = 340, .Top = 8, .Width = 20, .Text = "A1", .ForeColor = ChannelPens(0).Color})
+        pnlTop.Controls.Add(New Label With {.Left = 450, .Top = 8, .Width = 20, .Text = "A2", .ForeColor = ChannelPens(1).Color})
         tbA1min = NewBox(360) : tbA1max = NewBox(405) : tbA2min = NewBox(470) : tbA2max = NewBox(515)
         For i As Integer = 0 To 3
             lblChannel(i) = New Label With {.Left = 2 + i * 137, .Top = 34, .Width = 135, .Height = 16, .AutoEllipsis = True, .ForeColor = ChannelPens(i).Color}
-            Controls.Add(lblChannel(i))
+            pnlTop.Controls.Add(lblChannel(i))
         Next
-        Raster = New PictureBox With {.Left = 0, .Top = 52, .Width = 551, .Height = 264, .BackColor = Color.White, .BorderStyle = BorderStyle.FixedSingle,
-                                      .BackgroundImage = My.Resources.Raster, .BackgroundImageLayout = ImageLayout.Tile,
-                                      .Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right}
-        Controls.Add(Raster)
         Size = New Size(551, 316)
         ShowState()
     End Sub
 
     Private Function NewButton(ByVal x As Integer, ByVal text As String) As Button
         Dim b As New Button With {.Left = x, .Top = 2, .Width = 64, .Height = 26, .Text = text, .TextImageRelation = TextImageRelation.ImageBeforeText}
-        Controls.Add(b)
+        pnlTop.Controls.Add(b)
         Return b
     End Function
 
     Private Function NewBox(ByVal x As Integer) As TextBox
         Dim tb As New TextBox With {.Left = x, .Top = 5, .Width = 43}
-        Controls.Add(tb)
+        pnlTop.Controls.Add(tb)
         Return tb
     End Function
 

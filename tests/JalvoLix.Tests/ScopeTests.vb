@@ -32,6 +32,7 @@ Public Class ScopeTests
       <VariableCollection>
         <StdVariableRef id=""V_VendorName"" />
         <StdVariableRef id=""V_ProductName"" />
+        <Variable id=""V_Cam1"" index=""201"" accessRights=""rw"" defaultValue=""800""><Datatype xsi:type=""UIntegerT"" bitLength=""16"" /><Name textId=""TI_Cam1"" /></Variable>
       </VariableCollection>
       <ProcessDataCollection>
         <ProcessData id=""P_Data"">
@@ -140,6 +141,74 @@ Public Class ScopeTests
             panel.Dispose()
             Directory.Delete(dir, True)
         End Try
+    End Sub
+
+    Private Shared Function Distance(s As GuiSession) As String
+        Return s.XDoTool("search --name ""^Distance: "" getwindowname %@")
+    End Function
+
+    ''' <summary>
+    ''' The same in the running program (demo, simulation): the project opened, the sensor's panel
+    ''' online, Run with no channel is refused with a message; channels chosen in the dialog, Run
+    ''' shows the distance moving, Pause holds it, and Save writes the channels into the project.
+    ''' </summary>
+    <Fact>
+    Public Sub ScopeInTheRunningProgramRunsPausesAndSavesItsChannels()
+        Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-scopegui-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Using s As New GuiSession
+            Try
+                s.InstallDemoAndLogIn()
+                Dim iodd = Path.Combine(s.AppDir, "Devices", "IO-Link", "ELNERO-Distance-20200101-IODD1.0.1.xml")
+                File.Copy(WriteSensorIODD(dir), iodd)
+                Dim prj = Path.Combine(s.AppDir, "Projects", "Scope_001.xml")
+                WriteProject(iodd, prj)
+                s.Click(28, 14)     ' File
+                s.Click(65, 61)     ' Open
+                Assert.NotNull(s.WaitForWindow("^File name:$"))
+                s.XDoTool("type --delay 20 """ & prj & """")
+                s.XDoTool("key Return")
+                Assert.True(s.WaitForNoWindow("^File name:$"))
+                Threading.Thread.Sleep(2000)
+                s.Click(133, 113)   ' the sensor in the topology
+                s.Click(87, 42)     ' Online
+                Threading.Thread.Sleep(2000)
+                s.Click(494, 62)    ' Scope page
+                s.Click(297, 88)    ' Run
+                Assert.NotNull(s.WaitForWindow("^OK$"))     ' no channel chosen
+                s.XDoTool("key Return")
+                Assert.Equal("", Distance(s))
+
+                s.Click(562, 88)    ' Configure scope
+                Assert.NotNull(s.WaitForWindow("^Analog 1$"))
+                s.Click(614, 347)
+                s.XDoTool("key Down")   ' Analog 1: Distance
+                s.Click(614, 405)
+                s.XDoTool("key Down")   ' Digital 1: Cam 1
+                s.Click(767, 459)   ' ok
+                Assert.True(s.WaitForNoWindow("^Analog 1$"))
+                s.Click(297, 88)    ' Run
+                Threading.Thread.Sleep(1000)
+                Dim first = Distance(s)
+                Threading.Thread.Sleep(1000)
+                Assert.StartsWith("Distance: ", first)
+                Assert.NotEqual(first, Distance(s))
+                s.Click(375, 88)    ' Pause
+                Dim paused = Distance(s)
+                Threading.Thread.Sleep(1500)
+                Assert.Equal(paused, Distance(s))
+
+                s.Click(28, 14)     ' File
+                s.Click(63, 83)     ' Save
+                Threading.Thread.Sleep(1000)
+                Dim x As New Xml.XmlDocument
+                x.Load(prj)
+                Dim saved = x.GetElementsByTagName("Scope")(0).Attributes
+                Assert.Equal({"0", "1"}, {saved("Analog1").Value, saved("Digital1").Value})
+            Finally
+                Directory.Delete(dir, True)
+            End Try
+        End Using
     End Sub
 
     Private Shared Sub Pump(done As Func(Of Boolean), Optional ms As Integer = 5000)
