@@ -124,7 +124,6 @@ Public Class ucScope
     End Sub
 
     Private Sub ShowState()
-        If IsNothing(cmdRun) Then Exit Sub
         cmdRun.Image = If(State = e_State.Running, My.Resources.Run_active, My.Resources.Run).ToBitmap
         cmdPause.Image = If(State = e_State.Paused, My.Resources.Pause_active, My.Resources.Pause).ToBitmap
         cmdHalt.Image = If(State = e_State.Halted, My.Resources.halt_active, My.Resources.halt).ToBitmap
