@@ -120,6 +120,9 @@ Public Class ScopeTests
             scope.TakeConfig()
             Assert.Equal("Distance", scope.PD(dev.Scope.Analog1).Text)
             Assert.Equal({0.0F, 1600.0F}, {dev.Scope.Analog1min, dev.Scope.Analog1max})
+            ' min at the bottom, max at the top, beyond it clipped; a digital 1 above its 0
+            Assert.Equal({100.0F, 50.0F, 0.0F, 0.0F}, {scope.ChannelY(0, 0, 101), scope.ChannelY(0, 800, 101), scope.ChannelY(0, 1600, 101), scope.ChannelY(0, 3200, 101)})
+            Assert.True(scope.ChannelY(2, 1, 101) < scope.ChannelY(2, 0, 101))
 
             scope.RunScope()
             Pump(Function() scope.Samples.Count >= 4)
