@@ -322,8 +322,6 @@ Partial Public Class ucDT_USBIOL
 
     Private Sub RBPDHex_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles RBPDHex.CheckedChanged, RBPDDec.CheckedChanged, RBPDChr.CheckedChanged
         If Not CType(sender, RadioButton).Checked Then Exit Sub
-        Dim w() As Byte = ParseData(tbOutputsW.Text, PDDataFormat)
-        If Not IsNothing(w) Then vtbOutputsW = w
         PDDataFormat = IIf(RBPDDec.Checked, e_DataFormat.dec, IIf(RBPDChr.Checked, e_DataFormat.chr, e_DataFormat.hex))
         tbInputs.Text = FormatData(vtbInputs, PDDataFormat)
         tbOutputsR.Text = FormatData(vtbOutputsR, PDDataFormat)
@@ -332,8 +330,6 @@ Partial Public Class ucDT_USBIOL
 
     Private Sub RBhex_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles RBhex.CheckedChanged, RBdec.CheckedChanged, RBchr.CheckedChanged
         If Not CType(sender, RadioButton).Checked Then Exit Sub
-        Dim w() As Byte = ParseData(tbDataW.Text, VarDataFormat)
-        If Not IsNothing(w) Then vtbDataW = w
         VarDataFormat = IIf(RBdec.Checked, e_DataFormat.dec, IIf(RBchr.Checked, e_DataFormat.chr, e_DataFormat.hex))
         tbDataR.Text = FormatData(vtbDataR, VarDataFormat)
         tbDataW.Text = FormatData(vtbDataW, VarDataFormat)

@@ -13,6 +13,8 @@ Public Class GuiSession
     Public ReadOnly Display As String
     Private ReadOnly Xvfb As Process
     Private App As Process
+    ''' <summary>More environment for the program (set before Run).</summary>
+    Public ReadOnly Env As New Dictionary(Of String, String)
     Private MainX, MainY As Integer
 
     Public Sub New()
@@ -45,13 +47,19 @@ Public Class GuiSession
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDir, Exe) & """ " & args) With {.UseShellExecute = False, .WorkingDirectory = AppDir}
         psi.EnvironmentVariables("DISPLAY") = Display
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        ' a full install's drivers and registry keys stay in the session's folder
+        psi.EnvironmentVariables("windir") = Path.Combine(AppDir, "Windows")
+        psi.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(AppDir, "registry")
+        For Each kv In Env
+            psi.EnvironmentVariables(kv.Key) = kv.Value
+        Next
         App = Process.Start(psi)
         Return App
     End Function
 
-    ''' <summary>Install run "/DEMO", then a start that logs in as Operator (the INI's Operator password).</summary>
-    Public Sub InstallDemoAndLogIn()
-        Assert.True(Run("/DEMO").WaitForExit(60000), "install run did not end")
+    ''' <summary>Install run ("/DEMO", or a full install such as "/ELNERO.EN"), then a start that logs in as Operator (the INI's Operator password).</summary>
+    Public Sub InstallDemoAndLogIn(Optional install As String = "/DEMO")
+        Assert.True(Run(install).WaitForExit(60000), "install run did not end")
         Run("")
         Assert.NotNull(WaitForWindow("^Log In$"))
         XDoTool("key Return")
