@@ -10,8 +10,8 @@ Partial Public Class ucDT_USBIOL
         Next
         DevSupportEnabled = True
         frmMain.MenueControl()
-        SetDevSupport()
         LanguageChanged()
+        SetDevSupport()
         IOLPCtrl = New clsMasterCommon.s_IOLPortControls(cAnzPorts - 1) {}
         For i = 0 To cAnzPorts - 1
             With IOLPCtrl(i).Pin4
@@ -122,6 +122,7 @@ Partial Public Class ucDT_USBIOL
             If DevSupport And Not TabControl1.TabPages.Contains(tp) Then TabControl1.TabPages.Add(tp)
             If Not DevSupport Then TabControl1.TabPages.Remove(tp)
         Next
+        If DevSupport Then LanguageChanged()
     End Sub
 
     ''' <summary>
@@ -309,6 +310,7 @@ Partial Public Class ucDT_USBIOL
             ok = CSInterface.IOLM_FallBack(0)
             If ok Then PortState = e_PortState.SIOin
         End If
+        cbOutputsValid.Enabled = PortState = e_PortState.IOLink
     End Sub
 
     Private Sub cbOutputsValid_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cbOutputsValid.CheckedChanged
@@ -322,7 +324,9 @@ Partial Public Class ucDT_USBIOL
 
     Private Sub RBPDHex_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles RBPDHex.CheckedChanged, RBPDDec.CheckedChanged, RBPDChr.CheckedChanged
         If Not CType(sender, RadioButton).Checked Then Exit Sub
-        PDDataFormat = IIf(RBPDDec.Checked, e_DataFormat.dec, IIf(RBPDChr.Checked, e_DataFormat.chr, e_DataFormat.hex))
+        Dim f As e_DataFormat = IIf(RBPDDec.Checked, e_DataFormat.dec, IIf(RBPDChr.Checked, e_DataFormat.chr, e_DataFormat.hex))
+        If f = PDDataFormat Then Exit Sub
+        PDDataFormat = f
         tbInputs.Text = FormatData(vtbInputs, PDDataFormat)
         tbOutputsR.Text = FormatData(vtbOutputsR, PDDataFormat)
         tbOutputsW.Text = FormatData(vtbOutputsW, PDDataFormat)
@@ -330,7 +334,9 @@ Partial Public Class ucDT_USBIOL
 
     Private Sub RBhex_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles RBhex.CheckedChanged, RBdec.CheckedChanged, RBchr.CheckedChanged
         If Not CType(sender, RadioButton).Checked Then Exit Sub
-        VarDataFormat = IIf(RBdec.Checked, e_DataFormat.dec, IIf(RBchr.Checked, e_DataFormat.chr, e_DataFormat.hex))
+        Dim f As e_DataFormat = IIf(RBdec.Checked, e_DataFormat.dec, IIf(RBchr.Checked, e_DataFormat.chr, e_DataFormat.hex))
+        If f = VarDataFormat Then Exit Sub
+        VarDataFormat = f
         tbDataR.Text = FormatData(vtbDataR, VarDataFormat)
         tbDataW.Text = FormatData(vtbDataW, VarDataFormat)
     End Sub
