@@ -23,7 +23,7 @@ Public Class ClsTopSubnetUSB
 
     Private Class CUSBPort
         Public DeviceOpened As Boolean
-        Public Handle As Integer
+        Public Handle As IntPtr
         Public Length As Integer = 0
         Public UpdateData As Boolean = False
         Public ReceiveBuffer(300) As Byte
@@ -190,7 +190,7 @@ Public Class ClsTopSubnetUSB
                 myUSBPort.Handle = FTDI.Open_USB_Device_By_Serial_Number(SerialNumber)
             End If
 
-            If myUSBPort.Handle <> -1 Then
+            If myUSBPort.Handle <> New IntPtr(-1) Then
                 myUSBPort.DeviceOpened = True
                 FTDI.Reset_USB_Device(myUSBPort.Handle)
                 FTDI.Purge_USB_Device(myUSBPort.Handle)
@@ -199,7 +199,10 @@ Public Class ClsTopSubnetUSB
                 Else
                     FTDI.Set_USB_Device_Characteristics(myUSBPort.Handle, 921600, 8, enumStopBits.One, enumParity.None, 0, 0, 0)
                 End If
-
+                ' The receive thread reads a D2XX device as it reads the virtual COM port.
+                ThreadState = 1
+                Dim d2xx_thread As New System.Threading.Thread(AddressOf ThreadProc)
+                d2xx_thread.Start()
                 Return True
             Else
                 myUSBPort.DeviceOpened = False
@@ -251,7 +254,11 @@ Public Class ClsTopSubnetUSB
         If myUSBPort.DeviceOpened = True Then
             If myUSBPort.isVirtualComPort OrElse FTDI.Get_USB_Device_Modem_Status(myUSBPort.Handle) = 0 Then
                 If myUSBPort.Baudrate <= 230400 Then
-                    ComPort.Write(cmd, 0, cmd.Length)
+                    If myUSBPort.isVirtualComPort Then
+                        ComPort.Write(cmd, 0, cmd.Length)
+                    Else
+                        FTDI.Write_Data_Bytes(myUSBPort.Handle, cmd)
+                    End If
                 Else
                     For i As Int16 = 0 To cmd.Length - 1
                         Dim m1() As Byte = New Byte(0) {}
@@ -271,8 +278,13 @@ Public Class ClsTopSubnetUSB
 L0:
         Return True
     End Function
+    ''' <summary>
+    ''' The receive thread hands each block to the master. -1 when the port is closed or that
+    ''' thread has ended, so a wait for an answer gives up at once.
+    ''' </summary>
     Public Overloads Overrides Function PollForResult(ByVal id As String) As Integer
-
+        If Not myUSBPort.DeviceOpened OrElse ThreadState >= 2 Then Return -1
+        Return 0
     End Function
 
     Private Shared Function FillReceiveBlock(ByVal data As Byte(), ByVal Length As Integer) As ClsTHeader

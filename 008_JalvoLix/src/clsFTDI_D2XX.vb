@@ -34,7 +34,7 @@ Public Class clsFTDI_D2XX
         ' The driver writes into this preallocated 16-character buffer. The result is cut at the
         ' first null character, so the driver must terminate the string.
         strSerialNumber = Space(16)
-        If FT_GetDeviceString(DeviceIndex, strSerialNumber, FT_LIST_BY_INDEX Or FT_OPEN_BY_SERIAL_NUMBER) <> 0 Then Return ""
+        If FT_GetDeviceString(New IntPtr(DeviceIndex), strSerialNumber, FT_LIST_BY_INDEX Or FT_OPEN_BY_SERIAL_NUMBER) <> 0 Then Return ""
         Return Left(strSerialNumber, InStr(1, strSerialNumber, Chr(0)) - 1)
     End Function
     Function GetFTDeviceDescription(ByVal DeviceIndex As Integer) As String
@@ -44,63 +44,63 @@ Public Class clsFTDI_D2XX
         Dim strDescription As String
         ' Same pattern as the serial number, with a 64-character buffer.
         strDescription = Space(64)
-        If FT_GetDeviceString(DeviceIndex, strDescription, FT_LIST_BY_INDEX Or FT_OPEN_BY_DESCRIPTION) <> 0 Then Return ""
+        If FT_GetDeviceString(New IntPtr(DeviceIndex), strDescription, FT_LIST_BY_INDEX Or FT_OPEN_BY_DESCRIPTION) <> 0 Then Return ""
         Return Left(strDescription, InStr(1, strDescription, Chr(0)) - 1)
     End Function
-    Function Open_USB_Device_By_Index(ByVal DeviceIndex As Integer) As Integer
+    Function Open_USB_Device_By_Index(ByVal DeviceIndex As Integer) As IntPtr
         'Open comm with USB device at attached at device index (base zero)
         'Returns device handle if able to complete operation
         'Use device handle to communicate with device.
         'Returns -1 if unable to complete operation.
-        Dim FT_Handle As Integer
+        Dim FT_Handle As IntPtr
         ' Only a nonzero driver status counts as failure. Any other result is returned as the
         ' handle.
-        If FT_OpenByIndex(DeviceIndex, FT_Handle) <> 0 Then Return -1
+        If FT_OpenByIndex(DeviceIndex, FT_Handle) <> 0 Then Return New IntPtr(-1)
         Return FT_Handle
     End Function
-    Function Open_USB_Device_By_Serial_Number(ByVal SerialNumber As String) As Integer
+    Function Open_USB_Device_By_Serial_Number(ByVal SerialNumber As String) As IntPtr
         'Open comm with USB device at attached at device Serial Number
         'Returns device handle if able to complete operation
         'Use device handle to communicate with device.
         'Returns -1 if unable to complete operation.
-        Dim FT_Handle As Integer
+        Dim FT_Handle As IntPtr
         ' The same driver call opens by serial number or by description. The flag decides which
         ' field is matched.
-        If FT_OpenByDescription(SerialNumber, FT_OPEN_BY_SERIAL_NUMBER, FT_Handle) <> 0 Then Return -1
+        If FT_OpenByDescription(SerialNumber, FT_OPEN_BY_SERIAL_NUMBER, FT_Handle) <> 0 Then Return New IntPtr(-1)
         Return FT_Handle
     End Function
-    Function Open_USB_Device_By_Description(ByVal Description As String) As Integer
+    Function Open_USB_Device_By_Description(ByVal Description As String) As IntPtr
         'Open comm with USB device at attached at device Description
         'Returns device handle if able to complete operation
         'Use device handle to communicate with device.
         'Returns -1 if unable to complete operation.
-        Dim FT_Handle As Integer
-        If FT_OpenByDescription(Description, FT_OPEN_BY_DESCRIPTION, FT_Handle) <> 0 Then Return -1
+        Dim FT_Handle As IntPtr
+        If FT_OpenByDescription(Description, FT_OPEN_BY_DESCRIPTION, FT_Handle) <> 0 Then Return New IntPtr(-1)
         Return FT_Handle
     End Function
 
-    Function Close_USB_Device(ByVal FT_Handle As Integer) As Boolean
+    Function Close_USB_Device(ByVal FT_Handle As IntPtr) As Boolean
         'Close the USB device
         'Returns false if unable to complete operation
         'Returns true if successful
         If FT_Close(FT_Handle) <> 0 Then Return False
         Return True
     End Function
-    Function Reset_USB_Device(ByVal FT_Handle As Integer) As Boolean
+    Function Reset_USB_Device(ByVal FT_Handle As IntPtr) As Boolean
         'Reset the USB device
         'Returns false if unable to complete operation
         'Returns true if successful
         If FT_ResetDevice(FT_Handle) <> 0 Then Return False
         Return True
     End Function
-    Function Purge_USB_Device(ByVal FT_Handle As Integer) As Boolean
+    Function Purge_USB_Device(ByVal FT_Handle As IntPtr) As Boolean
         'Purge the USB receive and transmit data buffers
         'Returns false if unable to complete operation
         'Returns true if successful
         If FT_Purge(FT_Handle, FT_PURGE_RX Or FT_PURGE_TX) <> 0 Then Return False
         Return True
     End Function
-    Function Set_USB_Device_Characteristics(ByVal FT_Handle As Integer, ByVal FT_Current_Baud As Integer, ByVal FT_Current_DataBits As Byte, ByVal FT_Current_StopBits As Byte, ByVal FT_Current_Parity As Byte, ByVal FT_Current_FlowControl As Integer, ByVal FT_Current_XOn_Char As Byte, ByVal FT_Current_XOff_Char As Byte) As Boolean
+    Function Set_USB_Device_Characteristics(ByVal FT_Handle As IntPtr, ByVal FT_Current_Baud As Integer, ByVal FT_Current_DataBits As Byte, ByVal FT_Current_StopBits As Byte, ByVal FT_Current_Parity As Byte, ByVal FT_Current_FlowControl As Integer, ByVal FT_Current_XOn_Char As Byte, ByVal FT_Current_XOff_Char As Byte) As Boolean
         'Set serial USB characteristics
         'Returns false if unable to complete operation
         'Returns true if successful
@@ -111,7 +111,7 @@ Public Class clsFTDI_D2XX
         If FT_SetDtr(FT_Handle) <> 0 Then Return False
         Return True
     End Function
-    Function Get_USB_Device_Modem_Status(ByVal FT_Handle As Integer) As Integer
+    Function Get_USB_Device_Modem_Status(ByVal FT_Handle As IntPtr) As Integer
         'Get the USB device modem status
         'Returns -1 if unable to complete operation
         'Othewise returns non-negative value
@@ -119,7 +119,7 @@ Public Class clsFTDI_D2XX
         If FT_GetModemStatus(FT_Handle, status) <> 0 Then Return -1
         Return 0
     End Function
-    Function Get_USB_Device_Queue_Status(ByVal FT_Handle As Integer) As Integer
+    Function Get_USB_Device_Queue_Status(ByVal FT_Handle As IntPtr) As Integer
         'Get the USB device recieve buffer queue status
         'Returns -1 if unable to complete operation
         'Othewise returns number of bytes in receive buffer
@@ -127,14 +127,14 @@ Public Class clsFTDI_D2XX
         If FT_GetQueueStatus(FT_Handle, amountInRxQueue) <> 0 Then Return -1
         Return amountInRxQueue
     End Function
-    Function Set_USB_Device_Timeouts(ByVal FT_Handle As Integer, ByVal ReadTimeOut As Integer, ByVal WriteTimeout As Integer) As Integer
+    Function Set_USB_Device_Timeouts(ByVal FT_Handle As IntPtr, ByVal ReadTimeOut As Integer, ByVal WriteTimeout As Integer) As Integer
         'Set the USB driver to return from read or write in the given number of milliseconds
         'Returns -1 if unable to complete operation
         'Othewise returns non-negative value
         If FT_SetTimeouts(FT_Handle, ReadTimeOut, WriteTimeout) <> 0 Then Return -1
         Return 0
     End Function
-    Function Write_Data_Bytes(ByVal FT_Handle As Integer, ByRef Bytes() As Byte) As Integer
+    Function Write_Data_Bytes(ByVal FT_Handle As IntPtr, ByRef Bytes() As Byte) As Integer
         'Write data from the given array to the given file handle
         'Returns -1 if unable to complete operation
         'Othewise returns number of bytes written
@@ -145,7 +145,7 @@ Public Class clsFTDI_D2XX
 		If FT_Write_Bytes(FT_Handle, Bytes(0), Bytes.Length, bytesWritten) <> 0 Then Return -1
         Return bytesWritten
     End Function
-	Function Read_Data_Bytes(ByVal FT_Handle As Integer, ByRef Bytes() As Byte, ByVal Offset As Integer, ByVal Read_Count As Integer) As Integer
+	Function Read_Data_Bytes(ByVal FT_Handle As IntPtr, ByRef Bytes() As Byte, ByVal Offset As Integer, ByVal Read_Count As Integer) As Integer
         'Read data into given array from given file handle, reading maximum of numberOfBytesToRead
         'Returns -1 if unable to complete operation
         'Othewise returns number of bytes read

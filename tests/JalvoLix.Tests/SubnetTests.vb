@@ -7,7 +7,7 @@ Imports JalvoLix
 Public Class SubnetTests
 
     ''' <summary>A project with one master below one CPU, reached under SerialNumber.</summary>
-    Private Shared Function MasterOn(ByVal subnet As ClsTopSubnet, ByVal SerialNumber As String) As ClsTopMasterUSB
+    Friend Shared Function MasterOn(ByVal subnet As ClsTopSubnet, ByVal SerialNumber As String) As ClsTopMasterUSB
         Dim T As New clsProject
         Dim D As New clsProject.s_Device
         D.Path.Name = "CPU" : D.Config.SerialNumber = SerialNumber
