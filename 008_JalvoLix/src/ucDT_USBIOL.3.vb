@@ -196,8 +196,8 @@ Partial Public Class ucDT_USBIOL
         Next
         Dim ft As New clsFTDI_D2XX
         For i = 0 To ft.GetFTDeviceCount() - 1
-            Dim desc As String = ft.GetFTDeviceDescription(i)
-            If desc = "USB <-> Serial" Or desc.Contains("IO-Link") Then l.Add(New s_USBIOLDevice With {.Name = desc & " " & ft.GetFTDeviceSerialNumber(i), .SerialNumber = ft.GetFTDeviceSerialNumber(i)})
+            Dim desc As String = ft.GetFTDeviceDescription(i), sn As String = ft.GetFTDeviceSerialNumber(i)
+            If desc = "USB <-> Serial" Or desc.Contains("IO-Link") Then l.Add(New s_USBIOLDevice With {.Name = desc & " " & sn, .SerialNumber = sn})
         Next
         USBIOLDevices = l.ToArray
         DoNothing = True
@@ -206,7 +206,6 @@ Partial Public Class ucDT_USBIOL
             cb_COMPort.Items.Add(u.Name)
         Next
         DoNothing = False
-        If cb_COMPort.Items.Count > 0 Then cb_COMPort.DroppedDown = True
     End Sub
 
     Private Sub cb_COMPort_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cb_COMPort.SelectedIndexChanged
