@@ -13,7 +13,7 @@ Public Class clsNewProgramInstance
 
     Private ReadOnly Property Folder As String
         Get
-            Return PathUserData & "\Temp"
+            Return IO.Path.Combine(PathUserData, "Temp").Replace("\"c, IO.Path.DirectorySeparatorChar)
         End Get
     End Property
 
@@ -21,7 +21,7 @@ Public Class clsNewProgramInstance
     ''' False when the running instance did not end within a minute.
     ''' </summary>
     Public Function ClosePrevious() As Boolean
-        Dim PidFile As String = Folder & "\Instance.pid"
+        Dim PidFile As String = IO.Path.Combine(Folder, "Instance.pid")
         IO.Directory.CreateDirectory(Folder)
         Dim Previous As Process = Nothing
         Try
@@ -29,9 +29,16 @@ Public Class clsNewProgramInstance
         Catch ex As Exception
             Previous = Nothing   ' no longer running
         End Try
-        If Not IsNothing(Previous) AndAlso Previous.Id <> Process.GetCurrentProcess.Id AndAlso Previous.ProcessName = Process.GetCurrentProcess.ProcessName Then
-            IO.File.WriteAllText(Folder & "\NewProgramInstance", CStr(Process.GetCurrentProcess.Id))
-            If Not Previous.WaitForExit(c_WaitSeconds * 1000) Then Return False
+        ' A process started after the file was written only reuses the id (Mono names every other
+        ' program "mono-sgen", so the name tells nothing). It is polled: Mono's WaitForExit returns
+        ' at once for a process that is no child.
+        If Not IsNothing(Previous) AndAlso Previous.Id <> Process.GetCurrentProcess.Id AndAlso Previous.StartTime <= IO.File.GetLastWriteTime(PidFile) Then
+            IO.File.WriteAllText(IO.Path.Combine(Folder, "NewProgramInstance"), CStr(Process.GetCurrentProcess.Id))
+            For i As Integer = 1 To c_WaitSeconds * 10
+                If Not Process.GetProcesses.Any(Function(P) P.Id = Previous.Id) Then Exit For
+                If i = c_WaitSeconds * 10 Then Return False
+                Threading.Thread.Sleep(100)
+            Next
         End If
         IO.File.WriteAllText(PidFile, CStr(Process.GetCurrentProcess.Id))
         Watcher = New IO.FileSystemWatcher(Folder, "NewProgramInstance") With {.EnableRaisingEvents = True}

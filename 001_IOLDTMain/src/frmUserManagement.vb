@@ -31,19 +31,19 @@ Public Class frmUserManagement
     End Sub
 
     Private Sub cmdExit0_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExit0.Click
-        Me.Hide()
+        Close()
     End Sub
 
     Private Sub cmdExit1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExit1.Click
-        Me.Hide()
+        Close()
     End Sub
 
     Private Sub cmdExit2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExit2.Click
-        Me.Hide()
+        Close()
     End Sub
 
     Private Sub cmdExit3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExit3.Click
-        Me.Hide()
+        Close()
     End Sub
 
     Private Sub cmdQuit0_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdQuit0.Click
@@ -81,7 +81,7 @@ Public Class frmUserManagement
         Ini.PWTime = UpDownTime.Value
         Ini.DisableLogin = chkDisableLogin.Checked
         Ini.DisableSplashScreen = chkDisableSplashScreen.Checked
-        Me.Hide()
+        Close()
     End Sub
 
     Private Sub cbPwHide1_CheckedChanged_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbPwHide1.CheckedChanged

@@ -3,17 +3,17 @@ Imports IOLDT_C.modCommon
 ''' <summary>
 ''' The program's settings: login (roles, passwords, validity), window geometry, languages, recent
 ''' projects and the TCI state. Kept in PathUserData\IO-Link Device Tool - ini.xml; read when
-''' created, written by Write_Ini. Without a file the passwords are unknown random texts, so no
-''' well-known password opens the login.
+''' created, written by Write_Ini. Without a file the observer's password is empty and the
+''' maintenance and specialist passwords are the given ones, until user management changes them.
 ''' </summary>
 Public Class clsIni
     Public Const c_FileName_Ini As String = "IO-Link Device Tool - ini.xml"
     Private Const c_MaxRecent As Integer = 3
 
     Public UserRole As IOLDT_D.Device_Interface.eUserRole = IOLDT_D.Device_Interface.eUserRole.ObservationRole
-    Public PWO As String = Guid.NewGuid.ToString
-    Public PWM As String = Guid.NewGuid.ToString
-    Public PWS As String = Guid.NewGuid.ToString
+    Public PWO As String = ""
+    Public PWM As String = "maintain"
+    Public PWS As String = "special"
     Public PWTime As Integer = 0
     Public DisableLogin As Boolean = False
     Public DisableSplashScreen As Boolean = False

@@ -803,21 +803,26 @@ InvalidFormat:
                                                                                                     , DCtg_BL.StdEventCollection _
                                                                                                     , DCtg_BL.StdErrorCollection)
                                     myMaster.IOL_Master_Port(PortID).Device.Selected = foundDevice.Path.IsSelected
-                                    'read all instance value
-                                    Dim NbOfVariables As Integer = 100
+                                    'read all instance value: a 3.1 device holds InstanceData\Variables\Variable (id, xsitype),
+                                    'a simple one with its value, a record or array with RecordItem/ArrayElement children (subindex, value)
+                                    Dim sPrj As String = My.Computer.FileSystem.ReadAllText(FileName)
+                                    Dim VP As String = "Device_Tool_Project\Devices\Device(" & Array.IndexOf(P31.Devices, foundDevice) & ")\InstanceData\Variables\Variable"
+                                    Dim NbOfVariables As Integer = xLib.XmlGetNumberOfElements(sPrj, VP)
                                     Dim k As Integer
                                     For k = 0 To NbOfVariables - 1
-                                        Dim variableId As String = ""
+                                        Dim variableId As String = xLib.XmlGetValue(sPrj, VP & "(" & k & ")", "id")
                                         Dim V As IOLDT_DC.clsDeviceType.clsVariable = DeviceType.ProfileBody.DeviceFunction.GetVariable(variableId)
-                                        If Not (V.index = 40 Or V.index = 41) Then
+                                        If Not IsNothing(V) AndAlso Not (V.index = 40 Or V.index = 41) Then
                                             Dim VarInst As IOLDT_D.clsVariableInstance = myMaster.IOL_Master_Port(PortID).Device.VariableInstance(V.index)
-                                            Dim nbItems As Integer = 0
+                                            Dim Items As String = VP & "(" & k & ")" & If(V.Datatype.ComplexDataTypeT = IOLDT_DC.clsDeviceType.eComplexDataType.RecordT, "\RecordItems\RecordItem", If(V.Datatype.ComplexDataTypeT = IOLDT_DC.clsDeviceType.eComplexDataType.ArrayT, "\ArrayElements\ArrayElement", ""))
+                                            Dim nbItems As Integer = If(Items.EndsWith(")"), 1, xLib.XmlGetNumberOfElements(sPrj, Items))
                                             Dim nbItem As Integer
                                             For nbItem = 0 To nbItems - 1
-                                                Dim item As Integer = 0
-                                                Dim state As String = ""
+                                                Dim Path2 As String = If(Items.EndsWith(")"), Items, Items & "(" & nbItem & ")")
+                                                Dim item As Integer = Val(xLib.XmlGetValue(sPrj, Path2, "subindex"))
+                                                Dim state As String = "database"
                                                 Dim err As UInt16 = 0
-                                                Dim value As String = ""
+                                                Dim value As String = xLib.XmlGetValue(sPrj, Path2, "value")
 
                                                 VarInst.Value.InstanceItemValue(item).State = System.Enum.Parse(GetType(IOLDT_D.e_VariableState), state)
                                                 VarInst.Value.InstanceItemValue(item).Err = err

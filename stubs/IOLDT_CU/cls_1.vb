@@ -69,7 +69,7 @@ Public Class cls_1
     Public Overrides ReadOnly Property C8() As Integer
         Get
             Return CustomFeatureMasterImport Or CustomFeatureSafety Or CustomFeatureWireless Or
-                   CustomFunctionBlock Or CustomTechnologyInterfaces Or CustomV5
+                   CustomFunctionBlock Or CustomTechnologyInterfaces Or CustomV5 Or CustomImport31
         End Get
     End Property
 

@@ -21,6 +21,12 @@ Namespace Global.IOLDT_GUI
 
         Public Sub New()
             Controls.Add(Tree)
+            ' The tree fills the panel, so the main window's splitter drag hears the mouse through it.
+            AddHandler Tree.MouseDown, Sub(s, e) OnMouseDown(e)
+            AddHandler Tree.MouseMove, Sub(s, e) OnMouseMove(e)
+            AddHandler Tree.MouseUp, Sub(s, e) OnMouseUp(e)
+            AddHandler Tree.MouseHover, Sub(s, e) OnMouseHover(e)
+            AddHandler Tree.MouseLeave, Sub(s, e) OnMouseLeave(e)
             CM.Items.Add(msg("CatalogImportIODD", "Import IODD"), Nothing, Sub() RaiseEvent ImportRequired(ucCatalog_clsNodeKey.eDeviceType.LogicalDevice))
             CM.Items.Add(msg("CatalogDelete", "Delete"), Nothing, Sub() RaiseEvent DeleteRequired())
             Tree.ContextMenuStrip = CM
@@ -59,7 +65,8 @@ Namespace Global.IOLDT_GUI
 
         ''' <summary>
         ''' Asks for a description file (IODD for devices, IOLM for masters) and imports it into
-        ''' its catalog. VID/DID/RID name the device looked for (0 = any).
+        ''' its catalog. VID/DID/RID name the device looked for (0 = any). False when no file was
+        ''' picked or the import failed (the catalog has then told why).
         ''' </summary>
         Public Function ExecuteImport(ByVal DevType As ucCatalog_clsNodeKey.eDeviceType, ByVal VID As Integer, ByVal DID As Integer, ByVal RID As IOLDT_IODI.iIODI.eIOLRevision) As Boolean
             Dim UI As IOLDT_C.CatalogUIInterface = If(DevType = ucCatalog_clsNodeKey.eDeviceType.IOmodule, MCtg_UI, DCtg_UI)
@@ -68,7 +75,14 @@ Namespace Global.IOLDT_GUI
                 If D.ShowDialog(Me) <> DialogResult.OK Then Return False
                 Dim Err As IOLDT_C.clsErr.Code = UI.ImportDeviceTypes(GetPath(D.FileName), IOLDT_C.CatalogUIInterface.eRange.FromFile, GetFile(D.FileName))
                 ReloadCatalog()
-                If Err <> IOLDT_C.clsErr.Code.OK Then MsgBox(Err.ToString, MsgBoxStyle.Exclamation, cTitel)
+                Select Case Err
+                    Case IOLDT_C.clsErr.Code.ERR_INTERNAL_IMPORT_FAILED, IOLDT_C.clsErr.Code.SystemError
+                        Return False
+                    Case IOLDT_C.clsErr.Code.WARN_CODE_IODD_NOT_CHANGED, IOLDT_C.clsErr.Code.SameVersionDeviceType
+                        MsgBox(msg("CatalogImportSame", "This version is already in the catalog. Its files have been copied again."), MsgBoxStyle.Information, cTitel)
+                    Case Else
+                        MsgBox(msg("CatalogImportDone", "The description has been imported into the catalog."), MsgBoxStyle.Information, cTitel)
+                End Select
                 Return True
             End Using
         End Function

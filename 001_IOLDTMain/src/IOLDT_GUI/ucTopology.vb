@@ -32,6 +32,12 @@ Namespace Global.IOLDT_GUI
 
         Public Sub New()
             Controls.Add(Tree)
+            ' The tree fills the panel, so the main window's splitter drag hears the mouse through it.
+            AddHandler Tree.MouseDown, Sub(s, e) OnMouseDown(e)
+            AddHandler Tree.MouseMove, Sub(s, e) OnMouseMove(e)
+            AddHandler Tree.MouseUp, Sub(s, e) OnMouseUp(e)
+            AddHandler Tree.MouseHover, Sub(s, e) OnMouseHover(e)
+            AddHandler Tree.MouseLeave, Sub(s, e) OnMouseLeave(e)
             Tree.ContextMenuStrip = CM
         End Sub
 
