@@ -18,7 +18,7 @@ Public Class TopTests
     ''' <summary>
     ''' A project on a catalog root holding the master description IOLDT_MC ships.
     ''' </summary>
-    Private Shared Function NewProject(ByVal Root As String, Optional ByRef MC As IOLDT_MC.clsMasterCatalog = Nothing) As IOLDT_P.clsProject
+    Friend Shared Function NewProject(ByVal Root As String, Optional ByRef MC As IOLDT_MC.clsMasterCatalog = Nothing) As IOLDT_P.clsProject
         Dim MasterDir As String = Path.Combine(Root, "Master")
         Directory.CreateDirectory(MasterDir)
         Directory.CreateDirectory(Path.Combine(Root, "IO-Link"))
