@@ -223,9 +223,10 @@ Public Class frmMain
         End If
 
         SetUserText()
-        ' /TCI_Debug replays the parameter file path stored in TCI_LastCall. An empty command line
-        ' starts normally. Any other argument that does not begin with "/REM " is taken as a
-        ' parameter file path. Both TCI paths need TCI_Installation and end the program otherwise.
+        ' /TCI_Debug replays the copy of the parameter file named in TCI_LastCall that debug mode
+        ' keeps in PathUserData\Temp. An empty command line starts normally. Any other argument
+        ' that does not begin with "/REM " is taken as a parameter file path. Both TCI paths need
+        ' TCI_Installation and end the program otherwise.
         Select Case Command()
             Case "/TCI_Debug"
                 If Not Ini.TCI_Debug Then
@@ -235,7 +236,7 @@ Public Class frmMain
                 If Ini.TCI_Installation Then
                     TCI = New IOLDT_T.clsTCI(Ini)
 
-                    If Not TCI.ReadTPF(Ini.TCI_LastCall) Then
+                    If Not TCI.ReadTPF("/" & PathUserData & "\Temp\" & GetFile(Ini.TCI_LastCall.Replace(Chr(34), ""))) Then
                         MsgBox("No debug information from last TCI invocation call", MsgBoxStyle.Critical)
                         End
                     End If
@@ -509,7 +510,7 @@ Public Class frmMain
                 CMasterI.IOL_Master_Port(PortNo).ProductId = CurrentDeviceType.ProfileBody.DeviceIdentity.DeviceVariantCollection(CMasterI.IOL_Master_Port(PortNo).SelectedVariantIndex).productId
 
                 ' Inspection level is raised only when not in fixed configuration and the
-                ' portcfgInvalid bit of MasterConfigState is clear.
+                ' plcConfigured bit of MasterConfigState is clear.
                 If Not (FixedConfiguration Or (CMasterI.MasterConfigState And IOLDT_CI.CI.eMasterConfigState.plcConfigured) > 0) Then
                     CMasterI.IOL_Master_Port(PortNo).InspectionLevel = IOLDT_CI.CI.eInspectionLevel.CompatibleOrIdentical
                 End If
@@ -1123,7 +1124,7 @@ Public Class frmMain
     Private Sub MS_CB_UserRole_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MS_CB_UserRole.SelectedIndexChanged
         ' Set while code itself changes the combo.
         If DoNothing Then Exit Sub
-        ' The item index is cast directly to IOLDT_D.Device_Interface.eUserRole, so the combo order and the IOLDT_D.Device_Interface.eUserRole
+        ' The item index is cast directly to eUserRole, so the combo order and the eUserRole
         ' numbering must agree.
         LoginStatus(CType(MS_CB_UserRole.SelectedIndex, IOLDT_D.Device_Interface.eUserRole))
         ' Device windows receive the new role and are closed. Master windows are reopened to apply

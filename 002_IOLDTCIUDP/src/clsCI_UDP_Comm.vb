@@ -110,7 +110,7 @@ Public Class clsCI_UDP_Comm
                     timerTimeout.Enabled = False
                     Dim PData(0) As IOLDT_CI.CI.clsProcessData
                     PData(0) = New IOLDT_CI.CI.clsProcessData
-                    Dim ilen As Integer = request(0) - 5 ' service data unit
+                    Dim ilen As Integer = request(0) - 6 ' service data unit
                     PData(0).data = New Byte(ilen - 1) {}
                     Array.ConstrainedCopy(request, 5, PData(0).data, 0, ilen)
                     PData(0).Port = readPort

@@ -70,9 +70,9 @@ Public Class clsMasterGoOnline
 
         If err = CI.eError.NOERROR Then
 
-            ' Ethernet masters skip the master info and port comparison. They are reported online
-            ' right away with config state 36.
-            If IOLM.MasterType.FieldbusInterface.MasterToolCommunication.type = clsMasterType.eMasterToolCommunicationType.ethernet Then
+            ' Ethernet and communication-server masters skip the master info and port comparison.
+            ' They are reported online right away with config state 36.
+            If IOLM.MasterType.FieldbusInterface.MasterToolCommunication.type = clsMasterType.eMasterToolCommunicationType.ethernet Or IOLM.MasterType.FieldbusInterface.MasterToolCommunication.type = clsMasterType.eMasterToolCommunicationType.CS Then
                 'for ioknight
                 IOLM.MasterConfigState = 36
                 cbResult.Invoke(Master_Interface.eGoOnlineResult.isOnline)

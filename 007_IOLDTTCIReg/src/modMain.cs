@@ -27,9 +27,11 @@ namespace IOLDT_TCI_Reg
 
             clsRCF rcf = new clsRCF();
 
-            // The result of ReadRCF is not checked. If the file is rejected, the fields keep their
-            // defaults: empty GUID and no devices.
-            rcf.ReadRCF(RCF);
+            if (!rcf.ReadRCF(RCF))
+            {
+                // not a valid RCF-File: nothing is changed
+                return 9;
+            }
 
             clsRegistry Registry = new clsRegistry();
 
@@ -37,8 +39,7 @@ namespace IOLDT_TCI_Reg
             // one.
             clsRegistry.clsRegistryContent content = Registry.GetRegistryContent(rcf.GUID);
 
-            // A command file listing no devices counts as an uninstall. This also applies when
-            // ReadRCF rejected the file.
+            // A command file listing no devices counts as an uninstall.
             if (rcf.uninstall | (rcf.DP_Devices.Length == 0 & rcf.PN_Devices.Length == 0))
             {
                 // uninstall tool

@@ -235,7 +235,7 @@ Public Class clsDeviceCatalog
 
         ' Because a failed repository load deletes the file, this load type must only see files
         ' inside vPathToDevices. Anything else is refused before reading.
-        If opt = eLoadType.readFromDatabase And Not vPathToDevices = GetPath(file) Then
+        If opt = eLoadType.readFromDatabase And Not vPathToDevices.Replace("\", "/") = GetPath(file).Replace("\", "/") Then
             ErrCode = clsErr.Code.ERR_CODE_NEW_DEVICE_IMPORTED
             MsgBox(msg("", "system error with Import IODD") & ": " & ErrCode.ToString(), MsgBoxStyle.Critical, cTitel)
             index = -1

@@ -289,9 +289,10 @@ Public Class ClsTPF
         Next
 
         ' The hand-off file is deleted once parsed, so a second call with the same path returns
-        ' "TPF File not found". Delete errors are ignored. Only the StoreTPF copy survives.
+        ' "TPF File not found". Delete errors are ignored. The StoreTPF copy survives, also when it
+        ' is the file read.
         Try
-            Kill(TPF_File)
+            If Not (Me.StoreTPF And TPF_File = Me.vDebugTPFPath & "\" & IOLDT_C.modCommon.GetFile(TPF_File)) Then Kill(TPF_File)
         Catch ex As Exception
 
         End Try

@@ -103,7 +103,7 @@ Public Class clsTCI
         ' With no collected devices the helper still runs when vIni.TCI_Installation is set, so it
         ' gets empty device lists.
         If (TCI_PNdevices.Length > 0 Or TCI_DPdevices.Length > 0 Or vIni.TCI_Installation) Then  'call always to remove installation
-            If Not WriteRegistryCommandFile(GUID, My.Application.Info.DirectoryPath & "\IO-Link Device Tool - PID.xml", My.Application.Info.DirectoryPath & "\" & My.Application.Info.AssemblyName & ".exe", TCI_PNdevices, TCI_DPdevices, False) Then
+            If Not WriteRegistryCommandFile(GUID, Path.Combine(My.Application.Info.DirectoryPath, "IO-Link Device Tool - PID.xml"), Path.Combine(My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName & ".exe"), TCI_PNdevices, TCI_DPdevices, False) Then
                 MsgBox(msg("WriteRCFError", "Internal error to write temporary command file"), MsgBoxStyle.Critical)
             End If
 
@@ -511,7 +511,7 @@ Public Class clsTCI
         Dim P As New Process
         Dim ExitCode As Integer
 
-        P.StartInfo.FileName = My.Application.Info.DirectoryPath & "\IO-Link Device Tool - Reg.exe"
+        P.StartInfo.FileName = Path.Combine(My.Application.Info.DirectoryPath, "IO-Link Device Tool - Reg.exe")
         ' The path must be the same one WriteRegistryCommandFile writes to, because the helper
         ' reads its commands from this file.
         P.StartInfo.Arguments = """" & PathUserData & "\Temp\" & "IO-Link Device Tool - RCF.xml" & """"
