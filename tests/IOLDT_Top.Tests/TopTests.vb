@@ -1,5 +1,3 @@
-Imports System.Text.RegularExpressions
-
 ''' <summary>
 ''' The top parts behind the evaluation check: the project file (IOLDT_P), the tool calling
 ''' interface (IOLDT_T) and the registry tool (007), through the calls the program makes.
@@ -31,15 +29,12 @@ Public Class TopTests
     End Function
 
     ''' <summary>
-    ''' Saves without a dialog. The program writes its own version (4.0.x) as ToolVersion; under
-    ''' the test host the entry assembly is another one, so the file gets the program's.
+    ''' Saves without a dialog.
     ''' </summary>
     Private Shared Sub Save(ByVal P As IOLDT_P.clsProject, ByVal FileName As String)
         P.FileName = FileName
         P.Changed = True
         Assert.Equal(FileName, P.Save(Nothing, False, False, ""))
-        Dim Text As String = File.ReadAllText(FileName)
-        File.WriteAllText(FileName, Regex.Replace(Text, "ToolVersion=""[^""]*""", "ToolVersion=""4.0.0"""), System.Text.Encoding.Unicode)
     End Sub
 
     <Fact>
@@ -120,10 +115,10 @@ Public Class TopTests
     ''' The registry tool as clsTCI starts it: one RCF file argument. Mono keeps its registry as
     ''' folders under MONO_REGISTRY_PATH (key names in lower case).
     ''' </summary>
-    Private Shared Function RunRegTool(ByVal RegistryPath As String, ByVal GUID As String, ByVal PN() As String, ByVal DP() As String) As Integer
+    Private Shared Function RunRegTool(ByVal RegistryPath As String, ByVal GUID As String, ByVal PN() As String, ByVal DP() As String, Optional ByVal Copyright As String = "Copyright 2018 by CALVEDEX GmbH") As Integer
         Dim Rcf As String = Path.Combine(NewFolder(), "IO-Link Device Tool - RCF.xml")
         Dim X = <RegistryCommandFile xmlns="http://www.calvedex.com/RCF/2016/08">
-                    <DocumentInfo Version="1.0" Copyright="Copyright 2018 by CALVEDEX GmbH"/>
+                    <DocumentInfo Version="1.0" Copyright=<%= Copyright %>/>
                     <Tool GUID=<%= GUID %> PID="/opt/tool/IO-Link Device Tool - PID.xml" EXE="/opt/tool/IO-Link Device Tool.exe" uninstall="False"/>
                     <PN_Devices><%= From I In PN Select <PN_Device id=<%= I %>/> %></PN_Devices>
                     <DP_Devices><%= From I In DP Select <DP_Device id=<%= I %>/> %></DP_Devices>
@@ -133,8 +128,8 @@ Public Class TopTests
         S.EnvironmentVariables("MONO_REGISTRY_PATH") = RegistryPath
         Using P As Process = Process.Start(S)
             P.WaitForExit()
-            ' A command file that was read is deleted.
-            Assert.False(File.Exists(Rcf))
+            ' A command file that was read is deleted, a rejected one is left.
+            Assert.NotEqual(P.ExitCode = 0, File.Exists(Rcf))
             Return P.ExitCode
         End Using
     End Function
@@ -155,6 +150,60 @@ Public Class TopTests
         Assert.True(Directory.Exists(Path.Combine(TCI, "pn-devices", "0x014f-0x0a01", GUID.ToLower)))
         Assert.False(Directory.Exists(Path.Combine(TCI, "pn-devices", "0x014f-0x0a02")))
         Assert.False(Directory.Exists(Path.Combine(TCI, "dp-devices", "0x0b8f")))
+    End Sub
+
+    ''' <summary>
+    ''' A command file the tool rejects (here another copyright) changes nothing, also when there is
+    ''' no Tools key, and ends with an error code.
+    ''' </summary>
+    <Fact>
+    Public Sub RegistryTool_RejectedCommandFileChangesNothing()
+        Dim Reg As String = NewFolder()
+        Dim Other As String = Path.Combine(Reg, "LocalMachine", "software", "profibus international", "tci", "pn-devices", "0x014f-0x0a01", "{other}")
+        Directory.CreateDirectory(Other)
+        Assert.Equal(9, RunRegTool(Reg, "{65B51B44-6AD1-41BE-8D4A-57834C667F5C}", {}, {}, "Copyright 2018 by Another GmbH"))
+        Assert.True(Directory.Exists(Other))
+    End Sub
+
+    ''' <summary>
+    ''' /TCI_Uninstall: clsTCI writes the command file and starts the registry tool from beside
+    ''' itself, which removes the tool's keys.
+    ''' </summary>
+    <Fact>
+    Public Sub TCI_UninstallRemovesTheToolThroughTheRegistryTool()
+        Dim Reg As String = NewFolder()
+        Const GUID As String = "{65B51B44-6AD1-41BE-8D4A-57834C667F5C}"
+        Assert.Equal(0, RunRegTool(Reg, GUID, {"0x014F-0x0A01"}, {}))
+        IOLDT_C.modCommon.PathUserData = NewFolder()
+        Directory.CreateDirectory(Path.Combine(IOLDT_C.modCommon.PathUserData, "Temp"))
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Reg)
+        Dim TCI As New IOLDT_T.clsTCI(New IOLDT_P.clsIni(Path.Combine(IOLDT_C.modCommon.PathUserData, "ini.xml")))
+        TCI.Uninstall(GUID)
+        Assert.False(Directory.Exists(Path.Combine(Reg, "LocalMachine", "software", "profibus international")))
+    End Sub
+
+    ''' <summary>
+    ''' /TCI_Debug: a call in debug mode keeps a copy of its TPF in PathUserData\Temp; the replay
+    ''' (the path as the main window builds it) reads that copy and keeps it for the next one.
+    ''' </summary>
+    <Fact>
+    Public Sub TCI_DebugReplayReadsTheKeptCopyAndKeepsIt()
+        IOLDT_C.modCommon.PathUserData = NewFolder()
+        Dim Kept As String = Path.Combine(IOLDT_C.modCommon.PathUserData, "Temp", "call.tpf")
+        Directory.CreateDirectory(Path.GetDirectoryName(Kept))
+        Dim Tpf As String = Path.Combine(NewFolder(), "call.tpf")
+        Dim X = <InvocationInterface xmlns:prim="urn:prim">
+                    <prim:DocumentInfo Version="1.0"/>
+                    <General DisplayNameES="Engineering" ProjectRelatedPath=<%= Path.GetDirectoryName(Tpf) %>/>
+                </InvocationInterface>
+        X.Save(Tpf)
+        Dim Ini As New IOLDT_P.clsIni(Path.Combine(IOLDT_C.modCommon.PathUserData, "ini.xml"))
+        Ini.TCI_Debug = True
+        Dim TCI As New IOLDT_T.clsTCI(Ini)
+        Assert.True(TCI.ReadTPF("/""" & Tpf & """"))
+        Assert.False(File.Exists(Tpf))
+        Assert.True(TCI.ReadTPF("/" & IOLDT_C.modCommon.PathUserData & "\Temp\call.tpf"))
+        Assert.True(File.Exists(Kept))
     End Sub
 
 End Class
