@@ -30,6 +30,20 @@ Public Class CatalogTests
         Return Names
     End Function
 
+    ''' <summary>
+    ''' The main program names its catalog folder with "\" (PathUserData &amp; "\Devices\IO-Link"):
+    ''' the IODDs in it make up the catalog at the start.
+    ''' </summary>
+    <Fact>
+    Public Sub DeviceCatalog_ReadsTheIODDsInTheFolderAsTheProgramNamesIt()
+        Dim Root As String = NewFolder()
+        Directory.CreateDirectory(Path.Combine(Root, "IO-Link"))
+        For Each F As String In Directory.GetFiles(DataDir("Devices"))
+            File.Copy(F, Path.Combine(Root, "IO-Link", Path.GetFileName(F)))
+        Next
+        Assert.Equal(2, CatalogNames(New clsDeviceCatalog(Root & "\IO-Link", clsText.e_Language.en)).Count)
+    End Sub
+
     <Fact>
     Public Sub DeviceCatalog_ImportsListsParsesAndDeletesIODDs()
         Dim Repo As String = NewFolder()
