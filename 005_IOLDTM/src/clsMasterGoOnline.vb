@@ -138,6 +138,9 @@ Public Class clsMasterGoOnline
             Exit Sub
         End If
 
+        ' A port that has answered already is not taken again, so a repeated reply cannot start
+        ' the comparison a second time.
+        If Port < mp.Length AndAlso Not IsNothing(mp(Port)) Then Exit Sub
         Dim fInit As Boolean = True
 
         For i = 0 To mp.Length - 1
@@ -303,7 +306,7 @@ Public Class clsMasterGoOnline
         End If
 
         OnlineCnt += 1
-        If OnlineCnt < IOLM.GetNbOfPorts Then Exit Sub
+        If OnlineCnt <> IOLM.GetNbOfPorts Then Exit Sub
         ' Reset so that Online5 counts the second round from zero.
         OnlineCnt = 0
 
@@ -340,7 +343,7 @@ Public Class clsMasterGoOnline
         End If
 
         OnlineCnt += 1
-        If OnlineCnt < IOLM.GetNbOfPorts Then Exit Sub
+        If OnlineCnt <> IOLM.GetNbOfPorts Then Exit Sub
 
         cbResult.Invoke(Master_Interface.eGoOnlineResult.isOnline)
 

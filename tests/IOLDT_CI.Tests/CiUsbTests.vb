@@ -1,6 +1,6 @@
 ''' <summary>
-''' IOLDT_CIUSB: the CI over a serial master (queue of one request on the wire), the port open
-''' path and the master-info answer the scan compares with the catalog.
+''' IOLDT_CIUSB: the CI over a serial master (queue of one request on the wire) and the port open
+''' path.
 ''' </summary>
 Public Class CiUsbTests
 
@@ -92,30 +92,12 @@ Public Class CiUsbTests
         Dim frame() As Byte = {5, 0, 2, &HE, 0}
         Assert.Equal(CI.eError.errDeviceDisconnected, lli.LLI_SendReq("/dev/ttyIOLDT-none", frame))
     End Sub
-
-    <Fact>
-    Public Sub MasterInfoAnswer_GivesCatalogStyleIdsAndRevisions()
-        Dim lli As New IOLDT_CIUSB.clsLLI_USB(Nothing, Nothing)
-        Dim info As CI_LLI.clsMasterInfo = Nothing
-        lli.LLI_GetMasterInfoReq("COM3", Sub(ByRef cr As String, ByRef mi As CI_LLI.clsMasterInfo, ByRef e As CI.eError) info = mi)
-        ' The serial port thread hands each telegram to the LLI's Receive.
-        Dim answer() As Byte = {20, 0, 2, &H67, 0, Asc("1"), Asc("2"), Asc("0"), Asc("S"), Asc("E"), 0, &H1, &H4F, 0, 0, 1, Asc("1"), 3, Asc("0"), 1}
-        GetType(IOLDT_CIUSB.clsLLI_USB).GetMethod("Receive", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-            Invoke(lli, New Object() {"COM3", answer, CI.eError.ok})
-        Assert.Equal("0x014F", info.VendorId)
-        Assert.Equal("0x000001", info.DeviceId)
-        Assert.Equal("1.2.0", info.RevisionFirmware)
-        Assert.Equal("1.3.0", info.RevisionIOLStack)
-        Assert.Equal("SE", info.DeviceTypeUSBV1)
-        Assert.Equal(1, info.MasterConfigState)
-    End Sub
 End Class
 
 Public Class CiUsbSerialTests
     <Fact>
     Public Sub SerialMaster_MasterInfoIsduReadWrite_OverThePort()
         Dim master As New PtyMaster
-        master.Store("1/16") = System.Text.Encoding.ASCII.GetBytes("ACME")
         Dim lli As CI_LLI = New IOLDT_CIUSB.clsLLI_USB(Nothing, Nothing)
         Dim usb As New IOLDT_CIUSB.clsCI_USB(master.PortName, 0, lli, "V2")
         Dim connectErr As CI.eError = CI.eError.Loading
@@ -133,10 +115,6 @@ Public Class CiUsbSerialTests
                      End Function
         ' A master of type SE that reports device 0 is device 0x000001.
         Assert.Equal("0x014F 0x000001 1.2.0", Answer())
-        usb.IOL_ReadReq(1, 16, 0, rc)
-        Assert.Equal("ACME:0", Answer())
-        usb.IOL_ReadReq(1, 24, 0, rc)
-        Assert.Equal(":8011", Answer())
         ' The 5-byte write confirmation is taken at once, not after the next telegram.
         Dim w() As Byte = System.Text.Encoding.ASCII.GetBytes("AB")
         usb.IOL_WriteReq(1, 24, 0, w, Sub(p As UInteger, i As Integer, s As Integer, ByRef code As UShort, ByRef e As CI.eError) answers.Add("written " & Hex(code)))

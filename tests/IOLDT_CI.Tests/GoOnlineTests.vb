@@ -1,0 +1,124 @@
+''' <summary>
+''' A master going online and its process data over IOLDT_CIUSB's queue (one request on the wire),
+''' as IOLDT_M's go-online chain and a device's process-data read use it.
+''' </summary>
+Public Class GoOnlineTests
+
+    ''' <summary>Test helper: a master behind the CI_LLI calls that answers each telegram in turn on
+    ''' a thread of its own, as the serial port's thread hands them on: GETMASTERINFO (vendor
+    ''' 0x7FFF, device 0x000042), GETPORTCONFIG from and SETPORTCONFIG into its port store,
+    ''' READPROCESSDATAINPUTS from its inputs (valid). The last port's GETPORTCONFIG confirmation
+    ''' is handed on twice, as it reaches the go-online chain twice through clsCI_USB's queue.</summary>
+    Private Class SerialMaster
+        Implements CI_LLI
+        Public ReadOnly Commands As New Concurrent.ConcurrentQueue(Of Byte)
+        Public ReadOnly Inputs As New Dictionary(Of Integer, Byte())
+        Private ReadOnly Ports(3)() As Byte
+        Private ReadOnly Wire As New Concurrent.BlockingCollection(Of Byte())
+        Private Rec As CI_LLI.LLI_ReceiveCon
+
+        Public Sub New()
+            For p As Integer = 0 To 3
+                Ports(p) = New Byte(30) {}
+            Next
+            Dim t As New Threading.Thread(AddressOf Serve) With {.IsBackground = True}
+            t.Start()
+        End Sub
+
+        Private Sub Serve()
+            For Each f() As Byte In Wire.GetConsumingEnumerable()
+                Commands.Enqueue(f(3))
+                Dim r() As Byte
+                Select Case f(3)
+                    Case &H67
+                        r = {20, 0, 2, &H67, 0, Asc("1"), Asc("0"), Asc("0"), Asc("S"), Asc("E"), 0, &H7F, &HFF, 0, 0, &H42, Asc("1"), 3, Asc("0"), 0}
+                    Case &H10
+                        r = New Byte() {37, 0, 2, &H10, f(4), 0}.Concat(Ports(f(4))).ToArray
+                    Case &HF
+                        Ports(f(4)) = f.Skip(6).ToArray
+                        r = {6, 0, 2, &HF, f(4), 0}
+                    Case Else
+                        r = New Byte() {CByte(6 + Inputs(f(4)).Length), 0, 2, 10, f(4)}.Concat(Inputs(f(4))).Concat({0}).ToArray
+                End Select
+                Rec("COM9", r, CI.eError.ok)
+                If f(3) = &H10 AndAlso f(4) = 3 Then
+                    Threading.Thread.Sleep(50)
+                    Rec("COM9", r, CI.eError.ok)
+                End If
+            Next
+        End Sub
+
+        Public Function LLI_Connect(CommRef As String, baudrate As UInteger, ProtocolRevision As String, drec As CI_LLI.LLI_ReceiveCon, ddis As CI_LLI.LLI_DisconnectCon) As CI.eError Implements CI_LLI.LLI_Connect
+            Rec = drec
+            Return CI.eError.success
+        End Function
+        Public Function LLI_SendReq(CommRef As String, ByRef Data() As Byte) As CI.eError Implements CI_LLI.LLI_SendReq
+            Wire.Add(Data.ToArray)
+            Return CI.eError.success
+        End Function
+        Public Function LLI_IsConnected(CommRef As String) As Boolean Implements CI_LLI.LLI_IsConnected
+            Return Not IsNothing(Rec)
+        End Function
+        Public Sub LLI_Disconnect(CommRef As String) Implements CI_LLI.LLI_Disconnect
+        End Sub
+        Public Sub LLI_GetMasterInfoReq(CommRef As String, d As CI_LLI.LLI_GetMasterInfoCon) Implements CI_LLI.LLI_GetMasterInfoReq
+        End Sub
+        Public Sub LLI_MasterDiscoveryGetReq(CommRef As String, ByRef IOLMasters As CI_LLI.clsMasterDiscoveryList, d As CI_LLI.LLI_MasterDiscoveryGetCon) Implements CI_LLI.LLI_MasterDiscoveryGetReq
+        End Sub
+        Public Sub LLI_MasterDiscoverySetReq(CommRef As String, ByRef DiscoverySet As CI_LLI.clsMasterDiscoverySet, d As CI_LLI.LLI_MasterDiscoverySetCon) Implements CI_LLI.LLI_MasterDiscoverySetReq
+        End Sub
+        Public Sub LLI_MasterDiscoveryBlinkReq(CommRef As String, d As CI_LLI.LLI_MasterDiscoveryBlinkCon) Implements CI_LLI.LLI_MasterDiscoveryBlinkReq
+        End Sub
+        Public Function Open() As Boolean Implements CI_LLI.Open
+            Return True
+        End Function
+        Public Function Install() As Boolean Implements CI_LLI.Install
+            Return True
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' A master whose ports are all inactive takes the project's configuration: each port is
+    ''' cleared once and written once (8 SETPORTCONFIG for 4 ports), and the master is online once.
+    ''' </summary>
+    <Fact>
+    Public Sub GoOnline_WritesEachPortOnceAndReportsOnlineOnce()
+        Dim Dir As String = Path.Combine(Path.GetTempPath(), "IOLDT_CI_" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(Dir)
+        For Each F As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Devices", "Master"))
+            File.Copy(F, Path.Combine(Dir, Path.GetFileName(F)))
+        Next
+        Dim MC As New IOLDT_MC.clsMasterCatalog(Dir, IOLDT_C.clsText.e_Language.en)
+        Dim link As New SerialMaster
+        Dim usb As New IOLDT_CIUSB.clsCI_USB("COM9", 0, link, "V2")
+        Dim M As New IOLDT_M.clsMaster(MC.GetMasterType("0x7FFF", "0x000042"), usb, link, Nothing, "SUB_TOPOL_M001")
+        M.MasterInstanceData.UniqueDeviceIdentifier = "COM9"
+        M.MasterInstanceData.CommRef = "COM9"
+        Dim Results As New Concurrent.BlockingCollection(Of IOLDT_M.Master_Interface.eGoOnlineResult)
+        Dim G As New IOLDT_M.clsMasterGoOnline(M, Nothing, Nothing)
+        G.GoOnline(Sub(R) Results.Add(R), Nothing, Nothing)
+        Dim First As IOLDT_M.Master_Interface.eGoOnlineResult
+        Assert.True(Results.TryTake(First, 5000))
+        Assert.Equal(IOLDT_M.Master_Interface.eGoOnlineResult.isOnline, First)
+        Threading.Thread.Sleep(1000)
+        Assert.Equal(0, Results.Count)
+        Assert.Equal(8, link.Commands.Where(Function(C) C = &HF).Count)
+    End Sub
+
+    ''' <summary>
+    ''' A port's process-data input answer: 6 bytes of header and flag around the data.
+    ''' </summary>
+    <Fact>
+    Public Sub ProcessDataInput_IsTheDataWithoutTheValidFlag()
+        Dim link As New SerialMaster
+        link.Inputs(1) = {&H12, &H34}
+        Dim usb As New IOLDT_CIUSB.clsCI_USB("COM9", 0, link, "V2")
+        usb.IOL_ConnectReq("COM9", 921600, 3, Sub(ByRef e As CI.eError) Return, Nothing, Nothing)
+        Dim Got As New Concurrent.BlockingCollection(Of CI.clsProcessData)
+        usb.IOL_ReadProcessDataInputsReq(1, Sub(ByRef PD() As CI.clsProcessData, ByRef e As CI.eError) Got.Add(PD(0)))
+        Dim D As CI.clsProcessData = Nothing
+        Assert.True(Got.TryTake(D, 3000))
+        Assert.Equal({&H12, &H34}, D.data)
+        Assert.True(D.PDvalid)
+    End Sub
+End Class
