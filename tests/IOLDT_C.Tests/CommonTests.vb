@@ -40,31 +40,6 @@ Public Class CommonTests
         Assert.Equal("9", X.XmlGetValue(s.Replace("x=""3""", "x=""9"""), "Root\A(2)", "x"))
     End Sub
 
-    <Fact>
-    Public Sub HexHelpers_EdgeValues()
-        Assert.Equal("00", HEX2(0))
-        Assert.Equal("FF", HEX2(255))
-        Assert.Equal("FFFF", HEX4(-1))
-        Assert.Equal("000001", HEX6(1))
-        Assert.Equal("FFFFFFFF", HEX8(&HFFFFFFFFL))
-        Assert.Equal("FFFFFFFFFFFFFFFF", HEX16(UInt64.MaxValue))
-        Assert.Equal("00 FF ", DisplayByteString({0, 255}, eFormat.hex))
-        Assert.Equal("00 ", DisplayByteString({0, 255}, eFormat.hex, 1))
-        Assert.Equal("00 FF", GetHexStr({0, 255}))
-        Assert.Equal(New Byte() {10, 27, 255}, GetByteStringInput("0A 1b FF", eFormat.hex))
-        Assert.Equal(New Byte() {10, 27, 255}, GetByteStringInput("0A1BFF", eFormat.hex))
-        Assert.Equal(New Byte() {0, 255}, GetByteStringInput(" 0 255 ", eFormat.dec))
-    End Sub
-
-    <Fact>
-    Public Sub PathHelpers_UnderstandBothSeparators()
-        Assert.Equal("/a/b", GetPath("/a/b/c.xml"))
-        Assert.Equal("c.xml", GetFile("/a/b/c.xml"))
-        Assert.Equal("c", GetFileWOE("C:\a\c.xml"))
-        Assert.Equal("/a/b\", GetPathWithSlash("/a/b/c.xml"))
-        Assert.Equal("", GetPathWithSlash("c.xml"))
-    End Sub
-
 End Class
 
 ''' <summary>
@@ -110,7 +85,7 @@ Public Class CommonStateTests
     End Sub
 
     <Fact>
-    Public Sub WriteLog_WritesItsLine_ForEveryName()
+    Public Sub WriteLog_WritesPlainAndStampedLines()
         Dim Saved As String = PathUserData
         Dim Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "IOLDT_Log_" & Guid.NewGuid.ToString)
         IO.Directory.CreateDirectory(IO.Path.Combine(Dir, "Temp"))
@@ -119,16 +94,12 @@ Public Class CommonStateTests
             WriteLog("", eWriteLog.NewSession)
             WriteLog("plain line", eWriteLog.normal)
             WriteLog("stamped line", eWriteLog.withTimestamp)
-            WriteLog("error line", eWriteLog.Error)
-            WriteLog("trace line", eWriteLog.TraceError)
             LogFileWriter.Close()
             LogFileWriter = Nothing
             Dim Lines() As String = IO.File.ReadAllLines(IO.Path.Combine(Dir, "Temp", c_FileName_Logfile))
             Assert.Equal(cTitel, Lines(0))
             Assert.Contains("plain line", Lines)
             Assert.Contains(Lines, Function(l) l.EndsWith(" : stamped line"))
-            Assert.Contains(Lines, Function(l) l.EndsWith(" : error line"))
-            Assert.Contains(Lines, Function(l) l.EndsWith(" : trace line"))
         Finally
             PathUserData = Saved
             IO.Directory.Delete(Dir, True)

@@ -70,21 +70,33 @@ Public Class DeviceTests
     End Sub
 
     <Fact>
-    Public Sub Device_SavedToTheProjectAndLoadedBack_KeepsItsValues()
-        Dim Cat As clsDeviceCatalog = SensorCatalog()
+    Public Sub Device_SavedWithTheProjectAndOpenedAgain_KeepsItsValues()
+        Dim Root As String = NewFolder()
+        Directory.CreateDirectory(Path.Combine(Root, "Master"))
+        For Each F As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Devices", "Master"))
+            File.Copy(F, Path.Combine(Root, "Master", Path.GetFileName(F)))
+        Next
+        Directory.CreateDirectory(Path.Combine(Root, "IO-Link"))
+        For Each F As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data"))
+            File.Copy(F, Path.Combine(Root, "IO-Link", Path.GetFileName(F)))
+        Next
+        Dim MC As New clsMasterCatalog(Path.Combine(Root, "Master"), clsText.e_Language.en)
+        Dim Cat As New clsDeviceCatalog(Path.Combine(Root, "IO-Link"), clsText.e_Language.en)
+        Dim P As New IOLDT_P.clsProject(MC, MC, Cat, Cat, Nothing, Nothing, Root, AddressOf msg, "en")
+        Dim Id As String = P.CreateNewMaster("0x7FFF", "0x000042", "SUB_TOPOL", Nothing)
         Dim D As Device_Interface = NewSensor(Cat)
         Dim xml As String = Nothing
         D.VariableInstance(65).Value(2).PutValueUI("1", xml, "", "", "")
-        Dim SW As New StringWriter
-        Using W As New System.Xml.XmlTextWriter(SW)
-            D.WriteAsXML(W)
-        End Using
-        ' Loaded as a project is: one item value per saved Item, found by its variable's index.
-        Dim Items() As clsVariableInstanceItemValue = XDocument.Parse(SW.ToString).Descendants("Item").Select(
-            Function(I) New clsVariableInstanceItemValue(Nothing, CUShort(I.@subindex), D.DeviceType.ProfileBody.DeviceFunction.GetVariable(I.Parent.@variableID).index) With
-                {.Value = I.@value, .State = [Enum].Parse(GetType(e_VariableState), I.@state)}).ToArray
-        Dim Loaded As Device_Interface = NewSensor(Cat)
-        Assert.True(Loaded.PutRWVariableInstanceItemValues(Items))
+        P.GetMaster(Id).IOL_Master_Port(0).Device = D
+        P.FileName = Path.Combine(Root, "Plant.xml")
+        P.Changed = True
+        Assert.Equal(P.FileName, P.Save(Nothing, False, False, ""))
+
+        ' Opened as the main window opens a project: clsProject reads the saved items back.
+        Dim Q As New IOLDT_P.clsProject(MC, MC, Cat, Cat, Nothing, Nothing, Root, AddressOf msg, "en")
+        Dim Update As Boolean
+        Assert.Equal(P.FileName, Q.OpenProject(P.FileName, Device_Interface.eUserRole.SpecialistRole, Update))
+        Dim Loaded As Device_Interface = Q.GetMaster(Q.GetMasterKey(0)).IOL_Master_Port(0).Device
         Assert.Equal({"-5", "1"}, {Loaded.VariableInstance(65).Value(1).Value, Loaded.VariableInstance(65).Value(2).Value})
         Assert.Equal(e_VariableState.database, Loaded.VariableInstance(65).Value(2).State)
     End Sub

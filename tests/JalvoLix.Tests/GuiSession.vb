@@ -41,12 +41,32 @@ Public Class GuiSession
         If Display Is Nothing Then Throw New InvalidOperationException("no Xvfb display")
     End Sub
 
+    ''' <summary>Runs the program; Mono's trace of MsgBox on its output names each message shown.</summary>
     Public Function Run(args As String) As Process
-        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDir, Exe) & """ " & args) With {.UseShellExecute = False, .WorkingDirectory = AppDir}
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDir, Exe) & """ " & args) With {.UseShellExecute = False, .WorkingDirectory = AppDir, .RedirectStandardOutput = True}
         psi.EnvironmentVariables("DISPLAY") = Display
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        psi.EnvironmentVariables("MONO_ENV_OPTIONS") = "--trace=M:Microsoft.VisualBasic.Interaction:MsgBox"
         App = Process.Start(psi)
+        AddHandler App.OutputDataReceived, Sub(o, e)
+                                               SyncLock Messages
+                                                   Messages.AppendLine(e.Data)
+                                               End SyncLock
+                                           End Sub
+        App.BeginOutputReadLine()
         Return App
+    End Function
+    Private ReadOnly Messages As New System.Text.StringBuilder
+
+    ''' <summary>Waits for the program's message box that shows this text; returns its OK button.</summary>
+    Public Function WaitForMessage(text As String) As String
+        For i = 1 To 120
+            SyncLock Messages
+                If Messages.ToString.Contains(text) Then Return WaitForWindow("^OK$")
+            End SyncLock
+            Thread.Sleep(500)
+        Next
+        Return Nothing
     End Function
 
     ''' <summary>Install run "/DEMO", then a start that logs in as Operator (the INI's Operator password).</summary>

@@ -82,7 +82,7 @@ Public Class MainWindowJobTests
 
                 File.WriteAllText(iodd, File.ReadAllText(iodd).Replace("A sensor for the test", "A changed sensor"))
                 Import(s, iodd)
-                Assert.NotNull(s.WaitForWindow("^OK$"))    ' the program's import error message
+                Assert.NotNull(s.WaitForMessage("Error with import IODD '" & iodd))
                 s.XDoTool("key Return")
                 Assert.False(File.Exists(copied))
                 Assert.True(s.AppRunning)
@@ -109,7 +109,7 @@ Public Class MainWindowJobTests
             Assert.NotNull(s.WaitForWindow("^Operator$"))   ' the role in the toolbar
 
             ChangeLogin(s, "wrong")
-            Assert.NotNull(s.WaitForWindow("^OK$"))    ' the wrong-password message
+            Assert.NotNull(s.WaitForMessage("Wrong password."))
             s.XDoTool("key Return")
             s.Click(507, 469)   ' Cancel: the role stays
             Assert.True(s.WaitForNoWindow("^Log In$"))
@@ -138,7 +138,7 @@ Public Class MainWindowJobTests
             s.XDoTool("key ctrl+a")
             s.XDoTool("type --delay 20 Plant-IODD1.0.1.xml")
             s.XDoTool("key Return")
-            Assert.NotNull(s.WaitForWindow("^OK$"))     ' the name is reserved for device descriptions
+            Assert.NotNull(s.WaitForMessage("This name is reserved for device descriptions"))
             s.XDoTool("key Return")
             Assert.NotNull(s.WaitForWindow("^Yes$"))    ' Exit without saving?
             s.XDoTool("key Return")
@@ -152,12 +152,27 @@ Public Class MainWindowJobTests
     End Sub
 
     <Fact>
-    Public Sub PCInterfaceDraggedOntoTheTopologyOpensItsPanel()
+    Public Sub PCInterfaceDraggedOntoTheTopologyIsSavedWithTheProject()
         Using s As New GuiSession
             s.InstallDemoAndLogIn()
             s.WidenCatalog()
             s.Drag(1094, 230, 102, 395)     ' ELNERO USB IO-Link Master onto the empty topology
             Assert.NotNull(s.WaitForWindow("^Search interfaces$"))  ' the master's panel
+            s.Click(28, 14)     ' File
+            s.Click(60, 163)    ' Exit
+            Assert.NotNull(s.WaitForWindow("^Yes$"))    ' Save the project?
+            s.XDoTool("key Return")
+            Assert.NotNull(s.WaitForWindow("^Save project$"))
+            s.XDoTool("key ctrl+a")
+            s.XDoTool("type --delay 20 Plant.xml")
+            s.XDoTool("key Return")
+            For i = 1 To 40
+                If Not s.AppRunning Then Exit For
+                System.Threading.Thread.Sleep(250)
+            Next
+            modCommon.Project = New clsProject
+            Assert.Equal(0, modCommon.Project.LoadProjectFile(Path.Combine(s.AppDir, "Projects", "Plant.xml")))
+            Assert.Equal({"ELNERO USB IO-Link Master"}, modCommon.Project.Devices.Select(Function(d) d.CatalogInfo.ProductName))
         End Using
     End Sub
 

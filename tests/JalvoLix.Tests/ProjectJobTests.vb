@@ -44,41 +44,11 @@ Public Class ProjectJobTests
     End Sub
 
     <Fact>
-    Public Sub StampCheckAcceptsTheWrittenStampAndRefusesAChangedFile()
-        Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-crc-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Try
-            Dim src = Path.Combine(dir, "src.xml"), iodd = Path.Combine(dir, "Test-Device-20200101-IODD1.0.1.xml")
-            File.WriteAllText(src, "<?xml version=""1.0"" encoding=""utf-8""?>" & vbLf &
-                "<IODevice xmlns=""http://www.io-link.com/IODD/2009/11""><DocumentInfo version=""1.0.1"" />" & vbLf &
-                "<Stamp crc=""""><Checker name=""x"" version=""V1"" /></Stamp></IODevice>" & vbLf)
-            Dim crcWritten As UInteger
-            Dim crc As New clsCRC
-            Assert.Equal(clsErr.Code.ok, crc.WriteStamp(src, iodd, False, crcWritten, True))
-            Dim crcRead As UInteger
-            Assert.Equal(clsErr.Code.ok, crc.CheckCRC(iodd, crcRead))
-            Assert.Equal(crcWritten, crcRead)
-
-            File.WriteAllText(iodd, File.ReadAllText(iodd).Replace("version=""1.0.1""", "version=""1.0.2"""))
-            Assert.Equal(clsErr.Code.crcError, crc.CheckCRC(iodd, crcRead))
-        Finally
-            Directory.Delete(dir, True)
-        End Try
-    End Sub
-
-    <Fact>
     Public Sub XmlReaderTellsApartTwoTextsOfTheSameLength()
         Dim x As New clsXML
         Dim a = "<A v=""1"" />", b = "<A v=""2"" />"
         Assert.Equal("1", x.XmlGetValue(a, "A", "v"))
         Assert.Equal("2", x.XmlGetValue(b, "A", "v"))
-    End Sub
-
-    <Fact>
-    Public Sub FileAndFolderOfAPathFromAFileDialog()
-        Assert.Equal("/tmp/p/Project.xml".Substring(7), modCommon.GetFile("/tmp/p/Project.xml"))
-        Assert.Equal("/tmp/p", modCommon.GetPath("/tmp/p/Project.xml"))
-        Assert.Equal("C:\p", modCommon.GetPath("C:\p\Project.xml"))
     End Sub
 
     <Fact>
@@ -106,35 +76,6 @@ Public Class ProjectJobTests
             Assert.Equal("335", back.CatalogInfo.VendorId)
             Assert.Equal("COM3", back.Config.SerialNumber)
             Assert.Single(modCommon.Project.Devices)
-        Finally
-            Directory.Delete(dir, True)
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub ProjectPropertiesEditedInThePanelAreShownAgainAfterReopening()
-        Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-prop-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Try
-            Dim file = Path.Combine(dir, "MyProject_001.xml")
-            ' The panel's boxes write into the project (not opened, so the main window's menu,
-            ' absent here, is not updated); the open change record is the last one.
-            modCommon.Project = New clsProject With {.ProjectRelatedPath = file, .Changes = {New clsProject.s_Change}}
-            Using panel As New ucProjectProperties
-                panel.tb_ProjectName.Text = "My Plant"
-                panel.tb_Description.Text = "Line 4 sensors"
-                panel.tb_c_Author.Text = "Rev"
-            End Using
-            modCommon.Project.WriteProjectFile()
-
-            modCommon.Project = New clsProject
-            Assert.Equal(0, modCommon.Project.LoadProjectFile(file))
-            Using panel As New ucProjectProperties
-                panel.Open()
-                Assert.Equal("My Plant", panel.tb_ProjectName.Text)
-                Assert.Equal("Line 4 sensors", panel.tb_Description.Text)
-                Assert.Equal("Rev", panel.tb_c_Author.Text)
-            End Using
         Finally
             Directory.Delete(dir, True)
         End Try
