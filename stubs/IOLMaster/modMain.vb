@@ -58,6 +58,9 @@ Module modMain
             Return 1
         End Try
         If udp Is Nothing AndAlso Not pty Then udp = "127.0.0.1"
+        For Each d As Integer() In devices
+            Console.WriteLine("port " & d(0) & ": device 0x" & Hex(d(1)).PadLeft(4, "0"c) & " 0x" & Hex(d(2)).PadLeft(6, "0"c))
+        Next
 
         ' The UDP master and the serial master as the master catalog describes them.
         If udp IsNot Nothing Then StartUdp(NewMaster(If(master, {&H7FFF, &H42}), devices), udp)
@@ -76,7 +79,6 @@ Module modMain
         Dim m As New clsMaster(id(0), id(1), 4)
         For Each d As Integer() In devices
             m.AddDevice(d(0), d(1), d(2), If(d.Length > 3, d(3), 2), If(d.Length > 4, d(4), 1))
-            Console.WriteLine("port " & d(0) & ": device 0x" & Hex(d(1)).PadLeft(4, "0"c) & " 0x" & Hex(d(2)).PadLeft(6, "0"c))
         Next
         Return m
     End Function
