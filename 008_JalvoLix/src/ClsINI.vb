@@ -230,6 +230,7 @@ Public Class ClsIni
         Dim AppP As String
 
         AppP = My.Application.Info.DirectoryPath & "\IO-Link Device Tool INI.xml"
+        Read_Ini()
         Try
             Kill(AppP)
         Catch ex As Exception
@@ -932,6 +933,7 @@ Public Class ClsIni
         Dim Folder As Object
 
         Folder = Environment.GetFolderPath(Environment.SpecialFolder.System)
+        If Folder = "" Then Folder = Environment.ExpandEnvironmentVariables("%windir%\system32")
 
         If Dir(CType(Folder & "\TMGnet.dll", String), FileAttribute.Normal) = "" Then
             My.Computer.FileSystem.CopyFile(Application.StartupPath & "\DRIVER" & "\TMGnet.dll", CType(Folder & "\TMGnet.dll", String))
@@ -1044,6 +1046,7 @@ Public Class ClsIni
     Private Sub InstallFDT100()
         Dim Folder As Object
         Folder = Environment.GetFolderPath(Environment.SpecialFolder.System)
+        If Folder = "" Then Folder = Environment.ExpandEnvironmentVariables("%windir%\system32")
 
         If Dir(CType(Folder & "\FDT100.dll", String), FileAttribute.Normal) = "" Then
             My.Computer.FileSystem.CopyFile(Application.StartupPath & "\DRIVER" & "\FDT100.dll", CType(Folder & "\FDT100.dll", String))

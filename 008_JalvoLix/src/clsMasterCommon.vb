@@ -290,13 +290,13 @@ Public Class clsMasterCommon
         ' The three images are written into the same folder as the generated description on every
         ' call, overwriting the earlier copies.
         With My.Resources.ELNERO_Generic_icon
-            .Save(My.Application.Info.DirectoryPath & "\Devices\IO-Link\ELNERO-Generic-icon.png")
+            .Save(IO.Path.Combine(My.Application.Info.DirectoryPath, "Devices", "IO-Link", "ELNERO-Generic-icon.png"))
         End With
         With My.Resources.ELNERO_Generic_logo
-            .Save(My.Application.Info.DirectoryPath & "\Devices\IO-Link\ELNERO-Generic-logo.png")
+            .Save(IO.Path.Combine(My.Application.Info.DirectoryPath, "Devices", "IO-Link", "ELNERO-Generic-logo.png"))
         End With
         With My.Resources.ELNERO_Generic_pic
-            .Save(My.Application.Info.DirectoryPath & "\Devices\IO-Link\ELNERO-Generic-pic.png")
+            .Save(IO.Path.Combine(My.Application.Info.DirectoryPath, "Devices", "IO-Link", "ELNERO-Generic-pic.png"))
         End With
 
         Dim Releasedate = CStr(iodd.DocumentInfo.releaseDate.Year) & Right("0" & CStr(iodd.DocumentInfo.releaseDate.Month), 2) & Right("0" & CStr(iodd.DocumentInfo.releaseDate.Day), 2)

@@ -131,7 +131,8 @@ Public Class ClsTPF
         End If
         ' Leading spaces, quotes and slashes are skipped. For example, ` "C:\a\b.xml"` gives
         ' `C:\a\b.xml"`, and the trailing quote is cut below. A command made only of these
-        ' characters gives an empty name.
+        ' characters gives an empty name. A slash right before a name without a drive letter stays,
+        ' as the root of a "/" path.
         For pos = 1 To Len(command)
             Select Case Mid(command, pos, 1)
                 Case " ", """", "/" 'all Masks are located before the first free space , (") and (/)
@@ -139,12 +140,13 @@ Public Class ClsTPF
             End Select
         Next
         fileName = Mid(command, pos, Len(command))
+        If Mid(command, pos - 1, 1) = "/" And Mid(fileName, 2, 1) <> ":" Then fileName = "/" & fileName
         If Right(fileName, 1) = """" Then fileName = Mid(fileName, 1, Len(fileName) - 1)
         If LCase(INI.DTini.TPFsave) = "yes" Then
             tpfName = ""
-            ' tpfName is everything after the last backslash, or the whole name if there is none.
+            ' tpfName is everything after the last "\" or "/", or the whole name if there is none.
             For i = Len(fileName) To 1 Step -1
-                If Mid(fileName, i, 1) = "\" Then Exit For
+                If Mid(fileName, i, 1) = "\" Or Mid(fileName, i, 1) = "/" Then Exit For
                 tpfName = Mid(fileName, i, 1) & tpfName
             Next
             ' Nothing is moved when the file already lies in the program's TPF folder, given

@@ -99,15 +99,15 @@ Public Class frmCheckIOLConfig
                             ByVal e As System.EventArgs) _
                             Handles cmdOk.Click
         Übernehmen = True
-        ' Hide keeps the form alive so the caller can still read Übernehmen.
-        Me.Hide()
+        ' Close ends the dialog; the form stays alive so the caller can still read Übernehmen.
+        Me.Close()
     End Sub
 
     Private Sub cmdAbbruch_Click(ByVal sender As System.Object, _
                                  ByVal e As System.EventArgs) _
                                  Handles cmdAbbruch.Click
         Übernehmen = False
-        Me.Hide()
+        Me.Close()
     End Sub
 
 

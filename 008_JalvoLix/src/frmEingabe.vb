@@ -15,10 +15,10 @@ Public Class frmEingabe
         Select Case e.KeyChar
             Case Chr(13) 'Enter
                 ' Enter keeps the typed text in TextBox1 for the caller.
-                Me.Hide()
+                Me.Close()
             Case Chr(27) 'Escape
                 TextBox1.Text = Wert
-                Me.Hide()
+                Me.Close()
         End Select
     End Sub
 End Class

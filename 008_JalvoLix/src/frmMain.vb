@@ -124,7 +124,7 @@ Partial Public Class frmMain
             ' This run only sets up the installation from the command line. INI.Init receives the
             ' parsed OEM and language, then the process ends, so the normal start below never runs
             ' in the same launch.
-            INI.Init(INI.DTini.Language, INI.DTini.OEM, TreeViewKatalog, True)
+            INI.Init(INI.DTini.Language.ToString, INI.DTini.OEM, TreeViewKatalog, True)
             End
         End If
 
@@ -377,6 +377,7 @@ Partial Public Class frmMain
 
         ' The new project keeps the simulation state the menu shows (in the demo it is locked on).
         Project = New clsProject With {.Simulation = TSM_Simulation.Checked}
+        TreeViewTopologie.SelectedNode = Nothing
         TreeViewTopologie.Nodes.Clear()
         Project.ProjectRelatedPath = ""
 

@@ -18,7 +18,7 @@ Public Class frmScopeConfig
 
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         resultOk = False
-        Me.Hide()
+        Me.Close()
     End Sub
 
     ''' <summary>
@@ -43,7 +43,7 @@ Public Class frmScopeConfig
             cbD2Text = ""
         End If
         resultOk = True
-        Me.Hide()
+        Me.Close()
     End Sub
 
     ''' <summary>

@@ -100,16 +100,22 @@ Module modCommon
         End Sub
     End Class
 
+    Private InstanceLock As IO.FileStream
+
     ''' <summary>
-    ''' Counts every process with the same executable name. Returns False when only this one runs,
-    ''' because the function value is never set on that path.
+    ''' Counts every process with the same executable name, and takes a lock on a file beside the
+    ''' exe that a running instance holds (Mono lists other instances as "mono-sgen"). Returns
+    ''' False when only this one runs, because the function value is never set on that path.
     ''' </summary>
     Public Function AppPrevInstance(Optional bShowMsg As Boolean = True, Optional bAppActivate As Boolean = True) As Boolean
         'Ermittle, ob "IO-Link Device Tool" bereits gestartet wurden
 
         'Multiple "IO-Link Device Tool" sind nicht zulässig !
 
-        If System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName).Length > 1 Then
+        Dim Locked As Boolean = True
+        InstanceLock = New IO.FileStream(My.Application.Info.DirectoryPath & "\IO-Link Device Tool.lock", IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
+        Try : InstanceLock.Lock(0, 1) : Catch ex As IO.IOException : Locked = False : End Try
+        If System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName).Length > 1 Or Not Locked Then
             If bShowMsg = True Then
                 MsgBox(msg("ApplicationRunning"), MsgBoxStyle.Critical)
             End If

@@ -32,7 +32,7 @@ Public Class ucDT_BNI_PBPN
     End Function
 
     ''' <summary>Fills the port list of a BNI or Cube panel from its topology device.</summary>
-    Friend Shared Sub ShowPorts(ByVal uc As Object, ByVal d As clsProject.s_Device)
+    Friend Shared Sub ShowPorts(ByVal uc As ucDT_BNI_PBPN, ByVal d As clsProject.s_Device)
         Dim lv As ListView = uc.LV_Ports
         lv.Items.Clear()
         If IsNothing(d.IOL_Master_Ports) Then Exit Sub

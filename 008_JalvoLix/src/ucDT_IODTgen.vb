@@ -946,6 +946,7 @@ Public Class ucDT_IODTgen
                 DGV_Parameter.Item(e.ColumnIndex, e.RowIndex).Selected = True
                 Me.SelectedRow = e.RowIndex
                 SelectedIsVariable = True
+                If Not IsNothing(DGV_Parameter(e.ColumnIndex, e.RowIndex).ContextMenuStrip) Then VariablesContextMenuStrip.Show(Cursor.Position)
             End If
         End If
     End Sub
@@ -964,6 +965,7 @@ Public Class ucDT_IODTgen
                 DGV_ProcessData.Item(e.ColumnIndex, e.RowIndex).Selected = True
                 Me.SelectedRow = e.RowIndex
                 SelectedIsVariable = False
+                If Not IsNothing(DGV_ProcessData(e.ColumnIndex, e.RowIndex).ContextMenuStrip) Then VariablesContextMenuStrip.Show(Cursor.Position)
             End If
         End If
 
