@@ -16,6 +16,42 @@ Public Class CiCsTests
         Assert.False(cs.IOL_IsConnected())
     End Sub
 
+    <Fact>
+    Public Sub Connect_ThroughCommServerStandIn_ReadsThePortsDeviceIndex0AndIsdu()
+        ' the stand-in's gateway head: a device 0x7FFE/0x000001 on its port 0 (DP subslot 1)
+        Environment.SetEnvironmentVariable("FDT_GATEWAY", "0:0x7FFE:0x000001")
+        Dim cs As New IOLDT_CICS.clsCI_CS("IOLDT.FdtCommServer", "0x000001", "0x014F", "master1", CI.eBuscategory.busCategoryDPV1)
+        cs.CI_MasterPorts = {New CI.clsCIMasterPort With {.Slot = 1, .SubSlot = 1, .PortMode = CI.eConfiguredMode.PortModeDEVICECOMREADY},
+                             New CI.clsCIMasterPort With {.Slot = 1, .SubSlot = 2, .PortMode = CI.eConfiguredMode.PortModeDEVICECOMREADY}}
+        Dim err As CI.eError = CI.eError.Loading
+        cs.IOL_ConnectReq("dev1", 0, 3, Sub(ByRef e As CI.eError) err = e, Sub(ByRef e As CI.eError) err = e, Nothing)
+        Assert.Equal(CI.eError.none, err)
+        Assert.True(cs.IOL_IsConnected())
+
+        Dim answers As New Concurrent.BlockingCollection(Of String)
+        Dim mc As CI.IOL_GetModeCon = Sub(p As UInteger, ByRef m As CI.clsPortMode, ByRef e As CI.eError) answers.Add((m.DeviceConnected = CI.eDeviceConnected.Yes) & " " & Hex(m.VendorId) & " " & Hex(m.DeviceId))
+        Dim rc As CI.IOL_ReadCon = Sub(p As UInteger, i As Integer, s As Integer, ByRef d() As Byte, ByRef code As UShort, ByRef e As CI.eError) _
+            answers.Add(If(d Is Nothing, "none", BitConverter.ToString(d)) & ":" & Hex(code))
+        Dim Answer = Function() As String
+                         Dim a As String = Nothing
+                         Return If(answers.TryTake(a, 10000), a, "no answer")
+                     End Function
+        ' the identity poll reads index 0 through index 255 (busy until the device has answered)
+        cs.IOL_GetModeReq(0, mc)
+        Assert.Equal("True 7FFE 1", Answer())
+        cs.IOL_ReadReq(0, 0, 0, rc)
+        Assert.Equal("00-00-14-00-11-10-08-7F-FE-00-00-01-00-00-00-00:0", Answer())
+        cs.IOL_ReadReq(0, 19, 0, rc)
+        Assert.Equal(BitConverter.ToString(Text.Encoding.ASCII.GetBytes("0x000001")) & ":0", Answer())
+        ' an index the device lacks, and a port without a device
+        cs.IOL_ReadReq(0, 24, 0, rc)
+        Assert.Equal(":8011", Answer())
+        cs.IOL_GetModeReq(1, mc)
+        Assert.Equal("False 0 0", Answer())
+        cs.IOL_DisconnectReq()
+        Assert.False(cs.IOL_IsConnected())
+    End Sub
+
     Private Const Head As String = "<?xml version=""1.0""?><FDT xmlns=""x-schema:FDTProfinetIOCommunicationSchema.xml"" xmlns:fdt=""x-schema:FDTDataTypesSchema.xml"">"
 
     <Fact>

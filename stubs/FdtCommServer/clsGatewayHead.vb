@@ -1,0 +1,124 @@
+''' <summary>
+''' Stand-in for a PROFIBUS/PROFINET gateway head with IO-Link ports (the BNI/Cube heads that
+''' JalvoLix's ClsBAL0x0B1A and IOLDT_CICS's clsCS_Comm/clsCI_CS address), as its DPV1 records
+''' show it. Index 255 takes an ISDU request [8, port, 2 bytes, 3 read | 2 write, index hi,
+''' index lo, subindex, data...]; its answer is read back from index 255, busy ("80c200") until the
+''' device has answered: the request's 8 bytes with byte 4 = 0 and the data read, or byte 4 = &amp;H80
+''' and the IO-Link error code (2 bytes). Index 200 holds the process data [input length, inputs
+''' of all ports, output length, outputs]. The devices on the ports come from the configuration
+''' "port:VendorId:DeviceId[:inLength:outLength] ..."; each has its own ISDU store.
+''' </summary>
+Public Class clsGatewayHead
+
+    Public Class clsPort
+        Public InLength As Integer = 2
+        Public OutLength As Integer = 1
+        Public Outputs() As Byte
+        Public Isdu As New Dictionary(Of Integer, Byte())  ' key index * 256 + subindex
+    End Class
+
+    ''' <summary>Time an ISDU takes on the IO-Link wire before its answer can be read.</summary>
+    Public Const IsduTime As Integer = 30
+    Public Const Busy As String = "80c200"
+    Public Const InvalidIndex As String = "80b0"
+
+    Public ReadOnly Ports As New SortedDictionary(Of Integer, clsPort)
+    Private ReadOnly Answers As New Dictionary(Of Integer, Byte())   ' by slot
+    Private ReadOnly Due As New Dictionary(Of Integer, DateTime)
+    Private ReadOnly Since As DateTime = Now
+
+    Public Sub New(ByVal Configuration As String)
+        For Each d As String In Split(Trim(Configuration & ""), " ")
+            If d = "" Then Continue For
+            Dim v() As Integer = d.Split(":"c).Select(Function(s) CInt(If(s.StartsWith("0x", StringComparison.OrdinalIgnoreCase), Convert.ToInt64(s.Substring(2), 16), CLng(s)))).ToArray
+            AddDevice(v(0), v(1), v(2), If(v.Length > 3, v(3), 2), If(v.Length > 4, v(4), 1))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A device on a port: direct parameter page (index 0, 16 bytes), vendor name (16), product
+    ''' ID (19) and serial number (21) in its ISDU store.
+    ''' </summary>
+    Private Sub AddDevice(ByVal Port As Integer, ByVal VendorId As Integer, ByVal DeviceId As Integer, ByVal InLength As Integer, ByVal OutLength As Integer)
+        Dim p As New clsPort With {.InLength = InLength, .OutLength = OutLength}
+        ReDim p.Outputs(OutLength - 1)
+        Dim page(15) As Byte
+        page(2) = &H14                                  ' min cycle time 2 ms
+        page(4) = &H11                                  ' revision 1.1
+        page(5) = CByte(InLength * 8 And &H1F) : If InLength > 2 Then page(5) = CByte(&H80 Or (InLength - 1))
+        page(6) = CByte(OutLength * 8 And &H1F) : If OutLength > 2 Then page(6) = CByte(&H80 Or (OutLength - 1))
+        page(7) = CByte(VendorId >> 8) : page(8) = CByte(VendorId And 255)
+        page(9) = CByte(DeviceId >> 16 And 255) : page(10) = CByte(DeviceId >> 8 And 255) : page(11) = CByte(DeviceId And 255)
+        p.Isdu(0) = page
+        p.Isdu(16 * 256) = Text.Encoding.ASCII.GetBytes("Vendor 0x" & Hex(VendorId).PadLeft(4, "0"c))
+        p.Isdu(19 * 256) = Text.Encoding.ASCII.GetBytes("0x" & Hex(DeviceId).PadLeft(6, "0"c))
+        p.Isdu(21 * 256) = Text.Encoding.ASCII.GetBytes("SN" & Hex(DeviceId).PadLeft(6, "0"c) & "P" & Port)
+        Ports(Port) = p
+    End Sub
+
+    ''' <summary>DPV1 write of a record; returns "" or the error code.</summary>
+    Public Function WriteRecord(ByVal Slot As Integer, ByVal Index As Integer, ByVal Data() As Byte) As String
+        SyncLock Me
+            If Index <> 255 OrElse Data.Length < 8 OrElse Data(0) <> 8 Then Return InvalidIndex
+            Answers(Slot) = Isdu(Data)
+            Due(Slot) = Now.AddMilliseconds(IsduTime)
+            Return ""
+        End SyncLock
+    End Function
+
+    ''' <summary>DPV1 read of a record; returns "" with Data, or the error code.</summary>
+    Public Function ReadRecord(ByVal Slot As Integer, ByVal Index As Integer, ByRef Data() As Byte) As String
+        SyncLock Me
+            Select Case Index
+                Case 255
+                    If Not Answers.ContainsKey(Slot) Then Return InvalidIndex
+                    If Now < Due(Slot) Then Return Busy
+                    Data = Answers(Slot)
+                    Answers.Remove(Slot)
+                    Return ""
+                Case 200
+                    Dim inputs As New List(Of Byte), outputs As New List(Of Byte)
+                    For Each p As clsPort In Ports.Values
+                        inputs.AddRange(InputsOf(p))
+                        outputs.AddRange(p.Outputs)
+                    Next
+                    Data = New Byte() {CByte(inputs.Count)}.Concat(inputs).Concat({CByte(outputs.Count)}).Concat(outputs).ToArray
+                    Return ""
+            End Select
+            Return InvalidIndex
+        End SyncLock
+    End Function
+
+    ''' <summary>Process-data inputs: a counter of 100 ms steps since the head started.</summary>
+    Private Function InputsOf(ByVal p As clsPort) As Byte()
+        Dim ticks As Long = CLng((Now - Since).TotalMilliseconds) \ 100
+        Dim b(p.InLength - 1) As Byte
+        For i As Integer = p.InLength - 1 To 0 Step -1
+            b(i) = CByte(ticks And 255) : ticks >>= 8
+        Next
+        Return b
+    End Function
+
+    ''' <summary>Runs an ISDU request on its port's device and gives the answer record.</summary>
+    Private Function Isdu(ByVal f() As Byte) As Byte()
+        Dim head() As Byte = f.Take(8).ToArray
+        Dim key As Integer = (f(5) * 256 + f(6)) * 256 + f(7)
+        Dim p As clsPort = Nothing
+        Ports.TryGetValue(f(1), p)
+        Dim data() As Byte = Nothing
+        If p IsNot Nothing Then
+            If f(4) = 2 Then
+                p.Isdu(key) = f.Skip(8).ToArray
+                data = {}
+            ElseIf f(4) = 3 AndAlso p.Isdu.ContainsKey(key) Then
+                data = p.Isdu(key)
+            End If
+        End If
+        If data Is Nothing Then
+            head(4) = &H80
+            Return head.Concat({CByte(&H80), CByte(&H11)}).ToArray   ' index not available
+        End If
+        head(4) = 0
+        Return head.Concat(data).ToArray
+    End Function
+End Class
