@@ -3,8 +3,10 @@
 ''' JalvoLix's ClsBAL0x0B1A and IOLDT_CICS's clsCS_Comm/clsCI_CS address), as its DPV1 records
 ''' show it. Index 255 takes an ISDU request [8, port, 2 bytes, 3 read | 2 write, index hi,
 ''' index lo, subindex, data...]; its answer is read back from index 255, busy ("80c200") until the
-''' device has answered: the request's 8 bytes with byte 4 = 0 and the data read, or byte 4 = &amp;H80
-''' and the IO-Link error code (2 bytes). Index 200 holds the process data [input length, inputs
+''' device has answered: the request's 8 bytes with byte 4 = 0 and the data read. A failed request
+''' in the IOL_CALL form (bytes 2-3 FE 4A, IOLDT_CICS) answers byte 4 = &amp;H80 and the IO-Link
+''' error code (2 bytes); in the head's own form (FA 00, ClsBAL0x0B1A) the read of index 255 fails
+''' with that code. Index 200 holds the process data [input length, inputs
 ''' of all ports, output length, outputs]. The devices on the ports come from the configuration
 ''' "port:VendorId:DeviceId[:inLength:outLength] ..."; each has its own ISDU store.
 ''' </summary>
@@ -24,6 +26,7 @@ Public Class clsGatewayHead
 
     Public ReadOnly Ports As New SortedDictionary(Of Integer, clsPort)
     Private ReadOnly Answers As New Dictionary(Of Integer, Byte())   ' by slot
+    Private ReadOnly Failed As New Dictionary(Of Integer, String)   ' by slot
     Private ReadOnly Due As New Dictionary(Of Integer, DateTime)
     Private ReadOnly Since As DateTime = Now
 
@@ -61,6 +64,10 @@ Public Class clsGatewayHead
         SyncLock Me
             If Index <> 255 OrElse Data.Length < 8 OrElse Data(0) <> 8 Then Return InvalidIndex
             Answers(Slot) = Isdu(Data)
+            Failed.Remove(Slot)
+            If Answers(Slot)(4) = &H80 AndAlso Not (Data(2) = &HFE AndAlso Data(3) = &H4A) Then
+                Failed(Slot) = Answers(Slot)(8).ToString("x2") & Answers(Slot)(9).ToString("x2")
+            End If
             Due(Slot) = Now.AddMilliseconds(IsduTime)
             Return ""
         End SyncLock
@@ -75,6 +82,7 @@ Public Class clsGatewayHead
                     If Now < Due(Slot) Then Return Busy
                     Data = Answers(Slot)
                     Answers.Remove(Slot)
+                    If Failed.ContainsKey(Slot) Then Return Failed(Slot)
                     Return ""
                 Case 200
                     Dim inputs As New List(Of Byte), outputs As New List(Of Byte)
