@@ -13,6 +13,8 @@ Public Class GuiSession
     Public ReadOnly Display As String
     Private ReadOnly Xvfb As Process
     Private App As Process
+    ''' <summary>Environment variables the program is started with.</summary>
+    Public ReadOnly Env As New Dictionary(Of String, String)
     Private MainX, MainY As Integer
 
     Public Sub New()
@@ -45,6 +47,9 @@ Public Class GuiSession
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDir, Exe) & """ " & args) With {.UseShellExecute = False, .WorkingDirectory = AppDir}
         psi.EnvironmentVariables("DISPLAY") = Display
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        For Each v In Env
+            psi.EnvironmentVariables(v.Key) = v.Value
+        Next
         App = Process.Start(psi)
         Return App
     End Function
@@ -53,6 +58,11 @@ Public Class GuiSession
     Public Sub InstallDemoAndLogIn()
         Assert.True(Run("/DEMO").WaitForExit(60000), "install run did not end")
         Run("")
+        LogIn()
+    End Sub
+
+    ''' <summary>Logs in as Operator at the start's login and finds the main window.</summary>
+    Public Sub LogIn()
         Assert.NotNull(WaitForWindow("^Log In$"))
         XDoTool("key Return")
         Assert.True(WaitForNoWindow("^Log In$"), "login not accepted")

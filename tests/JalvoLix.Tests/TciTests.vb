@@ -1,0 +1,79 @@
+''' <summary>
+''' TCI invocation after a full install: an engineering tool's TPF (a BNI DP head at bus address 5
+''' with its module items and the communication server's ProgID) and its GSD, given on the command
+''' line. The BNI panel reads its ports through the FDT communication server stand-in, whose gateway
+''' head has the devices of FDT_GATEWAY on its ports.
+''' </summary>
+Public Class TciTests
+
+    Private Const Gsd As String = "#Profibus_DP|GSD_Revision = 5|Vendor_Name = ""Stand-in""|Model_Name = ""BNI DP IO-Link master""|" &
+        "Ident_Number = 0x0B1A|Bitmap_Device = ""BNI""|Module = ""Head"" 0x00|1|EndModule|Module = ""Input_NO"" 0x00|2|EndModule|" &
+        "Module = ""IOL_IO_2/1byte"" 0xC0,0x00,0x01|11|EndModule"
+
+    ''' <summary>A full install, then a TPF and (unless GsdMissing) its GSD in a project folder of the ES.</summary>
+    Private Shared Function InstallAndWriteTpf(s As GuiSession, Optional GsdMissing As Boolean = False) As String
+        s.Env("windir") = Path.Combine(s.AppDir, "Windows")
+        s.Env("MONO_REGISTRY_PATH") = Path.Combine(s.AppDir, "registry")
+        s.Env("FDT_GATEWAY") = "5:0x7FFE:0x000001 6:0x7FFE:0x000002:4:2"
+        Assert.True(s.Run("/ELNERO.EN").WaitForExit(60000), "install run did not end")
+        Dim es = Path.Combine(s.AppDir, "es")
+        Directory.CreateDirectory(es)
+        If Not GsdMissing Then File.WriteAllText(Path.Combine(es, "BNI.gsd"), Gsd.Replace("|", vbCrLf))
+        ' slot 0 the head, slots 1-8 the ports' pin 4 (1-4 inputs, 5-8 IO-Link), 9-16 their pin 2
+        Dim modules As New Text.StringBuilder
+        For slot = 0 To 16
+            modules.Append("<ModuleItem Name=""M" & slot & """ ModuleReference=""M" & slot & """ IsSelected=""false""><ParameterList>" &
+                           "<ParameterItem Name=""IdentNumber"" Value=""0x" & If(slot = 0, 1, If(slot >= 5 And slot <= 8, 11, 2)).ToString("X8") & """/>" &
+                           "<ParameterItem Name=""Slot"" Value=""" & slot & """/></ParameterList></ModuleItem>")
+        Next
+        Dim tpf = Path.Combine(es, "TPF_BNI.xml")
+        File.WriteAllText(tpf, "<?xml version=""1.0"" encoding=""utf-8""?><InvocationInterface>" &
+            "<General CurrentLanguage=""en"" ProjectRelatedPath=""" & es & """ CommServer-ProgID=""IOLDT.FdtCommServer"" BusCategory=""036D1499-387B-11D4-86E1-00E0987270B9"" PlcID=""1"" PlcName=""PLC1""/>" &
+            "<SubsystemItem ID=""1"" Name=""PROFIBUS_1""><DeviceList><DeviceItem DeviceReference=""5"" DeviceCommReference=""5"" Name=""BNI DP"" IsSelected=""true""><ParameterList>" &
+            "<ParameterItem Name=""BusAddress"" Value=""5""/><ParameterItem Name=""IdentNumber"" Value=""0x0B1A""/><ParameterItem Name=""UsedConfigFile"" Value=""" & Path.Combine(es, "BNI.gsd") & """/>" &
+            "</ParameterList><ModuleList>" & modules.ToString & "</ModuleList></DeviceItem></DeviceList></SubsystemItem></InvocationInterface>")
+        Return tpf
+    End Function
+
+    <Fact>
+    Public Sub Tpf_OpensTheBniThroughTheCommServer_ReadConfigurationPlacesThePortsDevices()
+        Using s As New GuiSession
+            Dim tpf = InstallAndWriteTpf(s)
+            s.Run(tpf)
+            s.LogIn()
+            ' the TPF is moved into TPF\; the BNI panel is open on the selected head
+            Assert.True(File.Exists(Path.Combine(s.AppDir, "TPF", "TPF_BNI.xml")))
+            Assert.False(File.Exists(tpf))
+            Assert.NotNull(s.WaitForWindow("^Config$"))
+            s.Click(77, 42)       ' Go online
+            s.Click(208, 42)      ' Read configuration
+            Assert.NotNull(s.WaitForWindow("^Compare configuration$"))
+            Dim takeOver = s.WaitForWindow("^Take over device type")
+            s.XDoTool("mousemove --window " & takeOver & " 10 10 click 1")
+            Assert.True(s.WaitForNoWindow("^Compare configuration$"))
+            s.Click(20, 42)       ' Save
+            Dim prj = Path.Combine(Path.GetDirectoryName(tpf), "IO-Link Device Tool", "IO-Link Device Tool Project.xml")
+            For i = 1 To 20
+                If File.Exists(prj) Then Exit For
+                Threading.Thread.Sleep(500)
+            Next
+            ' the devices the head reports on its ports 5 and 6 (none on 4 and 7) are placed there
+            Dim ports = XDocument.Load(prj).Descendants().Where(Function(e) e.Name.LocalName = "Pin4" AndAlso CStr(e.Attribute("IOLname")) <> "").
+                Select(Function(e) CStr(e.Attribute("SlotNumber")) & ":" & CStr(e.Attribute("VendorID")) & ":" & CStr(e.Attribute("DeviceID")) & ":" & CStr(e.Attribute("NbOfInputDataIOLD")))
+            Assert.Equal({"6:32766:1:2", "7:32766:2:4"}, ports)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Tpf_NamingAMissingGsd_IsRefusedAndTheProgramEnds()
+        Using s As New GuiSession
+            Dim tpf = InstallAndWriteTpf(s, GsdMissing:=True)
+            Dim app = s.Run(tpf)
+            ' "UsedConfigFile not available": the message, then the program ends before its login
+            Assert.NotNull(s.WaitForWindow("^OK$"))
+            s.XDoTool("key Return")
+            Assert.True(app.WaitForExit(20000), "the program did not end")
+            Assert.False(Directory.Exists(Path.Combine(s.AppDir, "es", "IO-Link Device Tool")))
+        End Using
+    End Sub
+End Class
