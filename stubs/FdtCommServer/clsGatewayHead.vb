@@ -97,6 +97,16 @@ Public Class clsGatewayHead
         End SyncLock
     End Function
 
+    ''' <summary>
+    ''' A DPV1 record access of the FNL board stand-in (stubs/tmgnet) to the process's head: the
+    ''' second byte of the error code (0 done), then the data read.
+    ''' </summary>
+    Public Shared Function Dpv1(ByVal Write As Integer, ByVal Slot As Integer, ByVal Index As Integer, ByVal Data() As Byte) As Byte()
+        Dim err As String = If(Write <> 0, CommServer.Head.WriteRecord(Slot, Index, Data), CommServer.Head.ReadRecord(Slot, Index, Data))
+        If err <> "" Then Return {Convert.ToByte(err.Substring(2, 2), 16)}
+        Return New Byte() {0}.Concat(If(Write <> 0, New Byte() {}, Data)).ToArray
+    End Function
+
     ''' <summary>Process-data inputs: a counter of 100 ms steps since the head started.</summary>
     Private Function InputsOf(ByVal p As clsPort) As Byte()
         Dim ticks As Long = CLng((Now - Since).TotalMilliseconds) \ 100
