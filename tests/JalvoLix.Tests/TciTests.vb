@@ -12,8 +12,6 @@ Public Class TciTests
 
     ''' <summary>A full install, then a TPF and (unless GsdMissing) its GSD in a project folder of the ES.</summary>
     Private Shared Function InstallAndWriteTpf(s As GuiSession, Optional GsdMissing As Boolean = False) As String
-        s.Env("windir") = Path.Combine(s.AppDir, "Windows")
-        s.Env("MONO_REGISTRY_PATH") = Path.Combine(s.AppDir, "registry")
         s.Env("FDT_GATEWAY") = "5:0x7FFE:0x000001 6:0x7FFE:0x000002:4:2"
         Assert.True(s.Run("/ELNERO.EN").WaitForExit(60000), "install run did not end")
         Dim es = Path.Combine(s.AppDir, "es")
@@ -69,9 +67,10 @@ Public Class TciTests
         Using s As New GuiSession
             Dim tpf = InstallAndWriteTpf(s, GsdMissing:=True)
             Dim app = s.Run(tpf)
-            ' "UsedConfigFile not available": the message, then the program ends before its login
-            Assert.NotNull(s.WaitForWindow("^OK$"))
-            s.XDoTool("key Return")
+            ' the program's message, then it ends before its login
+            Dim ok = s.WaitForMessage("UsedConfigFile not available")
+            Assert.NotNull(ok)
+            s.XDoTool("mousemove --window " & ok & " 5 5 click 1")
             Assert.True(app.WaitForExit(20000), "the program did not end")
             Assert.False(Directory.Exists(Path.Combine(s.AppDir, "es", "IO-Link Device Tool")))
         End Using
