@@ -33,7 +33,20 @@ Public Class clsMaster
         vLLI = LLI
         vMasterInstanceData.ProjectId = ProjectId
         Init_IOL_Master_Ports()
+        If Not IsNothing(vMCI) Then vMCI.IOL_EventRegister(AddressOf EventIndication)
 
+    End Sub
+
+    ''' <summary>
+    ''' An event the master reports goes into the event queue of the device on its port (CI port
+    ''' number = port id), where the device's plug-in reads it (iIODI.ReadEvent).
+    ''' </summary>
+    Private Sub EventIndication(ByVal Port As UInteger, ByRef evt As CI.clsEvent)
+        Dim P As Master_Interface.clsIOL_Master_Port = IOL_Master_Port(CInt(Port))
+        If IsNothing(P) OrElse IsNothing(P.Device) Then Exit Sub
+        SyncLock P.Device.EventQueue
+            P.Device.EventQueue.Enqueue(evt)
+        End SyncLock
     End Sub
 
     Public ReadOnly Property MasterType() As clsMasterType Implements Master_Interface.MasterType

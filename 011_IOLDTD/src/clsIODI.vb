@@ -87,8 +87,30 @@ Partial Public Class clsIODI
                 Exit Sub
         End Select
     End Sub
+    ''' <summary>
+    ''' The oldest event the master reported for the device's port (the master puts them into the
+    ''' device's event queue), its code in hex with the name and description of the device
+    ''' type's or the standard events; Nothing when none is waiting.
+    ''' </summary>
     Public Function ReadEvent() As IOLDT_IODI.iIODI.clsEvent Implements IOLDT_IODI.iIODI.ReadEvent
-        Return Nothing
+        Dim E As CI.clsEvent
+        SyncLock vDev.EventQueue
+            If vDev.EventQueue.Count = 0 Then Return Nothing
+            E = vDev.EventQueue.Dequeue
+        End SyncLock
+        Dim R As New iIODI.clsEvent With {.Mode = E.Mode.ToString, .Type = E.Type.ToString, .PDValid = E.PDValid, .Code = "0x" & IOLDT_C.modCommon.HEX4(E.EventCode),
+                                          .Name = "", .Description = "", .appeared = E.appeared}
+        Dim Events() As clsDeviceType.clsEvent = If(IsNothing(vDev.DeviceType), vDev.StdEventCollection, vDev.DeviceType.ProfileBody.DeviceFunction.EventCollection)
+        If Not IsNothing(Events) Then
+            For Each T As clsDeviceType.clsEvent In Events
+                If T.code = E.EventCode Then
+                    R.Name = T.Name
+                    R.Description = T.Description
+                    Exit For
+                End If
+            Next
+        End If
+        Return R
     End Function
     ''' <summary>
     ''' Only element 0 of ProcessData is kept. A Nothing array leaves the previous data and flag
