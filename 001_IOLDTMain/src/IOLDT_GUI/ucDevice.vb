@@ -84,6 +84,7 @@ Namespace Global.IOLDT_GUI
                     Plugin.Activate()
                 End If
             End If
+            If Not IsNothing(vD.DCI) Then CommStateChanged(vD.DCI.IOL_GetCommState)
             RefreshValues()
         End Sub
 
@@ -216,7 +217,7 @@ Namespace Global.IOLDT_GUI
         End Sub
 
         Private Sub AddRow(ByVal G As DataGridView, ByVal Row As clsRow, ByVal Name As String, ByVal IV As IOLDT_D.clsVariableInstanceItemValue, ByVal Unit As String, ByVal Access As IOLDT_DC.clsIODD.eAccessRights)
-            Dim N As Integer = G.Rows.Add(Name, "", Unit, Access.ToString, "")
+            Dim N As Integer = G.Rows.Add(Name, "", "", "", "")
             G.Rows(N).Tag = Row
             Dim Writable As Boolean = Access = IOLDT_DC.clsIODD.eAccessRights.rw Or Access = IOLDT_DC.clsIODD.eAccessRights.wo
             Dim SV() As IOLDT_DC.clsDeviceType.clsSingleValue = Nothing
@@ -233,6 +234,8 @@ Namespace Global.IOLDT_GUI
                 G.Rows(N).Cells(1) = C
             End If
             G.Rows(N).Cells(1).ReadOnly = Not Writable Or Row.ButtonValue <> "" Or IsNothing(IV.GetDataType)
+            G.Rows(N).Cells(2).Value = Unit
+            G.Rows(N).Cells(3).Value = Access.ToString
         End Sub
 
         Private Shared Function UnitText(ByVal U As IOLDT_DC.clsDeviceType.clsUnit) As String
@@ -312,7 +315,7 @@ Namespace Global.IOLDT_GUI
         End Function
 
         Private Sub SetValueCell(ByVal Cell As DataGridViewCell, ByVal Text As String)
-            If TypeOf Cell Is DataGridViewButtonCell Then Exit Sub
+            If TypeOf Cell Is DataGridViewButtonCell OrElse Equals(Cell.Value, Text) Then Exit Sub
             If TypeOf Cell Is DataGridViewComboBoxCell AndAlso Text <> "" AndAlso Not CType(Cell, DataGridViewComboBoxCell).Items.Contains(Text) Then
                 CType(Cell, DataGridViewComboBoxCell).Items.Add(Text)
             End If
@@ -351,10 +354,15 @@ Namespace Global.IOLDT_GUI
             If Not IsNothing(CheckChanged) Then CheckChanged()
         End Sub
 
+        ''' <summary>
+        ''' Only rows that change are touched: a row is hidden only when it isn't the current one.
+        ''' </summary>
         Private Sub ShowFolding(ByVal G As DataGridView)
-            G.CurrentCell = Nothing
             For Each R As DataGridViewRow In G.Rows
-                R.Visible = Not CType(R.Tag, clsRow).Ancestors.Any(Function(A) Collapsed(G.Name).Contains(A))
+                Dim Show As Boolean = Not CType(R.Tag, clsRow).Ancestors.Any(Function(A) Collapsed(G.Name).Contains(A))
+                If R.Visible = Show Then Continue For
+                If Not Show AndAlso Not IsNothing(G.CurrentCell) AndAlso G.CurrentCell.RowIndex = R.Index Then G.CurrentCell = Nothing
+                R.Visible = Show
             Next
         End Sub
 
