@@ -13,6 +13,8 @@ Public Class GuiSession
     Public ReadOnly Display As String
     Private ReadOnly Xvfb As Process
     Private App As Process
+    ''' <summary>More environment for the program (set before Run).</summary>
+    Public ReadOnly Env As New Dictionary(Of String, String)
     Private MainX, MainY As Integer
 
     Public Sub New()
@@ -41,17 +43,43 @@ Public Class GuiSession
         If Display Is Nothing Then Throw New InvalidOperationException("no Xvfb display")
     End Sub
 
+    ''' <summary>Runs the program; Mono's trace of MsgBox on its output names each message shown.</summary>
     Public Function Run(args As String) As Process
-        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDir, Exe) & """ " & args) With {.UseShellExecute = False, .WorkingDirectory = AppDir}
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDir, Exe) & """ " & args) With {.UseShellExecute = False, .WorkingDirectory = AppDir, .RedirectStandardOutput = True}
         psi.EnvironmentVariables("DISPLAY") = Display
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        psi.EnvironmentVariables("MONO_ENV_OPTIONS") = "--trace=M:Microsoft.VisualBasic.Interaction:MsgBox"
+        ' a full install's drivers and registry keys stay in the session's folder
+        psi.EnvironmentVariables("windir") = Path.Combine(AppDir, "Windows")
+        psi.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(AppDir, "registry")
+        For Each kv In Env
+            psi.EnvironmentVariables(kv.Key) = kv.Value
+        Next
         App = Process.Start(psi)
+        AddHandler App.OutputDataReceived, Sub(o, e)
+                                               SyncLock Messages
+                                                   Messages.AppendLine(e.Data)
+                                               End SyncLock
+                                           End Sub
+        App.BeginOutputReadLine()
         Return App
     End Function
+    Private ReadOnly Messages As New System.Text.StringBuilder
 
-    ''' <summary>Install run "/DEMO", then a start that logs in as Operator (the INI's Operator password).</summary>
-    Public Sub InstallDemoAndLogIn()
-        Assert.True(Run("/DEMO").WaitForExit(60000), "install run did not end")
+    ''' <summary>Waits for the program's message box that shows this text; returns its OK button.</summary>
+    Public Function WaitForMessage(text As String) As String
+        For i = 1 To 120
+            SyncLock Messages
+                If Messages.ToString.Contains(text) Then Return WaitForWindow("^OK$")
+            End SyncLock
+            Thread.Sleep(500)
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>Install run ("/DEMO", or a full install such as "/ELNERO.EN"), then a start that logs in as Operator (the INI's Operator password).</summary>
+    Public Sub InstallDemoAndLogIn(Optional install As String = "/DEMO")
+        Assert.True(Run(install).WaitForExit(60000), "install run did not end")
         Run("")
         Assert.NotNull(WaitForWindow("^Log In$"))
         XDoTool("key Return")
