@@ -192,7 +192,7 @@ Public Class DeviceWindowTests
     ''' Upload from the stand-in (the sensor on its port 3): the vendor name it holds is shown, a
     ''' parameter it doesn't hold shows its read error's text. A value edited and written as
     ''' changed reaches the stand-in and reads back with the next upload; the plug-in reads it
-    ''' from the device through iIODI.
+    ''' from the device through iIODI. The dynamic refresh reads the process data.
     ''' </summary>
     <Fact>
     Public Sub Upload_ShowsTheDevicesValues_AndAnEditWrittenReadsBack()
@@ -216,6 +216,17 @@ Public Class DeviceWindowTests
                 Dim UC As Control = Panel(F).Controls.Find("DeviceGUI", True).Single.Controls(0)
                 CType(UC.Controls("Read"), Button).PerformClick()
                 Assert.Equal("V_Setpoint = 300 (device)", UC.Controls("Value").Text)
+
+                ' With the process data page in front, the dynamic refresh reads the inputs (the
+                ' stand-in counts them up).
+                Dim Page As TabPage = Panel(F).Controls.Find("ProcessData", True).OfType(Of TabPage).Single
+                CType(Page.Parent, TabControl).SelectedTab = Page
+                Dim Temperature As DataGridViewRow = Row(Grid(F, "ProcessData"), "Temperature")
+                Click(F, "TSDynamic")
+                WaitFor(Function() CStr(Temperature.Cells(1).Value) <> "", "process data")
+                Click(F, "TSDynamic")
+                Assert.True(CInt(Temperature.Cells(1).Value) > 0)
+                Assert.Equal("", Temperature.Cells(4).Value)
             Finally
                 F.Close()
             End Try
