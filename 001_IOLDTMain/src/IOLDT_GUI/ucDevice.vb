@@ -123,7 +123,7 @@ Namespace Global.IOLDT_GUI
             AddMenuPage(Menus, "Diagnosis", msg("DeviceDiagnosis", "Diagnosis"), MS.diagnosisMenuId)
             AddProcessDataPage(UI)
             Filling = False
-            Tabs.SelectedIndex = 0
+            If Tabs.TabCount > 0 Then Tabs.SelectedIndex = 0
         End Sub
 
         Private Function NewGrid(ByVal Key As String, ByVal Text As String) As DataGridView
