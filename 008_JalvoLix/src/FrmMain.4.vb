@@ -331,7 +331,7 @@ Partial Public Class frmMain
                     D = Ctg.GetDeviceFromCatalog(e.Node.Name, "IOL")
                     If Not IsNothing(D) Then
                         tbCatalogText.Text = D.CatalogInfo.ProductText
-                        imageLocation = Application.StartupPath & "\Devices\IO-Link\" & D.CatalogInfo.deviceIcon
+                        imageLocation = Application.StartupPath & "/Devices/IO-Link/" & D.CatalogInfo.deviceIcon
                         ' The icon is used only if a name is given and Dir finds the file.
                         ' Otherwise the placeholder bitmap is shown.
                         If D.CatalogInfo.deviceIcon <> "" And Dir(imageLocation) <> "" Then

@@ -56,11 +56,11 @@ Public Class ucDT_IODTgen
         tbDeviceText.Text = D.CatalogInfo.ProductText
 
 
-        Dim string_start_up_path As String = Application.StartupPath & "\Devices\IO-Link\" & D.CatalogInfo.VendorLogo
+        Dim string_start_up_path As String = Application.StartupPath & "/Devices/IO-Link/" & D.CatalogInfo.VendorLogo
         ' The logo loads only when a name is given and the file exists under Devices\IO-Link.
         ' Otherwise the NoBitmap resource is shown.
         If D.CatalogInfo.VendorLogo <> "" And Dir(string_start_up_path) <> "" Then
-            PbVendor.ImageLocation = Application.StartupPath & "\Devices\IO-Link\" & D.CatalogInfo.VendorLogo
+            PbVendor.ImageLocation = string_start_up_path
             PbVendor.Load()
         Else
             PbVendor.Image = My.Resources.NoBitmap
@@ -90,7 +90,7 @@ Public Class ucDT_IODTgen
         tbIOLRevision.Text = D.IOD1.DocumentInfo.ProfileRevision
 
 
-        string_start_up_path = Application.StartupPath & "\Devices\IO-Link\" & D.CatalogInfo.deviceSymbol
+        string_start_up_path = Application.StartupPath & "/Devices/IO-Link/" & D.CatalogInfo.deviceSymbol
         If D.CatalogInfo.deviceSymbol <> "" And Dir(string_start_up_path) <> "" Then
             PbDevice.ImageLocation = string_start_up_path
             PbDevice.Load()
