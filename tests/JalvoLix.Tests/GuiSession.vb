@@ -45,6 +45,9 @@ Public Class GuiSession
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDir, Exe) & """ " & args) With {.UseShellExecute = False, .WorkingDirectory = AppDir}
         psi.EnvironmentVariables("DISPLAY") = Display
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        ' The registry (Mono keeps it as folders) and the Windows folder of a full install are the run's own.
+        psi.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(AppDir, "registry")
+        psi.EnvironmentVariables("windir") = Path.Combine(AppDir, "Windows")
         App = Process.Start(psi)
         Return App
     End Function
@@ -90,6 +93,14 @@ Public Class GuiSession
         Thread.Sleep(1000)
     End Sub
 
+    ''' <summary>Clicks the shown button (or other control) whose text matches name.</summary>
+    Public Sub ClickControl(name As String)
+        Dim id = WaitForWindow(name, True)
+        Assert.NotNull(id)
+        XDoTool("mousemove --window " & id & " 10 8 click 1")
+        Thread.Sleep(800)
+    End Sub
+
     Public Function XDoTool(args As String) As String
         Dim psi As New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         psi.EnvironmentVariables("DISPLAY") = Display
@@ -100,18 +111,18 @@ Public Class GuiSession
         End Using
     End Function
 
-    Public Function WaitForWindow(name As String) As String
+    Public Function WaitForWindow(name As String, Optional onlyVisible As Boolean = False) As String
         For i = 1 To 120
-            Dim id = XDoTool("search --name """ & name & """")
+            Dim id = XDoTool("search " & If(onlyVisible, "--onlyvisible ", "") & "--name """ & name & """")
             If id <> "" Then Return id.Split(ControlChars.Lf)(0)
             Thread.Sleep(500)
         Next
         Return Nothing
     End Function
 
-    Public Function WaitForNoWindow(name As String) As Boolean
+    Public Function WaitForNoWindow(name As String, Optional onlyVisible As Boolean = False) As Boolean
         For i = 1 To 60
-            If XDoTool("search --name """ & name & """") = "" Then Return True
+            If XDoTool("search " & If(onlyVisible, "--onlyvisible ", "") & "--name """ & name & """") = "" Then Return True
             Thread.Sleep(500)
         Next
         Return False

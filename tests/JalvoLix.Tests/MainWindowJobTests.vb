@@ -50,7 +50,7 @@ Public Class MainWindowJobTests
         Return iodd
     End Function
 
-    Private Shared Sub Import(s As GuiSession, file As String)
+    Friend Shared Sub Import(s As GuiSession, file As String)
         s.Click(88, 14)     ' Options
         s.Click(184, 120)   ' Import device description
         Assert.NotNull(s.WaitForWindow("^File name:$"))
@@ -172,6 +172,24 @@ Public Class MainWindowJobTests
             Assert.NotNull(s.WaitForWindow("^Katalog$"))
             Assert.NotNull(s.WaitForWindow("^Topologie$"))
             Assert.NotNull(s.WaitForWindow("^Bediener$"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NewClearsATopologyOfTwoMasters()
+        Using s As New GuiSession
+            s.InstallDemoAndLogIn()
+            s.WidenCatalog()
+            s.Drag(1094, 230, 102, 395)     ' ELNERO USB IO-Link Master onto the empty topology, twice
+            s.Drag(1094, 230, 102, 395)
+            s.Click(28, 14)     ' File
+            s.Click(60, 40)     ' New
+            s.ClickControl("^No$")          ' Save the project? No
+            Assert.True(s.WaitForNoWindow("^No$", True))
+            System.Threading.Thread.Sleep(2000)
+            Assert.True(s.AppRunning)
+            Assert.NotNull(s.WaitForWindow("^IO-Link Device Tool$", True))   ' the new project's title
+            Assert.True(s.WaitForNoWindow("^Search interfaces$", True))       ' no master panel left
         End Using
     End Sub
 

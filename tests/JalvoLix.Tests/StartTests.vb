@@ -32,4 +32,30 @@ Public Class StartTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub FullInstallInGermanStartsInGerman()
+        Using s As New GuiSession
+            Assert.True(s.Run("/ELNERO.DE").WaitForExit(60000), "install run did not end")
+            Assert.Contains("<Language>1</Language>", File.ReadAllText(Path.Combine(s.AppDir, "IO-Link Device Tool INI.xml")))
+            ' Mono's system folder is empty: the install copies into %windir%\system32.
+            Assert.True(File.Exists(Path.Combine(s.AppDir, "Windows", "system32", "TMGnet.dll")))
+            s.Run("")
+            Assert.NotNull(s.WaitForWindow("^Benutzeranmeldung$"))
+            s.XDoTool("key Return")
+            Assert.NotNull(s.WaitForWindow("^Katalog$"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UninstallAfterTheDemoRemovesTheIniWhereAnotherToolKeepsTciKeys()
+        Using s As New GuiSession
+            Dim ini = Path.Combine(s.AppDir, "IO-Link Device Tool INI.xml")
+            Directory.CreateDirectory(Path.Combine(s.AppDir, "registry", "LocalMachine", "software", "profibus international", "tci", "tools"))
+            Assert.True(s.Run("/DEMO").WaitForExit(60000), "install run did not end")
+            Assert.True(File.Exists(ini))
+            Assert.True(s.Run("/UNINSTALL").WaitForExit(30000), "uninstall run did not end")
+            Assert.False(File.Exists(ini))
+        End Using
+    End Sub
+
 End Class
