@@ -946,7 +946,6 @@ Public Class ucDT_IODTgen
                 DGV_Parameter.Item(e.ColumnIndex, e.RowIndex).Selected = True
                 Me.SelectedRow = e.RowIndex
                 SelectedIsVariable = True
-                If Not IsNothing(DGV_Parameter(e.ColumnIndex, e.RowIndex).ContextMenuStrip) Then VariablesContextMenuStrip.Show(Cursor.Position)
             End If
         End If
     End Sub
@@ -965,7 +964,6 @@ Public Class ucDT_IODTgen
                 DGV_ProcessData.Item(e.ColumnIndex, e.RowIndex).Selected = True
                 Me.SelectedRow = e.RowIndex
                 SelectedIsVariable = False
-                If Not IsNothing(DGV_ProcessData(e.ColumnIndex, e.RowIndex).ContextMenuStrip) Then VariablesContextMenuStrip.Show(Cursor.Position)
             End If
         End If
 
@@ -973,6 +971,12 @@ Public Class ucDT_IODTgen
         If e.RowIndex = -1 Then
             DGV_ProcessData.Update()
         End If
+    End Sub
+
+    ' Mono never shows a cell's own menu: the edit menu of a cell that has one is opened here, after
+    ' the click on it (a value read while online) is handled.
+    Private Sub DGV_CellMouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles DGV_Parameter.CellMouseUp, DGV_ProcessData.CellMouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right AndAlso e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 AndAlso Not IsNothing(CType(sender, DataGridView)(e.ColumnIndex, e.RowIndex).ContextMenuStrip) Then VariablesContextMenuStrip.Show(Cursor.Position)
     End Sub
 
     Function Upload() As Boolean

@@ -6,7 +6,7 @@ Imports JalvoLix
 ''' </summary>
 Public Class MasterScanTests
 
-    ''' <summary>A device description for the simulated device, with an 8-bit parameter and outputs.</summary>
+    ''' <summary>A device description for the simulated device, its index 200 as an 8-bit parameter.</summary>
     Private Shared Function WriteLevelIODD(dir As String) As String
         Dim src = Path.Combine(dir, "src.xml"), iodd = Path.Combine(dir, "Test-Level-20200101-IODD1.0.1.xml")
         File.WriteAllText(src, "<?xml version=""1.0"" encoding=""utf-8""?>
@@ -25,7 +25,7 @@ Public Class MasterScanTests
     </DeviceIdentity>
     <DeviceFunction>
       <VariableCollection>
-        <Variable id=""V_Level"" index=""64"" accessRights=""rw"" defaultValue=""5"">
+        <Variable id=""V_Level"" index=""200"" accessRights=""rw"" defaultValue=""5"">
           <Datatype xsi:type=""UIntegerT"" bitLength=""8"" />
           <Name textId=""TI_Level"" />
         </Variable>
