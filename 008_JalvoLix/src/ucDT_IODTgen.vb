@@ -56,11 +56,11 @@ Public Class ucDT_IODTgen
         tbDeviceText.Text = D.CatalogInfo.ProductText
 
 
-        Dim string_start_up_path As String = Application.StartupPath & "\Devices\IO-Link\" & D.CatalogInfo.VendorLogo
+        Dim string_start_up_path As String = Application.StartupPath & "/Devices/IO-Link/" & D.CatalogInfo.VendorLogo
         ' The logo loads only when a name is given and the file exists under Devices\IO-Link.
         ' Otherwise the NoBitmap resource is shown.
         If D.CatalogInfo.VendorLogo <> "" And Dir(string_start_up_path) <> "" Then
-            PbVendor.ImageLocation = Application.StartupPath & "\Devices\IO-Link\" & D.CatalogInfo.VendorLogo
+            PbVendor.ImageLocation = string_start_up_path
             PbVendor.Load()
         Else
             PbVendor.Image = My.Resources.NoBitmap
@@ -90,7 +90,7 @@ Public Class ucDT_IODTgen
         tbIOLRevision.Text = D.IOD1.DocumentInfo.ProfileRevision
 
 
-        string_start_up_path = Application.StartupPath & "\Devices\IO-Link\" & D.CatalogInfo.deviceSymbol
+        string_start_up_path = Application.StartupPath & "/Devices/IO-Link/" & D.CatalogInfo.deviceSymbol
         If D.CatalogInfo.deviceSymbol <> "" And Dir(string_start_up_path) <> "" Then
             PbDevice.ImageLocation = string_start_up_path
             PbDevice.Load()
@@ -946,7 +946,6 @@ Public Class ucDT_IODTgen
                 DGV_Parameter.Item(e.ColumnIndex, e.RowIndex).Selected = True
                 Me.SelectedRow = e.RowIndex
                 SelectedIsVariable = True
-                If Not IsNothing(DGV_Parameter(e.ColumnIndex, e.RowIndex).ContextMenuStrip) Then VariablesContextMenuStrip.Show(Cursor.Position)
             End If
         End If
     End Sub
@@ -965,7 +964,6 @@ Public Class ucDT_IODTgen
                 DGV_ProcessData.Item(e.ColumnIndex, e.RowIndex).Selected = True
                 Me.SelectedRow = e.RowIndex
                 SelectedIsVariable = False
-                If Not IsNothing(DGV_ProcessData(e.ColumnIndex, e.RowIndex).ContextMenuStrip) Then VariablesContextMenuStrip.Show(Cursor.Position)
             End If
         End If
 
@@ -973,6 +971,12 @@ Public Class ucDT_IODTgen
         If e.RowIndex = -1 Then
             DGV_ProcessData.Update()
         End If
+    End Sub
+
+    ' Mono never shows a cell's own menu: the edit menu of a cell that has one is opened here, after
+    ' the click on it (a value read while online) is handled.
+    Private Sub DGV_CellMouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles DGV_Parameter.CellMouseUp, DGV_ProcessData.CellMouseUp
+        If e.Button = Windows.Forms.MouseButtons.Right AndAlso e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 AndAlso Not IsNothing(CType(sender, DataGridView)(e.ColumnIndex, e.RowIndex).ContextMenuStrip) Then VariablesContextMenuStrip.Show(Cursor.Position)
     End Sub
 
     Function Upload() As Boolean

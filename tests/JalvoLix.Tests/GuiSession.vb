@@ -123,6 +123,14 @@ Public Class GuiSession
         Thread.Sleep(1000)
     End Sub
 
+    ''' <summary>Clicks the shown button (or other control) whose text matches name.</summary>
+    Public Sub ClickControl(name As String)
+        Dim id = WaitForWindow(name, True)
+        Assert.NotNull(id)
+        XDoTool("mousemove --window " & id & " 10 8 click 1")
+        Thread.Sleep(800)
+    End Sub
+
     Public Function XDoTool(args As String) As String
         Dim psi As New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         psi.EnvironmentVariables("DISPLAY") = Display
@@ -133,18 +141,18 @@ Public Class GuiSession
         End Using
     End Function
 
-    Public Function WaitForWindow(name As String) As String
+    Public Function WaitForWindow(name As String, Optional onlyVisible As Boolean = False) As String
         For i = 1 To 120
-            Dim id = XDoTool("search --name """ & name & """")
+            Dim id = XDoTool("search " & If(onlyVisible, "--onlyvisible ", "") & "--name """ & name & """")
             If id <> "" Then Return id.Split(ControlChars.Lf)(0)
             Thread.Sleep(500)
         Next
         Return Nothing
     End Function
 
-    Public Function WaitForNoWindow(name As String) As Boolean
+    Public Function WaitForNoWindow(name As String, Optional onlyVisible As Boolean = False) As Boolean
         For i = 1 To 60
-            If XDoTool("search --name """ & name & """") = "" Then Return True
+            If XDoTool("search " & If(onlyVisible, "--onlyvisible ", "") & "--name """ & name & """") = "" Then Return True
             Thread.Sleep(500)
         Next
         Return False
