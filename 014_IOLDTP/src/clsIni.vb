@@ -32,6 +32,11 @@ Public Class clsIni
     Public TCI_Installation As Boolean = False
     Public TCI_Debug As Boolean = False
     Public TCI_LastCall As String = ""
+    ''' <summary>
+    ''' Where the master scan sends its UDP discovery: the broadcast address (every subnet), or one
+    ''' master's address.
+    ''' </summary>
+    Public ScanAddress As String = "255.255.255.255"
 
     ''' <summary>
     ''' The file the settings are kept in.
@@ -70,6 +75,7 @@ Public Class clsIni
             TCI_Installation = CBool(V("TCI_Installation", TCI_Installation))
             TCI_Debug = CBool(V("TCI_Debug", TCI_Debug))
             TCI_LastCall = V("TCI_LastCall", TCI_LastCall)
+            ScanAddress = V("ScanAddress", ScanAddress)
         Catch ex As Exception
             WriteLog("Ini file not readable: " & ex.Message, eWriteLog.normal)
         End Try
@@ -86,7 +92,8 @@ Public Class clsIni
             New XElement("WorkbenchWidth", WorkbenchWidth), New XElement("WorkbenchHeight", WorkbenchHeight),
             New XElement("WorkbenchLeft", WorkbenchLeft), New XElement("WorkbenchTop", WorkbenchTop),
             New XElement("WindowState", WindowState), New XElement("TCI_Installation", TCI_Installation),
-            New XElement("TCI_Debug", TCI_Debug), New XElement("TCI_LastCall", TCI_LastCall))
+            New XElement("TCI_Debug", TCI_Debug), New XElement("TCI_LastCall", TCI_LastCall),
+            New XElement("ScanAddress", ScanAddress))
         X.Save(sIni)
     End Sub
 
