@@ -9,7 +9,7 @@ Public Class frmMaster
     Private vId As String = ""
 
     Public Sub New()
-        Size = New Size(640, 400)
+        Size = New Size(900, 320)
         Icon = frmMain.Icon
         Controls.Add(UcMaster1)
     End Sub

@@ -1,0 +1,28 @@
+''' <summary>
+''' The master window as the main window opens it for a master added from a scan of the stand-in.
+''' </summary>
+Public Class MasterTests
+    Private Shared Function Address(ByVal n As Integer) As String
+        Return "127.15." & (Process.GetCurrentProcess.Id Mod 250 + 1) & "." & n
+    End Function
+
+    <Fact>
+    Public Sub GoingOnline_WritesThePortConfiguration_AndShowsOnline()
+        MainWindow.Run(NameOf(Steps.Online), "IOLDT_SCAN", Address(1))
+    End Sub
+
+    <Fact>
+    Public Sub PortModeChanged_IsWrittenAndReadBack()
+        MainWindow.Run(NameOf(Steps.PortMode), "IOLDT_SCAN", Address(2))
+    End Sub
+
+    <Fact>
+    Public Sub CheckConfig_OffersTheDeviceFound_AndTakesItOver()
+        MainWindow.Run(NameOf(Steps.CheckConfig), "IOLDT_SCAN", Address(3))
+    End Sub
+
+    <Fact>
+    Public Sub UnreachableMaster_EndsInTheTimeoutMessage()
+        MainWindow.Run(NameOf(Steps.Unreachable), "IOLDT_SCAN", Address(4))
+    End Sub
+End Class
