@@ -45,7 +45,7 @@ Namespace Global.IOLDT_GUI
                 C.ReadOnly = Not (i = cMode Or i = cInspection Or i = cVendor Or i = cDevice)
                 Grid.Columns.Add(C)
             Next
-            CType(Grid.Columns(cInspection), DataGridViewComboBoxColumn).Items.AddRange({IOLDT_CI.CI.eInspectionLevel.NONE.ToString, IOLDT_CI.CI.eInspectionLevel.COMPATIBLE.ToString, IOLDT_CI.CI.eInspectionLevel.IDENTICAL.ToString})
+            CType(Grid.Columns(cInspection), DataGridViewComboBoxColumn).Items.AddRange(InspectionLevels)
             Controls.Add(Grid)
             Controls.Add(TS)
         End Sub
@@ -122,11 +122,11 @@ Namespace Global.IOLDT_GUI
             If Not Modes.Items.Contains(Mode) Then Modes.Items.Add(Mode)
             Row.Cells(0).Value = P.PortName
             Row.Cells(cMode).Value = Mode
-            Row.Cells(cInspection).Value = CType(P.InspectionLevel, IOLDT_CI.CI.eInspectionLevel).ToString
+            Row.Cells(cInspection).Value = InspectionName(P.InspectionLevel)
             Row.Cells(cVendor).Value = P.ConfiguredVendorID.ToString
             Row.Cells(cDevice).Value = P.ConfiguredDeviceID.ToString
             Row.Cells(cName).Value = P.DeviceName
-            Row.Cells(cState).Value = If(IsOnline(), P.DeviceConnected.ToString, "")
+            Row.Cells(cState).Value = If(IsOnline(), StateText(P.DeviceConnected), "")
             Dim Locked As Boolean = FixedConfiguration Or UserRole = IOLDT_D.Device_Interface.eUserRole.ObservationRole Or
                                     (IsOnline() And (M.MasterConfigState And 7) <> 0)
             Row.Cells(cMode).ReadOnly = Locked
@@ -143,6 +143,26 @@ Namespace Global.IOLDT_GUI
             cmdOffline.Enabled = Online
             cmdCheckConfig.Enabled = Online And IsNothing(CheckDialog)
         End Sub
+
+        ''' <summary>
+        ''' One name each (the enums give several names to one value).
+        ''' </summary>
+        Private Shared ReadOnly InspectionLevels() As String = {"NONE", "COMPATIBLE", "IDENTICAL"}
+
+        Private Shared Function InspectionName(ByVal Level As IOLDT_CI.CI.eInspectionLevel) As String
+            Return If(Level >= 0 And Level < InspectionLevels.Length, InspectionLevels(Level), Level.ToString)
+        End Function
+
+        Private Shared Function StateText(ByVal State As IOLDT_CI.CI.eDeviceConnected) As String
+            Select Case State
+                Case IOLDT_CI.CI.eDeviceConnected.nc : Return msg("MasterPortNoDevice", "no device")
+                Case IOLDT_CI.CI.eDeviceConnected.preoperate : Return msg("MasterPortPreoperate", "preoperate")
+                Case IOLDT_CI.CI.eDeviceConnected.operate : Return msg("MasterPortOperate", "operate")
+                Case IOLDT_CI.CI.eDeviceConnected.SIO : Return "SIO"
+                Case IOLDT_CI.CI.eDeviceConnected.noMasterConnection : Return msg("MasterPortNoMaster", "no master connection")
+                Case Else : Return msg("MasterPortUnknown", "unknown")
+            End Select
+        End Function
 
         Private Function IsOnline() As Boolean
             Return Not IsNothing(M.MCI) AndAlso M.MCI.IOL_IsConnected
@@ -248,7 +268,7 @@ Namespace Global.IOLDT_GUI
 
         Private Sub GetPortConfigCon(ByVal Port As UInteger, ByRef PC As IOLDT_CI.CI.clsPortConfig, ByRef err As IOLDT_CI.CI.eError)
             Dim Text As String = If(err = IOLDT_CI.CI.eError.OK AndAlso Not IsNothing(PC), "", err.ToString)
-            If Text = "" Then Text = ModeName(0, PC.ConfiguredMode) & ", " & CType(PC.InspectionLevel, IOLDT_CI.CI.eInspectionLevel).ToString & ", " & PC.VendorID & ", " & PC.DeviceID
+            If Text = "" Then Text = ModeName(0, PC.ConfiguredMode) & ", " & InspectionName(PC.InspectionLevel) & ", " & PC.VendorID & ", " & PC.DeviceID
             OnUI(Sub()
                      Dim R As DataGridViewRow = RowOf(CInt(Port))
                      If Not IsNothing(R) Then R.Cells(cOnMaster).Value = Text
@@ -262,7 +282,7 @@ Namespace Global.IOLDT_GUI
                      If IsNothing(P) Then Exit Sub
                      P.DeviceConnected = State
                      Dim R As DataGridViewRow = RowOf(CInt(Port))
-                     If Not IsNothing(R) Then R.Cells(cState).Value = State.ToString
+                     If Not IsNothing(R) Then R.Cells(cState).Value = StateText(State)
                  End Sub)
         End Sub
 
