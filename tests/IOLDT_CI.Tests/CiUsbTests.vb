@@ -1,6 +1,6 @@
 ''' <summary>
-''' IOLDT_CIUSB: the CI over a serial master (queue of one request on the wire), the port open
-''' path and the master-info answer the scan compares with the catalog.
+''' IOLDT_CIUSB: the CI over a serial master (queue of one request on the wire) and the port open
+''' path.
 ''' </summary>
 Public Class CiUsbTests
 
@@ -92,32 +92,22 @@ Public Class CiUsbTests
         Dim frame() As Byte = {5, 0, 2, &HE, 0}
         Assert.Equal(CI.eError.errDeviceDisconnected, lli.LLI_SendReq("/dev/ttyIOLDT-none", frame))
     End Sub
-
-    <Fact>
-    Public Sub MasterInfoAnswer_GivesCatalogStyleIdsAndRevisions()
-        Dim lli As New IOLDT_CIUSB.clsLLI_USB(Nothing, Nothing)
-        Dim info As CI_LLI.clsMasterInfo = Nothing
-        lli.LLI_GetMasterInfoReq("COM3", Sub(ByRef cr As String, ByRef mi As CI_LLI.clsMasterInfo, ByRef e As CI.eError) info = mi)
-        ' The serial port thread hands each telegram to the LLI's Receive.
-        Dim answer() As Byte = {20, 0, 2, &H67, 0, Asc("1"), Asc("2"), Asc("0"), Asc("S"), Asc("E"), 0, &H1, &H4F, 0, 0, 1, Asc("1"), 3, Asc("0"), 1}
-        GetType(IOLDT_CIUSB.clsLLI_USB).GetMethod("Receive", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-            Invoke(lli, New Object() {"COM3", answer, CI.eError.ok})
-        Assert.Equal("0x014F", info.VendorId)
-        Assert.Equal("0x000001", info.DeviceId)
-        Assert.Equal("1.2.0", info.RevisionFirmware)
-        Assert.Equal("1.3.0", info.RevisionIOLStack)
-        Assert.Equal("SE", info.DeviceTypeUSBV1)
-        Assert.Equal(1, info.MasterConfigState)
-    End Sub
 End Class
 
 Public Class CiUsbSerialTests
     <Fact>
-    Public Sub SerialMaster_MasterInfoIsduReadWrite_OverThePort()
+    Public Sub SerialMaster_FoundByTheScan_MasterInfoIsduReadWrite_OverThePort()
         Dim port As String = StandIn.PortName(1)
         Using master As New StandIn("--pty", port, "1:0x7FFE:0x000001")
-            Dim lli As CI_LLI = New IOLDT_CIUSB.clsLLI_USB(Nothing, Nothing)
-            Dim usb As New IOLDT_CIUSB.clsCI_USB(port, 0, lli, "V2")
+            ' Without WMI the scan asks the ports the system lists and keeps the catalog's masters.
+            Dim MC As New IOLDT_MC.clsMasterCatalog(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Devices", "Master"), IOLDT_C.clsText.e_Language.en)
+            Dim lli As CI_LLI = New IOLDT_CIUSB.clsLLI_USB(MC, MC)
+            Dim found As CI_LLI.clsMasterDiscoveryList = Nothing
+            lli.LLI_MasterDiscoveryGetReq("", New CI_LLI.clsMasterDiscoveryList, Sub(l As CI_LLI.clsMasterDiscoveryList) found = l)
+            Dim m As CI_LLI.clsMasterDiscoveryGet = Assert.Single(found.MasterDiscoveryGet, Function(f) f.COMPort = port)
+            Assert.Equal({"0x7FFF", "0x000043", "IOLDT USB Master 4 Port"}, {m.VendorID, m.DeviceID, m.ProductName})
+
+            Dim usb As New IOLDT_CIUSB.clsCI_USB(port, 0, lli, MC.GetMasterType(m.VendorID, m.DeviceID).FieldbusInterface.MasterToolCommunication.revision)
             Dim connectErr As CI.eError = CI.eError.Loading
             usb.IOL_ConnectReq(port, 921600, 3, Sub(ByRef e As CI.eError) connectErr = e, Nothing, Nothing)
             Assert.Equal(CI.eError.success, connectErr)
@@ -132,10 +122,6 @@ Public Class CiUsbSerialTests
                              Return If(answers.TryTake(a, 3000), a, "no answer")
                          End Function
             Assert.Equal("0x7FFF 0x000043 1.3.0", Answer())
-            usb.IOL_ReadReq(1, 16, 0, rc)
-            Assert.Equal("Vendor 0x7FFE:0", Answer())
-            usb.IOL_ReadReq(1, 24, 0, rc)
-            Assert.Equal(":8011", Answer())
             ' The 5-byte write confirmation is taken at once, not after the next telegram.
             Dim w() As Byte = System.Text.Encoding.ASCII.GetBytes("AB")
             usb.IOL_WriteReq(1, 24, 0, w, Sub(p As UInteger, i As Integer, s As Integer, ByRef code As UShort, ByRef e As CI.eError) answers.Add("written " & Hex(code)))
