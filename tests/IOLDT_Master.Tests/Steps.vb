@@ -201,4 +201,23 @@ Public Class Steps
         Assert.Equal("No connection to the master: timeout", Answer())
         Assert.StartsWith("offline", MasterState(U))
     End Sub
+
+    ''' <summary>
+    ''' The serial master on the stand-in's pty: the serial scan finds it, it goes online over the
+    ''' serial layer and reports the device on its second port.
+    ''' </summary>
+    Public Shared Sub Serial()
+        Using S As New StandIn("--pty", StandIn.PortName(1), "1:0x0888:0x001234")
+            Dim Item As ListViewItem = Scan(1)(0)
+            Assert.Equal({StandIn.PortName(1), "IOLDT USB Master 4 Port"}, UI(Function() {Item.SubItems(1).Text, Item.SubItems(5).Text}))
+            UI(Sub() Item.Selected = True)
+            FoundMenu("Add")
+            WaitFor(Function() UI(Function() Project.GetNbOfMasters) = 1, "the master added")
+            Dim U As Control = MasterPanel()
+            Press(U, "cmdOnline")
+            Assert.StartsWith("Synchronize configuration", Answer(DialogResult.Yes))
+            WaitFor(Function() MasterState(U).StartsWith("online"), "online")
+            WaitFor(Function() CStr(UI(Function() Cell(U, 1, 6).Value)) = "operate", "the device's state")
+        End Using
+    End Sub
 End Class

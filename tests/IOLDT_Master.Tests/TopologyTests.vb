@@ -19,6 +19,11 @@ Public Class TopologyTests
     End Sub
 
     <Fact>
+    Public Sub SerialMaster_IsFound_AndGoesOnline()
+        MainWindow.Run(NameOf(Steps.Serial), "IOLDT_SCAN", Address(4), "LD_PRELOAD", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ptyshim.so"))
+    End Sub
+
+    <Fact>
     Public Sub Scan_WithNothingListening_ListsNothing()
         MainWindow.Run(NameOf(Steps.ScanNothing), "IOLDT_SCAN", Address(3))
     End Sub
