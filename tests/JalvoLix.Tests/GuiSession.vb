@@ -81,6 +81,11 @@ Public Class GuiSession
     Public Sub InstallDemoAndLogIn(Optional install As String = "/DEMO")
         Assert.True(Run(install).WaitForExit(60000), "install run did not end")
         Run("")
+        LogIn()
+    End Sub
+
+    ''' <summary>Logs in as Operator at the start's login and finds the main window.</summary>
+    Public Sub LogIn()
         Assert.NotNull(WaitForWindow("^Log In$"))
         XDoTool("key Return")
         Assert.True(WaitForNoWindow("^Log In$"), "login not accepted")
