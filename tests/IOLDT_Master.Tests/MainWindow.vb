@@ -61,6 +61,10 @@ Public Class MainWindow
                                     Console.WriteLine(If(ex.InnerException, ex).ToString)
                                 End Try
                                 Console.Out.Flush()
+                                Try
+                                    Directory.Delete(Folder, True)
+                                Catch ex As Exception
+                                End Try
                                 Environment.Exit(Code)
                             End Sub) With {.IsBackground = True}
         T.Start()

@@ -61,7 +61,7 @@ Public Class Steps
             Dim Item As ListViewItem = Scan(1)(0)
             Assert.Equal({Addr, "IOLDT UDP Master 4 Port"}, UI(Function() {Item.SubItems(1).Text, Item.SubItems(5).Text}))
             Dim M As IOLDT_M.Master_Interface = AddScannedMaster()
-            Dim FileName As String = Path.Combine(Path.GetTempPath(), "IOLDT_Master_" & Guid.NewGuid.ToString("N") & ".xml")
+            Dim FileName As String = Path.Combine(IOLDT_C.modCommon.PathUserData, "Plant.xml")
             Project.FileName = FileName
             UI(Function() Project.Save(Nothing, False, False, ""))
             Dim X As XElement = XElement.Load(FileName)
