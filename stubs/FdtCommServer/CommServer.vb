@@ -6,8 +6,6 @@
 ' this library beside both programs. Requests are answered through the caller's
 ' IFdtCommunicationEvents once the calling thread waits for them (pumping messages and sleeping),
 ' as a COM server's answers reach it through its message loop.
-Imports System.Runtime.InteropServices
-Imports System.Xml
 
 <ComVisible(True), ProgId("IOLDT.FdtCommServer")>
 Public Class CommServer

@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 ''' <summary>
 ''' Stand-in for the IO-Link masters that IOLDT (002 UDP, 004 serial) and JalvoLix
 ''' (ClsTopSubnetTCP, ClsTopSubnetUSB) reach: a UDP master on a given address, port 1999, that

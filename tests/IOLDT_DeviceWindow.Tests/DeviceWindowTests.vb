@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' The device window (frmDevice with its panel ucDevice) as the main window opens it: what the
 ''' program's start-up (modMain.Startup) creates, on a data folder of the test's own, a master of

@@ -1,7 +1,3 @@
-Imports System.Reflection
-Imports System.Threading
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' The main window's own jobs (001) as its forms and panels do them, in the test host: user
 ''' management, the first login, the second start, the import of a 3.1 project and the catalog

@@ -1,5 +1,3 @@
-Imports JalvoLix
-
 ''' <summary>
 ''' JalvoLix's FTDI D2XX route (clsFTDI_D2XX, ClsTopSubnetUSB) through the D2XX library stand-in
 ''' (stubs/FTD2XX, built beside the tests) to the master stand-in's pseudo-terminal.

@@ -1,5 +1,3 @@
-Imports JalvoLix
-
 ''' <summary>
 ''' A BNI DP head reached over an FNL board (ClsTopSubnetDP with Gateway FNL: ClsDPFNL through
 ''' ClsElneroNet and the tmgnet stand-in): the board goes online, loads the head's slave

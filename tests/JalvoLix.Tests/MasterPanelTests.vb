@@ -1,6 +1,3 @@
-Imports System.Windows.Forms
-Imports JalvoLix
-
 ''' <summary>
 ''' The USB/UDP IO-Link master panel (ucDT_USBIOL) as the main window opens it for a master of the
 ''' topology. Points are in the main window's coordinates (see GuiSession).

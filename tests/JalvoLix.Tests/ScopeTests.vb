@@ -1,5 +1,3 @@
-Imports JalvoLix
-
 ''' <summary>
 ''' The scope page of the IO-Link device panel with the demo's simulated device (vendor 335,
 ''' device 1: distance, cam flags and relative distance in 4 input bytes, teach and offset in 2

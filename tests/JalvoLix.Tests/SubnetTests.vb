@@ -1,5 +1,3 @@
-Imports JalvoLix
-
 ''' <summary>
 ''' JalvoLix's master subnets (UDP: ClsTopSubnetTCP, serial: ClsTopSubnetUSB) against the master
 ''' stand-in: the master reads the identity of the device on a port from its index 0.
