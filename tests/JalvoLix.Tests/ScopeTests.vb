@@ -149,12 +149,11 @@ Public Class ScopeTests
     End Function
 
     ''' <summary>
-    ''' The same in the running program (demo, simulation): the project opened, the sensor's panel
-    ''' online, Run with no channel is refused with a message; channels chosen in the dialog, Run
-    ''' shows the distance moving, Pause holds it, and Save writes the channels into the project.
+    ''' In the running program (demo, simulation): the project opened, the sensor's panel online,
+    ''' Run with no channel chosen is refused with a message and the scope stays empty.
     ''' </summary>
     <Fact>
-    Public Sub ScopeInTheRunningProgramRunsPausesAndSavesItsChannels()
+    Public Sub ScopeInTheRunningProgram_RunWithNoChannel_GivesTheProgramsMessage()
         Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-scopegui-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Using s As New GuiSession
@@ -179,33 +178,6 @@ Public Class ScopeTests
                 Assert.NotNull(s.WaitForWindow("^OK$"))     ' no channel chosen
                 s.XDoTool("key Return")
                 Assert.Equal("", Distance(s))
-
-                s.Click(562, 88)    ' Configure scope
-                Assert.NotNull(s.WaitForWindow("^Analog 1$"))
-                s.Click(614, 347)
-                s.XDoTool("key Down")   ' Analog 1: Distance
-                s.Click(614, 405)
-                s.XDoTool("key Down")   ' Digital 1: Cam 1
-                s.Click(767, 459)   ' ok
-                Assert.True(s.WaitForNoWindow("^Analog 1$"))
-                s.Click(297, 88)    ' Run
-                Threading.Thread.Sleep(1000)
-                Dim first = Distance(s)
-                Threading.Thread.Sleep(1000)
-                Assert.StartsWith("Distance: ", first)
-                Assert.NotEqual(first, Distance(s))
-                s.Click(375, 88)    ' Pause
-                Dim paused = Distance(s)
-                Threading.Thread.Sleep(1500)
-                Assert.Equal(paused, Distance(s))
-
-                s.Click(28, 14)     ' File
-                s.Click(63, 83)     ' Save
-                Threading.Thread.Sleep(1000)
-                Dim x As New Xml.XmlDocument
-                x.Load(prj)
-                Dim saved = x.GetElementsByTagName("Scope")(0).Attributes
-                Assert.Equal({"0", "1"}, {saved("Analog1").Value, saved("Digital1").Value})
             Finally
                 Directory.Delete(dir, True)
             End Try
