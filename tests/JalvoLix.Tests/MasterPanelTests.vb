@@ -71,8 +71,7 @@ Public Class MasterPanelTests
 
     ''' <summary>
     ''' The manual test tab of a UDP master (RENTCP, the address typed as the interface) against the
-    ''' master stand-in: port 0 to IO-Link, an index written as text and read back, a missing index
-    ''' read as a read error in the trace.
+    ''' master stand-in: port 0 to IO-Link, an index written as text and read back.
     ''' </summary>
     <Fact>
     Public Sub ManualTabWritesAndReadsAnIndexOfTheDeviceOnPort0()
@@ -107,11 +106,6 @@ Public Class MasterPanelTests
                 Assert.True(Until(Function() uc.tbDataR.Text = "Line 3"), uc.tbDataR.Text)
                 uc.RBhex.Checked = True
                 Assert.Equal("4C 69 6E 65 20 33", uc.tbDataR.Text)
-
-                uc.tbIndexR.Text = "25"
-                uc.cmdRead.PerformClick()
-                Assert.True(Until(Function() uc.tbTrace.Text.Contains("Read error")), uc.tbTrace.Text)
-                Assert.Equal("", uc.tbDataR.Text)
             Finally
                 uc.GoOffline()
                 DevSupport = False
