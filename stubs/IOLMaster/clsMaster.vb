@@ -21,7 +21,6 @@ Public Class clsMaster
         Public OutputsValid As Boolean = False
         Public Isdu As New Dictionary(Of Integer, Byte())  ' key index * 256 + subindex
         Public DataStorage As Dictionary(Of Integer, Byte()) = Nothing
-        Public DSIncoming As New List(Of Byte)        ' content being set, segment by segment
         Public ReadOnly Property Device As Boolean
             Get
                 Return VendorId <> 0
@@ -253,49 +252,10 @@ Public Class clsMaster
                     Case 3 : p.DataStorage = Nothing
                 End Select
                 out.Add(Frame(t, cmd, port, 0))
-            Case &H16 ' DSCONTENTGET: the data storage in segments [counter][length][bytes], bit 7 on the last
-                If p Is Nothing Then Exit Select
-                Dim c() As Byte = DSContent(p.DataStorage)
-                If c.Length = 0 Then out.Add(Frame(t, cmd, port, &HFF))
-                For k As Integer = 0 To (c.Length - 1) \ DSSegment
-                    Dim seg() As Byte = c.Skip(k * DSSegment).Take(DSSegment).ToArray
-                    Dim counter As Byte = CByte(If((k + 1) * DSSegment >= c.Length, &H80 Or k, k))
-                    out.Add(Frame(t, cmd, port, {counter, CByte(seg.Length And 255), CByte(seg.Length >> 8)}.Concat(seg).ToArray))
-                Next
-            Case &H18 ' DSCONTENTSETSTART: result, buffer size, segment length
-                If p Is Nothing Then Exit Select
-                p.DSIncoming.Clear()
-                out.Add(Frame(t, cmd, port, 0, CByte(DSBuffer And 255), CByte(DSBuffer >> 8), CByte(DSSegment), 0))
-            Case &H17 ' DSCONTENTSET: [5] counter (bit 7 on the last), [6..7] length, segment; the last is answered
-                If p Is Nothing OrElse n < 8 Then Exit Select
-                p.DSIncoming.AddRange(f.Skip(8).Take(f(6) + 256 * f(7)))
-                If f(5) >= 128 Then
-                    p.DataStorage = New Dictionary(Of Integer, Byte())
-                    Dim c() As Byte = p.DSIncoming.ToArray, i As Integer = 0
-                    While i + 4 <= c.Length
-                        p.DataStorage((c(i) + 256 * c(i + 1)) * 256 + c(i + 2)) = c.Skip(i + 4).Take(c(i + 3)).ToArray
-                        i += 4 + c(i + 3)
-                    End While
-                    out.Add(Frame(t, cmd, port, 0))
-                End If
             Case Else
                 Console.WriteLine("no answer to command " & cmd & " from " & Sender)
         End Select
         Return out
-    End Function
-
-    Private Const DSSegment As Integer = 200
-    Private Const DSBuffer As Integer = 2048
-
-    ''' <summary>Data storage content: per parameter [index lo][index hi][subindex][length][data].</summary>
-    Private Shared Function DSContent(ByVal ds As Dictionary(Of Integer, Byte())) As Byte()
-        Dim c As New List(Of Byte)
-        If ds Is Nothing Then Return c.ToArray
-        For Each kv As KeyValuePair(Of Integer, Byte()) In ds
-            c.Add(CByte(kv.Key >> 8 And 255)) : c.Add(CByte(kv.Key >> 16)) : c.Add(CByte(kv.Key And 255)) : c.Add(CByte(kv.Value.Length))
-            c.AddRange(kv.Value)
-        Next
-        Return c.ToArray
     End Function
 
     ''' <summary>

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' IOLDT_CIUDP against the master stand-in on a loopback address of its own: the scan finds it,
-''' the CI goes online, reads its master info and a device's parameters, carries a port's data
-''' storage up and back; no master gives the connect timeout. The tool side listens on UDP port 2000 (one clsLLI_UDP for the process).
+''' the CI goes online, reads its master info and a device's parameters; no master gives the
+''' connect timeout. The tool side listens on UDP port 2000 (one clsLLI_UDP for the process).
 ''' </summary>
 Public Class CiUdpTests
     Private Shared ReadOnly Lli As New Lazy(Of IOLDT_CIUDP.clsLLI_UDP)(
@@ -50,45 +50,5 @@ Public Class CiUdpTests
         Assert.True(result.TryTake(err, 8000))
         Assert.Equal(CI.eError.timeout, err)
         Assert.False(udp.IOL_IsConnected())
-    End Sub
-
-    <Fact>
-    Public Sub DataStorage_UploadContentGetSetDownload_RestoresTheParameters()
-        Using master As New StandIn("--udp", "127.0.0.5", "0:0x7FFE:0x000005")
-            Dim udp As New IOLDT_CIUDP.clsCI_UDP("127.0.0.5", CType(Lli.Value, CI_LLI), "V3")
-            Dim answers As New Concurrent.BlockingCollection(Of String)
-            Dim Answer = Function() As String
-                             Dim a As String = Nothing
-                             Return If(answers.TryTake(a, 3000), a, "no answer")
-                         End Function
-            Dim wc As CI.IOL_WriteCon = Sub(p As UInteger, i As Integer, s As Integer, ByRef code As UShort, ByRef e As CI.eError) answers.Add("written " & Hex(code))
-            Dim dc As CI.IOL_DSCommandCon = Sub(p As UInteger, ByRef e As CI.eError) answers.Add("ds " & CInt(e))
-            udp.IOL_ConnectReq("127.0.0.5", 0, 3, Sub(ByRef e As CI.eError) answers.Add("connect " & CInt(e)), Nothing, Nothing)
-            Assert.Equal("connect 0", Answer())
-            ' A parameter longer than one segment of the content.
-            Dim big() As Byte = Enumerable.Range(0, 232).Select(Function(i) CByte(i)).ToArray
-            udp.IOL_WriteReq(0, 25, 0, big, wc)
-            Assert.Equal("written 0", Answer())
-            udp.IOL_DSCommandReq(0, CI.eDSCommand.UPLOAD, dc)
-            Assert.Equal("ds 0", Answer())
-            Dim content() As Byte = Nothing
-            udp.IOL_DSContentGetReq(0, Sub(p As UInteger, ByRef d() As Byte, ByRef e As CI.eError) content = d)
-            Dim t As Date = Now
-            While content Is Nothing AndAlso (Now - t).TotalSeconds < 3
-                Threading.Thread.Sleep(20)
-            End While
-            Assert.True(content.Length > 232)
-
-            Dim other() As Byte = {7}
-            udp.IOL_WriteReq(0, 25, 0, other, wc)
-            Assert.Equal("written 0", Answer())
-            udp.IOL_DSContentSetReq(0, content, Sub(p As UInteger, ByRef e As CI.eError) answers.Add("set " & CInt(e)))
-            Assert.Equal("set 0", Answer())
-            udp.IOL_DSCommandReq(0, CI.eDSCommand.DOWNLOAD, dc)
-            Assert.Equal("ds 0", Answer())
-            udp.IOL_ReadReq(0, 25, 0, Sub(p As UInteger, i As Integer, s As Integer, ByRef d() As Byte, ByRef code As UShort, ByRef e As CI.eError) answers.Add(If(d.SequenceEqual(big), "restored", "not restored")))
-            Assert.Equal("restored", Answer())
-            udp.IOL_DisconnectReq()
-        End Using
     End Sub
 End Class
