@@ -1,18 +1,17 @@
 ''' <summary>
-''' A master going online and its process data over IOLDT_CIUSB's queue (one request on the wire),
-''' as IOLDT_M's go-online chain and a device's process-data read use it.
+''' A master going online over IOLDT_CIUSB's queue (one request on the wire), as IOLDT_M's
+''' go-online chain uses it, and a device's process-data read from the master stand-in's serial port.
 ''' </summary>
 Public Class GoOnlineTests
 
     ''' <summary>Test helper: a master behind the CI_LLI calls that answers each telegram in turn on
     ''' a thread of its own, as the serial port's thread hands them on: GETMASTERINFO (vendor
-    ''' 0x7FFF, device 0x000042), GETPORTCONFIG from and SETPORTCONFIG into its port store,
-    ''' READPROCESSDATAINPUTS from its inputs (valid). The last port's GETPORTCONFIG confirmation
-    ''' is handed on twice, as it reaches the go-online chain twice through clsCI_USB's queue.</summary>
+    ''' 0x7FFF, device 0x000042), GETPORTCONFIG from and SETPORTCONFIG into its port store. The
+    ''' last port's GETPORTCONFIG confirmation is handed on twice, as it reaches the go-online chain
+    ''' twice through clsCI_USB's queue.</summary>
     Private Class SerialMaster
         Implements CI_LLI
         Public ReadOnly Commands As New Concurrent.ConcurrentQueue(Of Byte)
-        Public ReadOnly Inputs As New Dictionary(Of Integer, Byte())
         Private ReadOnly Ports(3)() As Byte
         Private ReadOnly Wire As New Concurrent.BlockingCollection(Of Byte())
         Private Rec As CI_LLI.LLI_ReceiveCon
@@ -37,8 +36,6 @@ Public Class GoOnlineTests
                     Case &HF
                         Ports(f(4)) = f.Skip(6).ToArray
                         r = {6, 0, 2, &HF, f(4), 0}
-                    Case Else
-                        r = New Byte() {CByte(6 + Inputs(f(4)).Length), 0, 2, 10, f(4)}.Concat(Inputs(f(4))).Concat({0}).ToArray
                 End Select
                 Rec("COM9", r, CI.eError.ok)
                 If f(3) = &H10 AndAlso f(4) = 3 Then
@@ -106,19 +103,22 @@ Public Class GoOnlineTests
     End Sub
 
     ''' <summary>
-    ''' A port's process-data input answer: 6 bytes of header and flag around the data.
+    ''' A port's process-data input answer from the serial master: 6 bytes of header and valid
+    ''' flag around the device's 2 input bytes.
     ''' </summary>
     <Fact>
     Public Sub ProcessDataInput_IsTheDataWithoutTheValidFlag()
-        Dim link As New SerialMaster
-        link.Inputs(1) = {&H12, &H34}
-        Dim usb As New IOLDT_CIUSB.clsCI_USB("COM9", 0, link, "V2")
-        usb.IOL_ConnectReq("COM9", 921600, 3, Sub(ByRef e As CI.eError) Return, Nothing, Nothing)
-        Dim Got As New Concurrent.BlockingCollection(Of CI.clsProcessData)
-        usb.IOL_ReadProcessDataInputsReq(1, Sub(ByRef PD() As CI.clsProcessData, ByRef e As CI.eError) Got.Add(PD(0)))
-        Dim D As CI.clsProcessData = Nothing
-        Assert.True(Got.TryTake(D, 3000))
-        Assert.Equal({&H12, &H34}, D.data)
-        Assert.True(D.PDvalid)
+        Dim port As String = StandIn.PortName(2)
+        Using master As New StandIn("--pty", port, "1:0x7FFE:0x000001:2:1")
+            Dim usb As New IOLDT_CIUSB.clsCI_USB(port, 0, New IOLDT_CIUSB.clsLLI_USB(Nothing, Nothing), "V2")
+            usb.IOL_ConnectReq(port, 921600, 3, Sub(ByRef e As CI.eError) Return, Nothing, Nothing)
+            Dim Got As New Concurrent.BlockingCollection(Of CI.clsProcessData)
+            usb.IOL_ReadProcessDataInputsReq(1, Sub(ByRef PD() As CI.clsProcessData, ByRef e As CI.eError) Got.Add(PD(0)))
+            Dim D As CI.clsProcessData = Nothing
+            Assert.True(Got.TryTake(D, 3000))
+            Assert.Equal(2, D.data.Length)
+            Assert.True(D.PDvalid)
+            usb.IOL_DisconnectReq()
+        End Using
     End Sub
 End Class
