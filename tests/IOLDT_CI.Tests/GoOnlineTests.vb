@@ -108,8 +108,9 @@ Public Class GoOnlineTests
     ''' </summary>
     <Fact>
     Public Sub ProcessDataInput_IsTheDataWithoutTheValidFlag()
-        Dim port As String = StandIn.PortName(2)
-        Using master As New StandIn("--pty", port, "1:0x7FFE:0x000001:2:1")
+        Using master As New StandIn("--pty", "1:0x7FFE:0x000001:2:1")
+            ' the pty itself, unlinked, so that no parallel scan of the listed ports opens it
+            Dim port As String = master.Lines.Single(Function(l) l.StartsWith("pty ")).Split(" "c)(1)
             Dim usb As New IOLDT_CIUSB.clsCI_USB(port, 0, New IOLDT_CIUSB.clsLLI_USB(Nothing, Nothing), "V2")
             usb.IOL_ConnectReq(port, 921600, 3, Sub(ByRef e As CI.eError) Return, Nothing, Nothing)
             Dim Got As New Concurrent.BlockingCollection(Of CI.clsProcessData)
