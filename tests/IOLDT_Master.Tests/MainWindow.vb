@@ -1,5 +1,3 @@
-Imports System.Reflection
-Imports System.Threading
 
 ''' <summary>
 ''' The IOLDT main window with a test driving it. The program reads its own command line (a test

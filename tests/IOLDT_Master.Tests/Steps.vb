@@ -1,10 +1,10 @@
-Imports IOLDT_Master.Tests.MainWindow
 
 ''' <summary>
 ''' What the tests do in the running main window (see MainWindow), one Shared Sub a test. The
 ''' scan address is the settings' (IOLDT_SCAN).
 ''' </summary>
 Public Class Steps
+    Inherits MainWindow
     Private Shared ReadOnly Addr As String = Environment.GetEnvironmentVariable("IOLDT_SCAN")
 
     Private Shared Function Topology() As Control

@@ -77,9 +77,9 @@ Public Class GuiSession
         Return Nothing
     End Function
 
-    ''' <summary>Install run ("/DEMO", or a full install such as "/ELNERO.EN"), then a start that logs in as Operator (the INI's Operator password).</summary>
-    Public Sub InstallDemoAndLogIn(Optional install As String = "/DEMO")
-        Assert.True(Run(install).WaitForExit(60000), "install run did not end")
+    ''' <summary>Install run ("/DEMO"), then a start that logs in as Operator (the INI's Operator password).</summary>
+    Public Sub InstallDemoAndLogIn()
+        Assert.True(Run("/DEMO").WaitForExit(60000), "install run did not end")
         Run("")
         LogIn()
     End Sub

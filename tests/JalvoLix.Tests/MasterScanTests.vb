@@ -1,4 +1,3 @@
-Imports JalvoLix
 
 ''' <summary>
 ''' Reading a master's configuration in the running demo (its simulated USB master reports vendor
