@@ -22,6 +22,11 @@ Public Class MasterTests
     End Sub
 
     <Fact>
+    Public Sub Offline_ReachesTheDeviceWindowOpenOnAPort()
+        MainWindow.Run(NameOf(Steps.OfflineReachesTheDeviceWindow), "IOLDT_SCAN", Address(5))
+    End Sub
+
+    <Fact>
     Public Sub UnreachableMaster_EndsInTheTimeoutMessage()
         MainWindow.Run(NameOf(Steps.Unreachable), "IOLDT_SCAN", Address(4))
     End Sub

@@ -191,6 +191,28 @@ Public Class Steps
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The device taken over and its window opened from the port: Offline reaches the window.
+    ''' </summary>
+    Public Shared Sub OfflineReachesTheDeviceWindow()
+        Using S As New StandIn("--udp", Addr, "1:0x0888:0x001234")
+            Dim M As IOLDT_M.Master_Interface = AddScannedMaster()
+            Dim U As Control = MasterPanel()
+            Press(U, "cmdOnline")
+            Answer(DialogResult.Yes)
+            WaitFor(Function() MasterState(U).StartsWith("online"), "online")
+            Press(U, "cmdCheckConfig")
+            WaitFor(Function() Not IsNothing(OpenForm("frmCheckIOLConfig")), "the check result")
+            UI(Sub() CType(Member(OpenForm("frmCheckIOLConfig"), "cmdTakeOver"), Button).PerformClick())
+            WaitFor(Function() Not IsNothing(M.IOL_Master_Port(1).Device), "the device taken over")
+            UI(Sub() Member(U, "Grid").GetType.GetMethod("OnCellDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Member(U, "Grid"), {New DataGridViewCellEventArgs(0, 1)}))
+            Dim Head As Label = CType(Member(Member(OpenForm("frmDevice"), "UcDevice1"), "Head"), Label)
+            Press(U, "cmdOffline")
+            WaitFor(Function() MasterState(U).StartsWith("offline"), "offline")
+            WaitFor(Function() UI(Function() Head.Text).EndsWith("Offline: IO-Link Master is not online!"), "the device window offline")
+        End Using
+    End Sub
+
     Public Shared Sub Unreachable()
         Dim U As Control
         Using S As New StandIn("--udp", Addr)

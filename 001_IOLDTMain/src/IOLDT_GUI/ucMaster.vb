@@ -241,6 +241,9 @@ Namespace Global.IOLDT_GUI
             Dim E As IOLDT_CI.CI.eError = err
             OnUI(Sub()
                      Cursor = Cursors.Default
+                     For r As Integer = 0 To M.GetNbOfPorts - 1
+                         TellDevice(M.IOL_Master_Port_byRow(r), IOLDT_CI.CI.eDeviceConnected.noMasterConnection)
+                     Next
                      reOpen()
                      GUI_changed()
                      If Not GoingOffline Then MsgBox(msg("MasterConnectionLost", "No connection to the master:") & " " & E.ToString, MsgBoxStyle.Exclamation, cTitel)
@@ -280,10 +283,18 @@ Namespace Global.IOLDT_GUI
             OnUI(Sub()
                      Dim P As IOLDT_M.Master_Interface.clsIOL_Master_Port = M.IOL_Master_Port(CInt(Port))
                      If IsNothing(P) Then Exit Sub
+                     If State <> P.DeviceConnected Then TellDevice(P, State)
                      P.DeviceConnected = State
                      Dim R As DataGridViewRow = RowOf(CInt(Port))
                      If Not IsNothing(R) Then R.Cells(cState).Value = StateText(State)
                  End Sub)
+        End Sub
+
+        ''' <summary>
+        ''' A port's new state reaches its device's window through the device's communication.
+        ''' </summary>
+        Private Sub TellDevice(ByVal P As IOLDT_M.Master_Interface.clsIOL_Master_Port, ByVal State As IOLDT_CI.CI.eDeviceConnected)
+            If Not IsNothing(P.Device) AndAlso Not IsNothing(P.Device.DCI) Then P.Device.DCI.CommStateChanged(State)
         End Sub
 
 #End Region
