@@ -39,23 +39,12 @@ Public Class clsGatewayHead
     End Sub
 
     ''' <summary>
-    ''' A device on a port: direct parameter page (index 0, 16 bytes), vendor name (16), product
-    ''' ID (19) and serial number (21) in its ISDU store.
+    ''' A device on a port, with the ISDU store it starts with (modDevice of the master stand-in).
     ''' </summary>
     Private Sub AddDevice(ByVal Port As Integer, ByVal VendorId As Integer, ByVal DeviceId As Integer, ByVal InLength As Integer, ByVal OutLength As Integer)
         Dim p As New clsPort With {.InLength = InLength, .OutLength = OutLength}
         ReDim p.Outputs(OutLength - 1)
-        Dim page(15) As Byte
-        page(2) = &H14                                  ' min cycle time 2 ms
-        page(4) = &H11                                  ' revision 1.1
-        page(5) = CByte(InLength * 8 And &H1F) : If InLength > 2 Then page(5) = CByte(&H80 Or (InLength - 1))
-        page(6) = CByte(OutLength * 8 And &H1F) : If OutLength > 2 Then page(6) = CByte(&H80 Or (OutLength - 1))
-        page(7) = CByte(VendorId >> 8) : page(8) = CByte(VendorId And 255)
-        page(9) = CByte(DeviceId >> 16 And 255) : page(10) = CByte(DeviceId >> 8 And 255) : page(11) = CByte(DeviceId And 255)
-        p.Isdu(0) = page
-        p.Isdu(16 * 256) = Text.Encoding.ASCII.GetBytes("Vendor 0x" & Hex(VendorId).PadLeft(4, "0"c))
-        p.Isdu(19 * 256) = Text.Encoding.ASCII.GetBytes("0x" & Hex(DeviceId).PadLeft(6, "0"c))
-        p.Isdu(21 * 256) = Text.Encoding.ASCII.GetBytes("SN" & Hex(DeviceId).PadLeft(6, "0"c) & "P" & Port)
+        p.Isdu = DeviceIsdu(Port, VendorId, DeviceId, InLength, OutLength)
         Ports(Port) = p
     End Sub
 

@@ -59,17 +59,8 @@ Public Class clsMaster
         p.VendorId = pVendorId : p.DeviceId = pDeviceId
         p.InLength = InLength : p.OutLength = OutLength
         ReDim p.Outputs(OutLength - 1)
-        Dim page(15) As Byte
-        page(2) = &H14                                  ' min cycle time 2 ms
-        page(4) = &H11                                  ' revision 1.1
-        page(5) = CByte(InLength * 8 And &H1F) : If InLength > 2 Then page(5) = CByte(&H80 Or (InLength - 1))
-        page(6) = CByte(OutLength * 8 And &H1F) : If OutLength > 2 Then page(6) = CByte(&H80 Or (OutLength - 1))
-        page(7) = CByte(pVendorId >> 8) : page(8) = CByte(pVendorId And 255)
-        page(9) = CByte(pDeviceId >> 16 And 255) : page(10) = CByte(pDeviceId >> 8 And 255) : page(11) = CByte(pDeviceId And 255)
-        p.Isdu(0) = page
-        p.Isdu(16 * 256) = Text.Encoding.ASCII.GetBytes("Vendor 0x" & Hex(pVendorId).PadLeft(4, "0"c))
-        p.Isdu(19 * 256) = Text.Encoding.ASCII.GetBytes("0x" & Hex(pDeviceId).PadLeft(6, "0"c))
-        p.Isdu(21 * 256) = Text.Encoding.ASCII.GetBytes("SN" & Hex(pDeviceId).PadLeft(6, "0"c) & "P" & Port)
+        p.Isdu = DeviceIsdu(Port, pVendorId, pDeviceId, InLength, OutLength)
+        Dim page() As Byte = p.Isdu(0)
         p.Config(7) = 1 : p.Config(8) = &H11
         p.Config(14) = page(7) : p.Config(15) = page(8)
         p.Config(16) = page(9) : p.Config(17) = page(10) : p.Config(18) = page(11)
