@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Test helper: the IO-Link master stand-in (stubs/IOLMaster, built beside the tests) run as its
 ''' own process with the given command line; ready once each front end has printed its line.
-''' Killed, and its serial port link removed, on Dispose.
+''' Killed, and its serial port link removed, on Dispose. Its output goes to pipes of its own, so a
+''' stand-in left behind by a killed test program holds none of that program's caller's pipes open.
 ''' </summary>
 Public Class StandIn
     Implements IDisposable
@@ -11,7 +12,7 @@ Public Class StandIn
 
     Public Sub New(ParamArray args() As String)
         Dim exe As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "IOLMaster.exe")
-        P = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", """" & exe & """ " & String.Join(" ", args)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        P = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", """" & exe & """ " & String.Join(" ", args)) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
         Dim i As Integer = Array.IndexOf(args, "--pty")
         If i >= 0 AndAlso i + 1 < args.Length AndAlso args(i + 1).StartsWith("/") Then Link = args(i + 1)
         Dim fronts As Integer = args.Count(Function(a) a = "--udp" Or a = "--pty")
