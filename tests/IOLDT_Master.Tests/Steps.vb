@@ -242,4 +242,19 @@ Public Class Steps
             WaitFor(Function() CStr(UI(Function() Cell(U, 1, 6).Value)) = "operate", "the device's state")
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The first right-click on the topology of the window filling the screen, near the screen's edge.
+    ''' </summary>
+    Public Shared Sub TopologyMenu()
+        UI(Sub() Form.Bounds = Screen.PrimaryScreen.WorkingArea)
+        Thread.Sleep(500)
+        Dim Tree As Control = CType(Member(Topology, "Tree"), Control)
+        Dim CM As ContextMenuStrip = CType(Member(Topology, "CM"), ContextMenuStrip)
+        Dim P As Drawing.Point = UI(Function() Tree.PointToScreen(New Drawing.Point(Tree.Width - 20, 10)))
+        Process.Start("xdotool", "mousemove " & P.X & " " & P.Y & " click 3").WaitForExit()
+        WaitFor(Function() UI(Function() CM.Visible), "the menu")
+        Assert.NotEmpty(UI(Function() CM.Items.Cast(Of ToolStripItem).ToArray))
+        Assert.True(UI(Function() Screen.PrimaryScreen.Bounds.Contains(CM.Bounds)), UI(Function() "menu at " & CM.Bounds.ToString))
+    End Sub
 End Class

@@ -27,4 +27,9 @@ Public Class TopologyTests
     Public Sub Scan_WithNothingListening_ListsNothing()
         MainWindow.Run(NameOf(Steps.ScanNothing), "IOLDT_SCAN", Address(3))
     End Sub
+
+    <Fact>
+    Public Sub Menu_ShowsOnTheScreen_AtTheFirstRightClick()
+        MainWindow.Run(NameOf(Steps.TopologyMenu))
+    End Sub
 End Class

@@ -48,6 +48,8 @@ Namespace Global.IOLDT_GUI
             AddHandler Tree.MouseHover, Sub(s, e) OnMouseHover(e)
             AddHandler Tree.MouseLeave, Sub(s, e) OnMouseLeave(e)
             Tree.ContextMenuStrip = CM
+            ' Mono places the menu by the size it has before Opening fills it: the press of the right button fills it already.
+            AddHandler Tree.MouseDown, Sub(s, e) If e.Button = MouseButtons.Right Then CM_Opening(CM, New System.ComponentModel.CancelEventArgs)
         End Sub
 
         Public Sub InitializeTopology(ByVal pProject As IOLDT_P.clsProject, ByVal pChangeMaster As dlg_ChangeMaster, ByVal pChangeDevice As dlg_ChangeDevice, ByVal pSelected As dlg_Selected,
