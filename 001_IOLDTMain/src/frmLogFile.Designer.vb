@@ -34,6 +34,8 @@ Partial Class frmLogFile
         'tbLog
         '
         Me.tbLog.ContextMenuStrip = Me.CMS
+        ' Mono's TextBox brings a menu of its own, which it would show instead of CMS.
+        Me.tbLog.ContextMenu = Nothing
         Me.tbLog.Dock = System.Windows.Forms.DockStyle.Fill
         Me.tbLog.Font = New System.Drawing.Font("Courier New", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.tbLog.Location = New System.Drawing.Point(0, 0)
