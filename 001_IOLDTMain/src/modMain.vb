@@ -32,14 +32,14 @@ Module modMain
 		Next
 		Ini = New IOLDT_P.clsIni
 		IOLDT_C.modCommon.Texts.Language = Ini.Language
-		Dim MC As New IOLDT_MC.clsMasterCatalog(IOLDT_C.modCommon.PathUserData & "\Devices\Master", Ini.Language)
+		Dim MC As New IOLDT_MC.clsMasterCatalog(IO.Path.Combine(IOLDT_C.modCommon.PathUserData, "Devices", "Master"), Ini.Language)
 		MCtg_UI = MC
 		MCtg_BL = MC
-		Dim DC As New IOLDT_DC.clsDeviceCatalog(IOLDT_C.modCommon.PathUserData & "\Devices\IO-Link", Ini.IODDLanguage)
+		Dim DC As New IOLDT_DC.clsDeviceCatalog(IO.Path.Combine(IOLDT_C.modCommon.PathUserData, "Devices", "IO-Link"), Ini.IODDLanguage)
 		DCtg_UI = DC
 		DCtg_BL = DC
 		LLI_UDP = New IOLDT_CIUDP.clsLLI_UDP
 		LLI_USB = New IOLDT_CIUSB.clsLLI_USB(MCtg_UI, MCtg_BL)
-		Project = New IOLDT_P.clsProject(MCtg_BL, MCtg_UI, DCtg_BL, DCtg_UI, LLI_UDP, LLI_USB, IOLDT_C.modCommon.PathUserData & "\Devices", AddressOf IOLDT_C.modCommon.msg, Ini.Language.ToString)
+		Project = New IOLDT_P.clsProject(MCtg_BL, MCtg_UI, DCtg_BL, DCtg_UI, LLI_UDP, LLI_USB, IO.Path.Combine(IOLDT_C.modCommon.PathUserData, "Devices"), AddressOf IOLDT_C.modCommon.msg, Ini.Language.ToString)
 	End Sub
 End Module

@@ -358,7 +358,7 @@ Public Class clsDeviceCatalog
             ' when the stored file is strictly newer; equal times count as a new version. A
             ' project reload always takes the new one.
             DateTime2 = My.Computer.FileSystem.GetFileInfo(file)
-            DateTime1 = My.Computer.FileSystem.GetFileInfo(vPathToDevices & "\" & GetFile(file))
+            DateTime1 = My.Computer.FileSystem.GetFileInfo(IO.Path.Combine(vPathToDevices, GetFile(file)))
 
             Select Case opt
                 Case eLoadType.import
@@ -632,7 +632,7 @@ Public Class clsDeviceCatalog
                         'Copy all associated files
                         For Each deviceFile In vDeviceT(vDeviceT.Length - 1).IODD.AssociatedFiles
                             My.Computer.FileSystem.CopyFile(GetPathWithSlash(file) & deviceFile.Name, vPathToDevices & "\" & deviceFile.Name, True)
-                            DateTime1 = My.Computer.FileSystem.GetFileInfo(vPathToDevices & "\" & deviceFile.Name)
+                            DateTime1 = My.Computer.FileSystem.GetFileInfo(IO.Path.Combine(vPathToDevices, deviceFile.Name))
                             ' A copy keeps the source's ReadOnly flag. Xor clears it here because
                             ' the bit is known to be set, so later overwrites and deletes of the
                             ' file do not fail.
@@ -658,7 +658,7 @@ Public Class clsDeviceCatalog
                     If ImportAllowed Then
                         For Each deviceFile In vDeviceT(index).IODD.AssociatedFiles
                             My.Computer.FileSystem.CopyFile(GetPathWithSlash(file) & deviceFile.Name, vPathToDevices & "\" & deviceFile.Name, True)
-                            DateTime2 = My.Computer.FileSystem.GetFileInfo(vPathToDevices & "\" & deviceFile.Name)
+                            DateTime2 = My.Computer.FileSystem.GetFileInfo(IO.Path.Combine(vPathToDevices, deviceFile.Name))
                             If (DateTime2.Attributes And System.IO.FileAttributes.ReadOnly) > 0 Then
                                 DateTime2.Attributes = DateTime2.Attributes Xor System.IO.FileAttributes.ReadOnly
                             End If
@@ -750,7 +750,7 @@ Public Class clsDeviceCatalog
                             Try
                                 If IsPlainFileName(vDeviceT(ii).IODD.AssociatedFiles(i).Name) Then
                                     Dim DateTime1 As FileInfo
-                                    DateTime1 = My.Computer.FileSystem.GetFileInfo(vPathToDevices & "\" & vDeviceT(ii).IODD.AssociatedFiles(i).Name)
+                                    DateTime1 = My.Computer.FileSystem.GetFileInfo(IO.Path.Combine(vPathToDevices, vDeviceT(ii).IODD.AssociatedFiles(i).Name))
                                     If (DateTime1.Attributes And System.IO.FileAttributes.ReadOnly) > 0 Then
                                         DateTime1.Attributes = DateTime1.Attributes Xor System.IO.FileAttributes.ReadOnly
                                     End If
@@ -781,7 +781,7 @@ Public Class clsDeviceCatalog
                             If Not FoundInOtherDevice AndAlso IsPlainFileName(vDeviceT(ii).IODD.AssociatedFiles(i).Name) Then
                                 If My.Computer.FileSystem.FileExists(vPathToDevices & "\" & vDeviceT(ii).IODD.AssociatedFiles(i).Name) Then
                                     Dim DateTime1 As FileInfo
-                                    DateTime1 = My.Computer.FileSystem.GetFileInfo(vPathToDevices & "\" & vDeviceT(ii).IODD.AssociatedFiles(i).Name)
+                                    DateTime1 = My.Computer.FileSystem.GetFileInfo(IO.Path.Combine(vPathToDevices, vDeviceT(ii).IODD.AssociatedFiles(i).Name))
                                     If (DateTime1.Attributes And System.IO.FileAttributes.ReadOnly) > 0 Then
                                         DateTime1.Attributes = DateTime1.Attributes Xor System.IO.FileAttributes.ReadOnly
                                     End If
