@@ -1,5 +1,3 @@
-Imports IOLDT_C.modCommon
-
 ''' <summary>
 ''' One program at a time: a new instance asks the running one to close (it runs its exit path,
 ''' with the save prompt) and waits for it. The running instance writes its process id to

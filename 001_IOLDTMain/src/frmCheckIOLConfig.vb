@@ -1,5 +1,3 @@
-Imports IOLDT_C.modCommon
-
 ''' <summary>
 ''' Result of a configuration check (clsCheckIOLConfig): per port the device configured in the
 ''' project and the device found on the master. Take over or Cancel sets Result, which the check

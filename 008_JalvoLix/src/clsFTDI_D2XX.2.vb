@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 Partial Public Class clsFTDI_D2XX
 #Region "FTDI D2XX declarations"
     ' FTDI's D2XX driver library (ftd2xx.dll on Windows, libftd2xx.so elsewhere). Every function

@@ -1,5 +1,3 @@
-Imports IOLDT_C.modCommon
-
 ''' <summary>
 ''' The program's settings: login (roles, passwords, validity), window geometry, languages, recent
 ''' projects and the TCI state. Kept in PathUserData\IO-Link Device Tool - ini.xml; read when

@@ -2,7 +2,6 @@
 ' It declares only the members that JalvoLix (008) and IOLDT_CICS (010) call. The real server is
 ' created at run time with CreateObject(<CommServer-ProgID>); without one, that call fails and the
 ' callers go offline.
-Imports System.Runtime.InteropServices
 
 ''' <summary>Communication channel of an FDT communication DTM, as the frame application sees it.</summary>
 <ComVisible(True)>

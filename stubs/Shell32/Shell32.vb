@@ -4,7 +4,6 @@
 ' link file as plain "Key=Value" lines (there are no .lnk shortcuts here); and the members
 ' IOLDT_C's UnzipTo calls (CreateObject("Shell.Application"), NameSpace, Items, CopyHere), which
 ' copy a folder's files into another folder.
-Imports System.IO
 
 Public Interface IShellDispatch2
     Function [NameSpace](ByVal dir As Object) As Folder

@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports System.Threading
-
 ''' <summary>
 ''' The built program, copied to a folder of its own and run with mono on an Xvfb display of the
 ''' test's own, driven with xdotool as a user drives it (needs mono, Xvfb and xdotool).

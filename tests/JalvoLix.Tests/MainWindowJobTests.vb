@@ -1,5 +1,3 @@
-Imports JalvoLix
-
 ''' <summary>
 ''' Jobs of the main window run from its menus and trees in the running program, on input the
 ''' test makes (see GuiSession). Points are in the main window's coordinates.

@@ -126,7 +126,7 @@ Public Class MasterPanelTests
         w.Show()
         uc.TabControl1.SelectedTab = uc.DevTool_Manual
         Dim shown As Boolean = False
-        Dim t As New Timer With {.Interval = 200}
+        Dim t As New Windows.Forms.Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms
                                    If f.Modal Then

@@ -1,5 +1,3 @@
-Imports JalvoLix
-
 ''' <summary>
 ''' The rules the main window's project and catalog jobs rest on, through the program's own
 ''' classes (the program's text file sits beside the test assembly, as beside the exe).

@@ -1,5 +1,3 @@
-Imports IOLDT_C.modCommon
-
 Namespace Global.IOLDT_GUI
 
     ''' <summary>
