@@ -76,7 +76,7 @@ Public Class clsGatewayHead
                 Case 200
                     Dim inputs As New List(Of Byte), outputs As New List(Of Byte)
                     For Each p As clsPort In Ports.Values
-                        inputs.AddRange(InputsOf(p))
+                        inputs.AddRange(InputCounter(Since, p.InLength))
                         outputs.AddRange(p.Outputs)
                     Next
                     Data = New Byte() {CByte(inputs.Count)}.Concat(inputs).Concat({CByte(outputs.Count)}).Concat(outputs).ToArray
@@ -94,16 +94,6 @@ Public Class clsGatewayHead
         Dim err As String = If(Write <> 0, CommServer.Head.WriteRecord(Slot, Index, Data), CommServer.Head.ReadRecord(Slot, Index, Data))
         If err <> "" Then Return {Convert.ToByte(err.Substring(2, 2), 16)}
         Return New Byte() {0}.Concat(If(Write <> 0, New Byte() {}, Data)).ToArray
-    End Function
-
-    ''' <summary>Process-data inputs: a counter of 100 ms steps since the head started.</summary>
-    Private Function InputsOf(ByVal p As clsPort) As Byte()
-        Dim ticks As Long = CLng((Now - Since).TotalMilliseconds) \ 100
-        Dim b(p.InLength - 1) As Byte
-        For i As Integer = p.InLength - 1 To 0 Step -1
-            b(i) = CByte(ticks And 255) : ticks >>= 8
-        Next
-        Return b
     End Function
 
     ''' <summary>Runs an ISDU request on its port's device and gives the answer record.</summary>

@@ -18,9 +18,7 @@ Public Class clsMaster
         Public CycleCode As Byte = 0
         Public Since As DateTime = Now
         Public Outputs() As Byte = {}
-        Public OutputsValid As Boolean = False
         Public Isdu As New Dictionary(Of Integer, Byte())  ' key index * 256 + subindex
-        Public DataStorage As Dictionary(Of Integer, Byte()) = Nothing
         Public ReadOnly Property Device As Boolean
             Get
                 Return VendorId <> 0
@@ -92,16 +90,6 @@ Public Class clsMaster
         Return f
     End Function
 
-    ''' <summary>Process-data inputs: a counter of 100 ms steps since the port began its mode.</summary>
-    Private Function Inputs(ByVal p As clsPort) As Byte()
-        Dim ticks As Long = CLng((Now - p.Since).TotalMilliseconds) \ 100
-        Dim b(p.InLength - 1) As Byte
-        For i As Integer = p.InLength - 1 To 0 Step -1
-            b(i) = CByte(ticks And 255) : ticks >>= 8
-        Next
-        Return b
-    End Function
-
     ''' <summary>
     ''' Answers one telegram from a sender (IP address or port name); returns the telegrams to
     ''' send back, none for a telegram that has no answer.
@@ -171,8 +159,6 @@ Public Class clsMaster
                     Case 1, 2, 8 : SetMode(p, 1)
                     Case 3, 5 : SetMode(p, 3)
                     Case 4 : SetMode(p, 4)
-                    Case 6 : p.OutputsValid = True
-                    Case 7 : p.OutputsValid = False
                 End Select
                 p.CycleCode = f(5)
                 out.Add(Frame(t, cmd, port, 0))
@@ -209,7 +195,7 @@ Public Class clsMaster
                 If port = 255 Then
                     Dim d As New List(Of Byte)
                     For Each q As clsPort In Ports
-                        Dim v() As Byte = Inputs(q)
+                        Dim v() As Byte = InputCounter(q.Since, q.InLength)
                         d.Add(CByte(v.Length + 1)) : d.AddRange(v) : d.Add(CByte(If(q.Device And q.Mode = 1, 0, 1)))
                     Next
                     out.Add(Frame(t, cmd, port, d.ToArray))
@@ -217,7 +203,7 @@ Public Class clsMaster
                     If port >= 8 Then ' pin 2 of the port (JalvoLix): a digital input switching each second
                         out.Add(Frame(t, cmd, port, CByte(Now.Second Mod 2), 0))
                     Else
-                        out.Add(Frame(t, cmd, port, Inputs(p).Concat({CByte(If(p.Device And p.Mode = 1, 0, 1))}).ToArray))
+                        out.Add(Frame(t, cmd, port, InputCounter(p.Since, p.InLength).Concat({CByte(If(p.Device And p.Mode = 1, 0, 1))}).ToArray))
                     End If
                 End If
             Case &HB  ' process-data outputs written: as many bytes as the device has
@@ -235,14 +221,6 @@ Public Class clsMaster
                 ElseIf p IsNot Nothing Then
                     out.Add(Frame(t, cmd, port, p.Outputs))
                 End If
-            Case &H15 ' DSCOMMAND: 1 upload the device's parameters, 2 download them, 3 clear
-                If p Is Nothing OrElse n < 6 Then Exit Select
-                Select Case f(5)
-                    Case 1 : p.DataStorage = New Dictionary(Of Integer, Byte())(p.Isdu)
-                    Case 2 : If p.DataStorage IsNot Nothing Then p.Isdu = New Dictionary(Of Integer, Byte())(p.DataStorage)
-                    Case 3 : p.DataStorage = Nothing
-                End Select
-                out.Add(Frame(t, cmd, port, 0))
             Case Else
                 Console.WriteLine("no answer to command " & cmd & " from " & Sender)
         End Select

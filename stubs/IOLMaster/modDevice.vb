@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Part of the IO-Link master stand-in, also built into the FDT communication-server stand-in
-''' (stubs/FdtCommServer): the ISDU store a simulated IO-Link device starts with.
+''' (stubs/FdtCommServer): the ISDU store a simulated IO-Link device starts with, and its
+''' process-data inputs.
 ''' </summary>
 Public Module modDevice
 
@@ -22,5 +23,15 @@ Public Module modDevice
         Isdu(19 * 256) = Text.Encoding.ASCII.GetBytes("0x" & Hex(DeviceId).PadLeft(6, "0"c))
         Isdu(21 * 256) = Text.Encoding.ASCII.GetBytes("SN" & Hex(DeviceId).PadLeft(6, "0"c) & "P" & Port)
         Return Isdu
+    End Function
+
+    ''' <summary>Process-data inputs (InLength bytes): a counter of 100 ms steps since Since.</summary>
+    Public Function InputCounter(ByVal Since As DateTime, ByVal InLength As Integer) As Byte()
+        Dim ticks As Long = CLng((Now - Since).TotalMilliseconds) \ 100
+        Dim b(InLength - 1) As Byte
+        For i As Integer = InLength - 1 To 0 Step -1
+            b(i) = CByte(ticks And 255) : ticks >>= 8
+        Next
+        Return b
     End Function
 End Module

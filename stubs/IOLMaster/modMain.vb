@@ -4,7 +4,7 @@
 ''' answers to the sender's port 2000, and a serial master on a pseudo-terminal, optionally linked
 ''' under a serial port name (/dev/ttyUSB...) that SerialPort.GetPortNames lists. Devices on the
 ''' ports come from the command line:
-'''   IOLMaster.exe [--udp address] [--pty [link]] [--master vendorId:deviceId] [port:vendorId:deviceId[:in:out]]...
+'''   IOLMaster.exe [--udp address] [--pty [link]] [port:vendorId:deviceId[:in:out]]...
 ''' </summary>
 Module modMain
     <DllImport("libc")> Private Function posix_openpt(ByVal flags As Integer) As Integer
@@ -38,7 +38,6 @@ Module modMain
 
     Function Main(ByVal args() As String) As Integer
         Dim udp As String = Nothing, pty As Boolean = False
-        Dim master As Integer() = Nothing
         Dim devices As New List(Of Integer())
         Try
             For i As Integer = 0 To args.Length - 1
@@ -47,12 +46,11 @@ Module modMain
                     Case "--pty"
                         pty = True
                         If i + 1 < args.Length AndAlso args(i + 1).StartsWith("/") Then i += 1 : Link = args(i)
-                    Case "--master" : i += 1 : master = args(i).Split(":"c).Select(Function(s) CInt(Number(s))).ToArray
                     Case Else : devices.Add(args(i).Split(":"c).Select(Function(s) CInt(Number(s))).ToArray)
                 End Select
             Next
         Catch ex As Exception
-            Console.Error.WriteLine("usage: IOLMaster.exe [--udp address] [--pty [/dev/ttyUSBn]] [--master vendorId:deviceId] [port:vendorId:deviceId[:inLength:outLength]]...")
+            Console.Error.WriteLine("usage: IOLMaster.exe [--udp address] [--pty [/dev/ttyUSBn]] [port:vendorId:deviceId[:inLength:outLength]]...")
             Return 1
         End Try
         If udp Is Nothing AndAlso Not pty Then udp = "127.0.0.1"
@@ -61,8 +59,8 @@ Module modMain
         Next
 
         ' The UDP master and the serial master as the master catalog describes them.
-        If udp IsNot Nothing Then StartUdp(NewMaster(If(master, {&H7FFF, &H42}), devices), udp)
-        If pty Then StartPty(NewMaster(If(master, {&H7FFF, &H43}), devices))
+        If udp IsNot Nothing Then StartUdp(NewMaster({&H7FFF, &H42}, devices), udp)
+        If pty Then StartPty(NewMaster({&H7FFF, &H43}, devices))
         AddHandler Console.CancelKeyPress, Sub() RemoveLink()
         Threading.Thread.Sleep(Threading.Timeout.Infinite)
         Return 0

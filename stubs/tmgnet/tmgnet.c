@@ -28,7 +28,6 @@ static int connected;
 static u8 master = 0xFF;
 static u8 slave[128];                    /* 1: slave parameters loaded */
 static u8 ident[128][2];
-static u8 image[4096];                   /* the board's process image */
 
 static void answer(u8 group, const u8 *b) {
     queue[tail % 64].group = group;
@@ -86,11 +85,6 @@ u16 ConnectBoardEx(const char *board, u16 protocol, u16 *handle) {
     connected = 1;
     *handle = 1;
     return 0;
-}
-
-u16 ConnectBoard(const char *board, u16 protocol) {
-    u16 h;
-    return ConnectBoardEx(board, protocol, &h);
 }
 
 u16 ResetBoardEx(u16 handle) {
@@ -179,19 +173,8 @@ u16 VBGetReceiveBlock(u16 handle, u8 *box, u16 *mbresult, u8 maxDataLen) {
 }
 
 u16 PutProcessDataEx(u16 handle, u16 offset, u16 len, const char *data, u16 userLock) {
-    if (offset + len > (int)sizeof image) return 1;
-    memcpy(image + offset, data, strnlen(data, len));
+    if (offset + len > 4096) return 1;                 /* beyond the board's process image */
     return 0;
-}
-
-u16 GetProcessData(u16 offset, u16 len, char *data, u16 userLock) {
-    if (offset + len > (int)sizeof image) return 1;
-    memcpy(data, image + offset, len);
-    return 0;
-}
-
-u16 VBGetStatus(u16 handle, u16 slaveAddress) {
-    return slave[slaveAddress & 127] ? 0 : 1;
 }
 
 void VBGetELNEROErrorMessage(u16 code, u16 language, char *buffer, u16 size) {
