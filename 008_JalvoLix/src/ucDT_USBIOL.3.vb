@@ -197,7 +197,7 @@ Partial Public Class ucDT_USBIOL
         Dim ft As New clsFTDI_D2XX
         For i = 0 To ft.GetFTDeviceCount() - 1
             Dim desc As String = ft.GetFTDeviceDescription(i), sn As String = ft.GetFTDeviceSerialNumber(i)
-            If desc = "USB <-> Serial" Or desc.Contains("IO-Link") Then l.Add(New s_USBIOLDevice With {.Name = desc & " " & sn, .SerialNumber = sn})
+            If desc = "USB <-> Serial" Then l.Add(New s_USBIOLDevice With {.Name = desc & " " & sn, .SerialNumber = sn})
         Next
         USBIOLDevices = l.ToArray
         DoNothing = True
