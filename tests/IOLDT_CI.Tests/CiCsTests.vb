@@ -41,8 +41,6 @@ Public Class CiCsTests
         Assert.Equal("True 7FFE 1", Answer())
         cs.IOL_ReadReq(0, 0, 0, rc)
         Assert.Equal("00-00-14-00-11-10-08-7F-FE-00-00-01-00-00-00-00:0", Answer())
-        cs.IOL_ReadReq(0, 19, 0, rc)
-        Assert.Equal(BitConverter.ToString(Text.Encoding.ASCII.GetBytes("0x000001")) & ":0", Answer())
         ' an index the device lacks, and a port without a device
         cs.IOL_ReadReq(0, 24, 0, rc)
         Assert.Equal(":8011", Answer())

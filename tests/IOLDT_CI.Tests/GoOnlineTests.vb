@@ -75,6 +75,7 @@ Public Class GoOnlineTests
         Threading.Thread.Sleep(1000)
         Assert.Equal(0, Results.Count)
         Assert.Equal(8, link.Commands.Where(Function(C) C = &HF).Count)
+        Directory.Delete(Dir, True)
     End Sub
 
     ''' <summary>

@@ -7,11 +7,21 @@
 ''' check) does not run.
 ''' </summary>
 Public Class DeviceWindowTests
+    Implements IDisposable
 
     Private Const Flags As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static Or BindingFlags.Instance
     Private Shared ReadOnly Program As Assembly = GetType(IOLDT_Main.frmDevice).Assembly
     Private Shared ReadOnly Base As String = AppDomain.CurrentDomain.BaseDirectory
     Private Const Plugin As String = "IOLDT-Sensor-20200101-IODGUI1.0.dll"
+    Private Shared Data As String   ' the data folder of the test's device window
+
+    ''' <summary>
+    ''' The test's data folder is removed when it ends.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not IsNothing(Data) Then Directory.Delete(Data, True)
+        Data = Nothing
+    End Sub
 
     ''' <summary>
     ''' The main window's default instance (My.Forms.frmMain), the one the device window calls.
@@ -76,7 +86,7 @@ Public Class DeviceWindowTests
     ''' the tool's configuration answered with Yes).
     ''' </summary>
     Private Shared Function OpenDeviceWindow(ByVal Port As Integer, ByRef D As IOLDT_D.Device_Interface, Optional ByVal Address As String = Nothing) As IOLDT_Main.frmDevice
-        Dim Data As String = Path.Combine(Path.GetTempPath(), "IOLDT_DeviceWindow_" & Guid.NewGuid.ToString("N"))
+        Data = Path.Combine(Path.GetTempPath(), "IOLDT_DeviceWindow_" & Guid.NewGuid.ToString("N"))
         IOLDT_C.modCommon.PathUserData = Data
         CopyAll(Directory.GetFiles(Path.Combine(Base, "Data")).Concat({Path.Combine(Base, Plugin)}), Path.Combine(Data, "Devices", "IO-Link"))
         CopyAll(Directory.GetFiles(Path.Combine(Base, "Devices", "Master")), Path.Combine(Data, "Devices", "Master"))

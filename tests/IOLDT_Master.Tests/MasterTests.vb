@@ -7,18 +7,8 @@ Public Class MasterTests
     End Function
 
     <Fact>
-    Public Sub GoingOnline_WritesThePortConfiguration_AndShowsOnline()
-        MainWindow.Run(NameOf(Steps.Online), "IOLDT_SCAN", Address(1))
-    End Sub
-
-    <Fact>
     Public Sub PortModeChanged_IsWrittenAndReadBack()
         MainWindow.Run(NameOf(Steps.PortMode), "IOLDT_SCAN", Address(2))
-    End Sub
-
-    <Fact>
-    Public Sub CheckConfig_OffersTheDeviceFound_AndTakesItOver()
-        MainWindow.Run(NameOf(Steps.CheckConfig), "IOLDT_SCAN", Address(3))
     End Sub
 
     <Fact>

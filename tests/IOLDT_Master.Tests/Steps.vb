@@ -138,9 +138,9 @@ Public Class Steps
 
     ''' <summary>
     ''' A stand-in with its ports inactive: going online writes the project's port configuration,
-    ''' which the master then reports.
+    ''' which the master then reports; a port's mode changed is written and read back.
     ''' </summary>
-    Public Shared Sub Online()
+    Public Shared Sub PortMode()
         Using S As New StandIn("--udp", Addr)
             Dim M As IOLDT_M.Master_Interface = AddScannedMaster()
             Dim U As Control = GoOnline()
@@ -149,14 +149,6 @@ Public Class Steps
                 WaitFor(Function() ReadBack(U, Row) Like "IOLINK_PO, *", "port " & r & " read back")
             Next
             Assert.Equal("online " & Addr, MasterState(U))
-        End Using
-    End Sub
-
-    Public Shared Sub PortMode()
-        Using S As New StandIn("--udp", Addr)
-            Dim M As IOLDT_M.Master_Interface = AddScannedMaster()
-            Dim U As Control = GoOnline()
-            WaitFor(Function() ReadBack(U, 1) Like "IOLINK_PO, *", "the port read back")
             UI(Sub() Cell(U, 1, 1).Value = "SIO_INPUT")
             Assert.Equal(IOLDT_CI.CI.eConfiguredMode.SIO_INPUT, M.IOL_Master_Port(1).PortMode)
             WaitFor(Function() ReadBack(U, 1) Like "SIO_INPUT, *", "the changed mode read back")
@@ -164,9 +156,10 @@ Public Class Steps
     End Sub
 
     ''' <summary>
-    ''' A device on the stand-in's second port that the catalog has no IODD for.
+    ''' A device on the stand-in's second port that the catalog has no IODD for: the check offers it
+    ''' and takes it over; its window opened from the port, Offline reaches the window.
     ''' </summary>
-    Public Shared Sub CheckConfig()
+    Public Shared Sub OfflineReachesTheDeviceWindow()
         Using S As New StandIn("--udp", Addr, "1:0x0888:0x001234")
             Dim M As IOLDT_M.Master_Interface = AddScannedMaster()
             Dim U As Control = MasterPanel()
@@ -188,23 +181,6 @@ Public Class Steps
             WaitFor(Function() Not IsNothing(M.IOL_Master_Port(1).Device), "the device taken over")
             Assert.Equal({2184, 4660}, {M.IOL_Master_Port(1).ConfiguredVendorID, M.IOL_Master_Port(1).ConfiguredDeviceID})
             Assert.Null(M.IOL_Master_Port(0).Device)
-        End Using
-    End Sub
-
-    ''' <summary>
-    ''' The device taken over and its window opened from the port: Offline reaches the window.
-    ''' </summary>
-    Public Shared Sub OfflineReachesTheDeviceWindow()
-        Using S As New StandIn("--udp", Addr, "1:0x0888:0x001234")
-            Dim M As IOLDT_M.Master_Interface = AddScannedMaster()
-            Dim U As Control = MasterPanel()
-            Press(U, "cmdOnline")
-            Answer(DialogResult.Yes)
-            WaitFor(Function() MasterState(U).StartsWith("online"), "online")
-            Press(U, "cmdCheckConfig")
-            WaitFor(Function() Not IsNothing(OpenForm("frmCheckIOLConfig")), "the check result")
-            UI(Sub() CType(Member(OpenForm("frmCheckIOLConfig"), "cmdTakeOver"), Button).PerformClick())
-            WaitFor(Function() Not IsNothing(M.IOL_Master_Port(1).Device), "the device taken over")
             UI(Sub() Member(U, "Grid").GetType.GetMethod("OnCellDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Member(U, "Grid"), {New DataGridViewCellEventArgs(0, 1)}))
             Dim Head As Label = CType(Member(Member(OpenForm("frmDevice"), "UcDevice1"), "Head"), Label)
             Press(U, "cmdOffline")

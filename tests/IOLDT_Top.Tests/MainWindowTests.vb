@@ -4,14 +4,27 @@
 ''' import. None of them passes the evaluation check; they begin behind it.
 ''' </summary>
 Public Class MainWindowTests
+    Implements IDisposable
 
     Private Const Sensor As String = "IOLDT-Sensor-20200101-IODD1.1.xml"
+    Private Shared ReadOnly Folders As New List(Of String)
 
     Private Shared Function NewFolder() As String
         Dim F As String = Path.Combine(Path.GetTempPath(), "IOLDT_Main_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(F)
+        Folders.Add(F)
         Return F
     End Function
+
+    ''' <summary>
+    ''' The test's folders are removed when it ends.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each F As String In Folders
+            Directory.Delete(F, True)
+        Next
+        Folders.Clear()
+    End Sub
 
     ''' <summary>
     ''' The settings the main window's forms read (modMain.Ini), from a file of the test's own.

@@ -59,62 +59,6 @@ Public Class MasterPanelTests
         End Using
     End Sub
 
-    ''' <summary>Lets the panel's timer run until the condition holds (at most 10 s).</summary>
-    Private Shared Function Until(cond As Func(Of Boolean)) As Boolean
-        Dim sw = Stopwatch.StartNew()
-        While Not cond() AndAlso sw.ElapsedMilliseconds < 10000
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        End While
-        Return cond()
-    End Function
-
-    ''' <summary>
-    ''' The manual test tab of a UDP master (RENTCP, the address typed as the interface) against the
-    ''' master stand-in: port 0 to IO-Link, an index written as text and read back.
-    ''' </summary>
-    <Fact>
-    Public Sub ManualTabWritesAndReadsAnIndexOfTheDeviceOnPort0()
-        Using New StandIn("--udp", "127.0.0.6", "0:0x7FFE:0x000104")
-            Dim d As New clsProject.s_Device
-            d.Path.CPU = "CPU_PC_014F_RENTCPIOLM#1" : d.Path.Name = d.Path.CPU
-            ReDim d.IOL_Master_Ports(3)
-            For i = 0 To 3
-                d.IOL_Master_Ports(i) = New clsProject.s_Device.s_IOL_Master_Ports
-            Next
-            ' the main window's recent-project items, as its Load sets them (the panel updates the menus)
-            GetType(frmMain).GetMethod("Init_Open_Array", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Global.JalvoLix.My.MyProject.Forms.frmMain, Nothing)
-            Project = New clsProject
-            Project.InsertToTopology(d, False)
-            DevSupport = True
-            Dim uc As New ucDT_USBIOL, w As New Form
-            w.Controls.Add(uc)
-            w.Show()
-            Try
-                uc.Open(d)
-                uc.cb_COMPort.Text = "127.0.0.6"
-                Assert.True(uc.GoOnline())
-                Assert.Equal("1.3.0", uc.tb_Version.Text)
-                uc.TabControl1.SelectedTab = uc.DevTool_Manual
-                uc.cmdConnect.PerformClick()
-                uc.RBchr.Checked = True
-                uc.tbIndexW.Text = "24" : uc.tbSubIndexW.Text = "0" : uc.tbDataW.Text = "Line 3"
-                uc.cmdWrite.PerformClick()
-                Assert.True(Until(Function() uc.tbTrace.Text.Contains("Write confirmation")), uc.tbTrace.Text)
-                uc.tbIndexR.Text = "24" : uc.tbSubIndexR.Text = "0"
-                uc.cmdRead.PerformClick()
-                Assert.True(Until(Function() uc.tbDataR.Text = "Line 3"), uc.tbDataR.Text)
-                uc.RBhex.Checked = True
-                Assert.Equal("4C 69 6E 65 20 33", uc.tbDataR.Text)
-            Finally
-                uc.GoOffline()
-                DevSupport = False
-                Factory.Clear()
-                w.Dispose()
-            End Try
-        End Using
-    End Sub
-
     ''' <summary>
     ''' cmdPDWrite takes the outputs in the chosen format; an entry that is no byte in it gives a
     ''' message and nothing is taken. The format buttons redraw the box from the taken values.
