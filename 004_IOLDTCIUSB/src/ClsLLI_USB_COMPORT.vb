@@ -3,7 +3,6 @@ Option Explicit On
 Imports System.Threading
 Imports System.IO.Ports
 
-Imports IOLDT_CI
 Imports IOLDT_C.modCommon
 
 Public Class ClsLLI_USB_COMPORT

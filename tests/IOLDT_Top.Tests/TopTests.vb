@@ -3,15 +3,29 @@
 ''' interface (IOLDT_T) and the registry tool (007), through the calls the program makes.
 ''' </summary>
 Public Class TopTests
+    Implements IDisposable
 
     Private Const MasterVendor As String = "0x7FFF"
     Private Const MasterDevice As String = "0x000042"
 
+    Private Shared ReadOnly Folders As New List(Of String)
+
     Private Shared Function NewFolder() As String
         Dim F As String = Path.Combine(Path.GetTempPath(), "IOLDT_Top_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(F)
+        Folders.Add(F)
         Return F
     End Function
+
+    ''' <summary>
+    ''' The test's folders are removed when it ends.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each F As String In Folders
+            Directory.Delete(F, True)
+        Next
+        Folders.Clear()
+    End Sub
 
     ''' <summary>
     ''' A project on a catalog root holding the master description IOLDT_MC ships.
