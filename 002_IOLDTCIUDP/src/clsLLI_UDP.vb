@@ -77,10 +77,10 @@ Public Class clsLLI_UDP
     Public Sub LLI_Disconnect(ByVal CommRef As String) Implements CI_LLI.LLI_Disconnect
         For i As Integer = 0 To Connections.Length - 1
             If (Connections(i).CommRef = CommRef) Then
-                For j As Integer = (i + 1) To Connections.Length - 1
-                    Connections(j - 1) = Connections(j)
-                Next
-                ReDim Preserve Connections(Connections.Length - 2)
+                ' A new array: the receive thread goes on with the one it read.
+                Dim Rest As New List(Of clsConnection)(Connections)
+                Rest.RemoveAt(i)
+                Connections = Rest.ToArray
                 Exit For
             End If
         Next
@@ -496,9 +496,9 @@ Public Class clsLLI_UDP
                                 End If
 
                             Else
-                                For i As Integer = 0 To Connections.Length - 1
-                                    If (Connections(i).CommRef = RemoteIpEndPoint.Address.ToString) Then
-                                        Connections(i).LLI_ReceiveCon.Invoke(RemoteIpEndPoint.Address.ToString, ReceivedData, CType(0, CI.eError))
+                                For Each Connection As clsConnection In Connections
+                                    If (Connection.CommRef = RemoteIpEndPoint.Address.ToString) Then
+                                        Connection.LLI_ReceiveCon.Invoke(RemoteIpEndPoint.Address.ToString, ReceivedData, CType(0, CI.eError))
                                         Exit For
                                     End If
                                 Next
@@ -508,9 +508,9 @@ Public Class clsLLI_UDP
                         Case Else
 
                             ' handle all other receiving telegrams
-                            For i As Integer = 0 To Connections.Length - 1
-                                If (Connections(i).CommRef = RemoteIpEndPoint.Address.ToString) Then
-                                    Connections(i).LLI_ReceiveCon.Invoke(RemoteIpEndPoint.Address.ToString, ReceivedData, CType(0, CI.eError))
+                            For Each Connection As clsConnection In Connections
+                                If (Connection.CommRef = RemoteIpEndPoint.Address.ToString) Then
+                                    Connection.LLI_ReceiveCon.Invoke(RemoteIpEndPoint.Address.ToString, ReceivedData, CType(0, CI.eError))
                                     Exit For
                                 End If
                             Next
