@@ -30,4 +30,9 @@ Public Class MasterTests
     Public Sub UnreachableMaster_EndsInTheTimeoutMessage()
         MainWindow.Run(NameOf(Steps.Unreachable), "IOLDT_SCAN", Address(4))
     End Sub
+
+    <Fact>
+    Public Sub Offline_OnTheSerialMaster_ShowsOffline()
+        MainWindow.Run(NameOf(Steps.SerialOffline), "IOLDT_SCAN", Address(6), "LD_PRELOAD", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ptyshim.so"))
+    End Sub
 End Class

@@ -242,4 +242,22 @@ Public Class Steps
             WaitFor(Function() CStr(UI(Function() Cell(U, 1, 6).Value)) = "operate", "the device's state")
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Offline on the serial master (its layer closes the port without calling the disconnect
+    ''' callback): the window shows offline, offers Online again and clears the ports' states.
+    ''' </summary>
+    Public Shared Sub SerialOffline()
+        Using S As New StandIn("--pty", StandIn.PortName(1), "1:0x0888:0x001234")
+            AddScannedMaster()
+            Dim U As Control = MasterPanel()
+            Press(U, "cmdOnline")
+            Answer(DialogResult.Yes)
+            WaitFor(Function() CStr(UI(Function() Cell(U, 1, 6).Value)) = "operate", "the device's state")
+            Press(U, "cmdOffline")
+            WaitFor(Function() MasterState(U).StartsWith("offline"), "offline")
+            Assert.True(UI(Function() CType(Member(U, "cmdOnline"), ToolStripItem).Enabled))
+            Assert.Equal("", CStr(UI(Function() Cell(U, 1, 6).Value)))
+        End Using
+    End Sub
 End Class

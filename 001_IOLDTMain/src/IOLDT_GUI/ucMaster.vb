@@ -36,6 +36,11 @@ Namespace Global.IOLDT_GUI
         Private GoingOffline As Boolean = False
         Private Filling As Boolean = False
         Private CheckDialog As IOLDT_Main.frmCheckIOLConfig
+        ''' <summary>
+        ''' The panel open now for each master: the communication's callbacks stay bound to the
+        ''' panel that went online, also after its window was closed and the master's opened again.
+        ''' </summary>
+        Private Shared ReadOnly OpenPanels As New Dictionary(Of IOLDT_M.Master_Interface, ucMaster)
 
         Public Sub New()
             TS.Items.AddRange({cmdOnline, cmdOffline, New ToolStripSeparator, cmdCheckConfig, New ToolStripSeparator, lblState})
@@ -66,6 +71,7 @@ Namespace Global.IOLDT_GUI
             UserRole = pUserRole
             Language = pLanguage
             Project = pProject
+            OpenPanels(M) = Me
             reOpen()
         End Sub
 
@@ -196,6 +202,8 @@ Namespace Global.IOLDT_GUI
         Private Sub cmdOffline_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOffline.Click
             GoingOffline = True
             M.MCI.IOL_DisconnectReq()
+            ' The serial layer closes without calling the disconnect callback.
+            If Not IsOnline() Then ShowOffline()
         End Sub
 
         Private Sub SetCursor(ByVal WaitCursor As Boolean)
@@ -203,6 +211,7 @@ Namespace Global.IOLDT_GUI
         End Sub
 
         Private Sub GoOnlineCon(ByVal Result As IOLDT_M.Master_Interface.eGoOnlineResult)
+            If OpenPanels(M) IsNot Me Then OpenPanels(M).GoOnlineCon(Result) : Exit Sub
             OnUI(Sub() GoOnlineResult(Result))
         End Sub
 
@@ -238,20 +247,28 @@ Namespace Global.IOLDT_GUI
         ''' The connection ended: asked for (Offline), or lost or never made (the reason is shown).
         ''' </summary>
         Private Sub DisconnectCon(ByRef err As IOLDT_CI.CI.eError)
+            If OpenPanels(M) IsNot Me Then OpenPanels(M).DisconnectCon(err) : Exit Sub
             Dim E As IOLDT_CI.CI.eError = err
             OnUI(Sub()
-                     Cursor = Cursors.Default
-                     For r As Integer = 0 To M.GetNbOfPorts - 1
-                         TellDevice(M.IOL_Master_Port_byRow(r), IOLDT_CI.CI.eDeviceConnected.noMasterConnection)
-                     Next
-                     reOpen()
-                     GUI_changed()
+                     ShowOffline()
                      If Not GoingOffline Then MsgBox(msg("MasterConnectionLost", "No connection to the master:") & " " & E.ToString, MsgBoxStyle.Exclamation, cTitel)
-                     GoingOffline = False
                  End Sub)
         End Sub
 
+        ''' <summary>
+        ''' Offline: the devices on the ports, the panel and the main window show it.
+        ''' </summary>
+        Private Sub ShowOffline()
+            Cursor = Cursors.Default
+            For r As Integer = 0 To M.GetNbOfPorts - 1
+                TellDevice(M.IOL_Master_Port_byRow(r), IOLDT_CI.CI.eDeviceConnected.noMasterConnection)
+            Next
+            reOpen()
+            GUI_changed()
+        End Sub
+
         Private Sub MasterInfoInd(ByRef MasterConfigState As Byte)
+            If OpenPanels(M) IsNot Me Then OpenPanels(M).MasterInfoInd(MasterConfigState) : Exit Sub
             OnUI(Sub() reOpen())
         End Sub
 
