@@ -132,9 +132,23 @@ Public Class clsProject
     ' Hashtable.Add throws on a duplicate key. The scan above picks a number higher than any
     ' existing key under this ParentId to avoid that.
     Masters.Add(ProjectId, M)
+    HandPortsToCI(M)
     vChanged = True
     Return ProjectId
   End Function
+  ''' <summary>
+  ''' Hands the master's ports (slot, subslot, in/out lengths, mode) to its communication layer,
+  ''' a copy, by row. The communication-server layer reaches and polls the ports by them.
+  ''' </summary>
+  Public Sub HandPortsToCI(ByVal M As IOLDT_M.Master_Interface)
+    If IsNothing(M.MCI) Then Exit Sub
+    Dim CP(M.GetNbOfPorts - 1) As IOLDT_CI.CI.clsCIMasterPort
+    For r As Integer = 0 To CP.Length - 1
+      Dim P As IOLDT_M.Master_Interface.clsIOL_Master_Port = M.IOL_Master_Port_byRow(r)
+      CP(r) = New IOLDT_CI.CI.clsCIMasterPort With {.Slot = P.Slot, .SubSlot = P.SubSlot, .NbOfInputData = P.NbOfInputData, .NbOfOutputData = P.NbOfOutputData, .PortMode = P.PortMode}
+    Next r
+    M.MCI.CI_MasterPorts = CP
+  End Sub
   Public Sub DeleteMaster(ByVal ProjectKey As String)
     vChanged = True
     ' Removing a missing key does nothing, but the project is still marked as changed.
@@ -617,6 +631,7 @@ Public Class clsProject
           End If
         End If
       Next i
+      HandPortsToCI(myMaster)
     Next j
     ' CreateNewMaster set Changed while loading. A freshly opened project counts as unchanged.
     vChanged = False

@@ -504,7 +504,8 @@ Public Class clsTCI
 
     Private Function GetMasterConfig(ByRef Project As clsProject, ByRef DCtg_BL As DeviceCatalogBLInterface, MKey As String, ByRef DeviceItem As ClsTPF.clsDeviceItem, ByVal EngTool As ClsTPF.eEngineeringTool, ByVal Merge As Boolean) As Byte
         Dim IGMC As New clsGetMasterConfig
-        Return IGMC.GetMasterConfig(Project, DCtg_BL, MKey, DeviceItem, EngTool, Merge)
+        GetMasterConfig = IGMC.GetMasterConfig(Project, DCtg_BL, MKey, DeviceItem, EngTool, Merge)
+        Project.HandPortsToCI(Project.GetMaster(MKey))
     End Function
 
     Private Function CallRCFEXE() As Integer

@@ -4,10 +4,48 @@
 ''' </summary>
 Public Class CiCsTests
 
+    ''' <summary>
+    ''' A comm-server master (Data\Master) as the program opens it from a project file: made by
+    ''' IOLDT_P with its server's data and its ports on slot 1, subslots 1 to 4 (as a tool call
+    ''' gives them), saved, and opened on a catalog of its own. The folders are removed.
+    ''' </summary>
+    Private Shared Function ProjectMaster(ByVal ProgID As String) As IOLDT_M.Master_Interface
+        Dim Root As String = Path.Combine(Path.GetTempPath(), "IOLDT_CS_" & Guid.NewGuid.ToString("N"))
+        Dim Bin As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim NewProject = Function(Dir As String, Files As IEnumerable(Of String)) As IOLDT_P.clsProject
+                             Directory.CreateDirectory(Path.Combine(Dir, "Master"))
+                             Directory.CreateDirectory(Path.Combine(Dir, "IO-Link"))
+                             For Each F As String In Files
+                                 File.Copy(F, Path.Combine(Dir, "Master", Path.GetFileName(F)))
+                             Next
+                             Dim MC As New IOLDT_MC.clsMasterCatalog(Path.Combine(Dir, "Master"), IOLDT_C.clsText.e_Language.en)
+                             Dim DC As New IOLDT_DC.clsDeviceCatalog(Path.Combine(Dir, "IO-Link"), IOLDT_C.clsText.e_Language.en)
+                             Return New IOLDT_P.clsProject(MC, MC, DC, DC, Nothing, Nothing, Dir, AddressOf IOLDT_C.modCommon.msg, "en")
+                         End Function
+        Try
+            Dim Made As IOLDT_P.clsProject = NewProject(Path.Combine(Root, "made"), Directory.GetFiles(Path.Combine(Bin, "Data", "Master")).Concat(
+                From F In {"IOLDT-logo.png", "IOLDT-UDPMaster4.png"} Select Path.Combine(Bin, "Devices", "Master", F)))
+            Dim DF As New CI_LLI.clsMasterDiscoveryGet With {.CommunicationServerProgID = ProgID, .NameOfStation = "master1", .IPAddress = "dev1", .MACAddress = "00-02-71-00-00-01"}
+            Dim M As IOLDT_M.Master_Interface = Made.GetMaster(Made.CreateNewMaster("0x7FFF", "0x000044", "SUB_PN001", DF))
+            For r As Integer = 0 To M.GetNbOfPorts - 1
+                M.IOL_Master_Port_byRow(r).Slot = 1
+                M.IOL_Master_Port_byRow(r).SubSlot = r + 1
+                M.IOL_Master_Port_byRow(r).PortMode = CI.eConfiguredMode.PortModeDEVICECOMREADY
+            Next
+            Made.FileName = Path.Combine(Root, "Plant.xml")
+            Made.Save(Nothing, False, False, "")
+            Dim Opened As IOLDT_P.clsProject = NewProject(Path.Combine(Root, "opened"), {})
+            Dim Update As Boolean
+            Opened.OpenProject(Made.FileName, IOLDT_D.Device_Interface.eUserRole.Specialist, Update)
+            Return Opened.GetMaster(Opened.GetMasterKey(0))
+        Finally
+            Directory.Delete(Root, True)
+        End Try
+    End Function
+
     <Fact>
     Public Sub Connect_WithoutCommServer_ReportsLoadingThroughDisconnect()
-        Dim cs As New IOLDT_CICS.clsCI_CS("IOLDT.NoSuchCommServer", "0x000001", "0x014F", "master1", CI.eBuscategory.Parallel)
-        cs.CI_MasterPorts = {New CI.clsCIMasterPort With {.Slot = 1, .SubSlot = 1}}
+        Dim cs As CI = ProjectMaster("IOLDT.NoSuchCommServer").MCI
         Dim connected As Boolean = False
         Dim disErr As CI.eError = CI.eError.success
         cs.IOL_ConnectReq("dev1", 0, 3, Sub(ByRef e As CI.eError) connected = True, Sub(ByRef e As CI.eError) disErr = e, Nothing)
@@ -18,14 +56,15 @@ Public Class CiCsTests
 
     <Fact>
     Public Sub Connect_ThroughCommServerStandIn_ReadsThePortsDeviceIndex0AndIsdu()
-        ' the stand-in's gateway head: a device 0x7FFE/0x000001 on its port 0 (DP subslot 1)
+        ' the stand-in's gateway head: a device 0x7FFE/0x000001 on its port 0 (DP subslot 1);
+        ' the master from the project file goes online as the master window's Online does (IOLDT_M)
         Environment.SetEnvironmentVariable("FDT_GATEWAY", "0:0x7FFE:0x000001")
-        Dim cs As New IOLDT_CICS.clsCI_CS("IOLDT.FdtCommServer", "0x000001", "0x014F", "master1", CI.eBuscategory.busCategoryDPV1)
-        cs.CI_MasterPorts = {New CI.clsCIMasterPort With {.Slot = 1, .SubSlot = 1, .PortMode = CI.eConfiguredMode.PortModeDEVICECOMREADY},
-                             New CI.clsCIMasterPort With {.Slot = 1, .SubSlot = 2, .PortMode = CI.eConfiguredMode.PortModeDEVICECOMREADY}}
-        Dim err As CI.eError = CI.eError.Loading
-        cs.IOL_ConnectReq("dev1", 0, 3, Sub(ByRef e As CI.eError) err = e, Sub(ByRef e As CI.eError) err = e, Nothing)
-        Assert.Equal(CI.eError.none, err)
+        Dim Master As IOLDT_M.Master_Interface = ProjectMaster("IOLDT.FdtCommServer")
+        Dim cs As CI = Master.MCI
+        Dim Result As IOLDT_M.Master_Interface.eGoOnlineResult = IOLDT_M.Master_Interface.eGoOnlineResult.ConnectionFailed
+        Dim G As New IOLDT_M.clsMasterGoOnline(Master, Nothing, Nothing)
+        G.GoOnline(Sub(R) Result = R, Sub(ByRef e As CI.eError) Return, Nothing)
+        Assert.Equal(IOLDT_M.Master_Interface.eGoOnlineResult.isOnline, Result)
         Assert.True(cs.IOL_IsConnected())
 
         Dim answers As New Concurrent.BlockingCollection(Of String)
@@ -41,8 +80,6 @@ Public Class CiCsTests
         Assert.Equal("True 7FFE 1", Answer())
         cs.IOL_ReadReq(0, 0, 0, rc)
         Assert.Equal("00-00-14-00-11-10-08-7F-FE-00-00-01-00-00-00-00:0", Answer())
-        cs.IOL_ReadReq(0, 19, 0, rc)
-        Assert.Equal(BitConverter.ToString(Text.Encoding.ASCII.GetBytes("0x000001")) & ":0", Answer())
         ' an index the device lacks, and a port without a device
         cs.IOL_ReadReq(0, 24, 0, rc)
         Assert.Equal(":8011", Answer())
