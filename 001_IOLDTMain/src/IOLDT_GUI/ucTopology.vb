@@ -99,6 +99,8 @@ Namespace Global.IOLDT_GUI
                 Dim Add As New ToolStripMenuItem(msg("TopologyAddMaster", "Add master"))
                 For Each MT As IOLDT_MC.clsMasterType In MCtg_BL.MasterTypes
                     Dim T As IOLDT_MC.clsMasterType = MT
+                    ' A comm-server master comes with its server's data, from a tool call or a project file.
+                    If MT.FieldbusInterface.MasterToolCommunication.type = IOLDT_MC.clsMasterType.eMasterToolCommunicationType.CS Or MT.FieldbusInterface.type = IOLDT_C.modCommNetProfile.eFBCommNetProfile.CommNetProfileCCLINK Then Continue For
                     Add.DropDownItems.Add(MT.GetDeviceName, Nothing, Sub() ChangeMaster(T.DeviceIdentity.vendorId, T.DeviceIdentity.deviceId, c_ParentId, Nothing, False))
                 Next
                 CM.Items.Add(Add)
@@ -183,8 +185,11 @@ Namespace Global.IOLDT_GUI
         Private Sub CMF_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles CMF.Opening
             Dim Sel As Boolean = Found.SelectedItems.Count > 0
             CMF.Items("Add").Enabled = Sel And Not FixedConfiguration
-            CMF.Items("SetAddress").Enabled = Sel
-            CMF.Items("Blink").Enabled = Sel
+            ' Address and blink where the master's description doesn't say its type lacks them.
+            Dim DF As IOLDT_CI.CI_LLI.clsMasterDiscoveryGet = SelectedFound(Nothing)
+            Dim MT As IOLDT_MC.clsMasterType = If(Sel, MCtg_BL.GetMasterType(DF.VendorID, DF.DeviceID), Nothing)
+            CMF.Items("SetAddress").Enabled = Sel AndAlso (IsNothing(MT) OrElse Not MT.FieldbusInterface.MasterToolCommunication.IPSettingsNotSupported)
+            CMF.Items("Blink").Enabled = Sel AndAlso (IsNothing(MT) OrElse Not MT.FieldbusInterface.MasterToolCommunication.blinkNotSupported)
         End Sub
 
         Private Function SelectedFound(ByRef L As IOLDT_CI.CI_LLI) As IOLDT_CI.CI_LLI.clsMasterDiscoveryGet
