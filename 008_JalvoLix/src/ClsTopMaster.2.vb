@@ -685,7 +685,7 @@ Public MustInherit Class ClsTopSubnet
                     Select Case myVendorID
                         Case "0x0B19"
                             myDevice = New ClsBAL0x0B1A
-                        Case "0x0B1A"
+                        Case "0x0B1A", "0x02010x0378", "0x02020x0378"
                             myDevice = New ClsBAL0x0B1A
                         Case "0x0B1B"
                             myDevice = New ClsBAL0x0B1B

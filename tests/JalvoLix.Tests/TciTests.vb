@@ -1,42 +1,51 @@
 ''' <summary>
-''' TCI invocation after a full install: an engineering tool's TPF (a BNI DP head at bus address 5
-''' with its module items and the communication server's ProgID) and its GSD, given on the command
-''' line. The BNI panel reads its ports through the FDT communication server stand-in, whose gateway
-''' head has the devices of FDT_GATEWAY on its ports.
+''' TCI invocation after a full install: an engineering tool's TPF (a BNI DP head at bus address 5,
+''' or a BNI PN head, with its module items and the communication server's ProgID) and its GSD or
+''' GSDML, given on the command line. The BNI panel reads its ports through the FDT communication
+''' server stand-in, whose gateway head has the devices of FDT_GATEWAY on its ports.
 ''' </summary>
 Public Class TciTests
 
     Private Const Gsd As String = "#Profibus_DP|GSD_Revision = 5|Vendor_Name = ""Stand-in""|Model_Name = ""BNI DP IO-Link master""|" &
         "Ident_Number = 0x0B1A|Bitmap_Device = ""BNI""|Module = ""Head"" 0x00|1|EndModule|Module = ""Input_NO"" 0x00|2|EndModule|" &
         "Module = ""IOL_IO_2/1byte"" 0xC0,0x00,0x01|11|EndModule"
+    Private Const Gsdml As String = "<ISO15745Profile><ProfileBody><DeviceIdentity VendorID=""0x0378"" DeviceID=""0x0202""/><ApplicationProcess><ModuleList>" &
+        "<ModuleItem ID=""H"" ModuleIdentNumber=""0x00000001""/><ModuleItem ID=""I"" ModuleIdentNumber=""0x00000002""/><ModuleItem ID=""L"" ModuleIdentNumber=""0x0000000B""/>" &
+        "</ModuleList></ApplicationProcess></ProfileBody></ISO15745Profile>"
 
-    ''' <summary>A full install, then a TPF and (unless GsdMissing) its GSD in a project folder of the ES.</summary>
-    Private Shared Function InstallAndWriteTpf(s As GuiSession, Optional GsdMissing As Boolean = False) As String
+    ''' <summary>A full install, then a TPF and (unless GsdMissing) its GSD (Pn: a PN head's GSDML) in a project folder of the ES.</summary>
+    Private Shared Function InstallAndWriteTpf(s As GuiSession, Optional GsdMissing As Boolean = False, Optional Pn As Boolean = False) As String
         s.Env("FDT_GATEWAY") = "5:0x7FFE:0x000001 6:0x7FFE:0x000002:4:2"
         Assert.True(s.Run("/ELNERO.EN").WaitForExit(60000), "install run did not end")
         Dim es = Path.Combine(s.AppDir, "es")
         Directory.CreateDirectory(es)
-        If Not GsdMissing Then File.WriteAllText(Path.Combine(es, "BNI.gsd"), Gsd.Replace("|", vbCrLf))
-        ' slot 0 the head, slots 1-8 the ports' pin 4 (1-4 inputs, 5-8 IO-Link), 9-16 their pin 2
+        Dim gsdFile = Path.Combine(es, If(Pn, "BNI.xml", "BNI.gsd"))
+        If Not GsdMissing Then File.WriteAllText(gsdFile, If(Pn, Gsdml, Gsd.Replace("|", vbCrLf)))
+        ' slot 0 (PN: 0-1) the head, the next 8 the ports' pin 4 (ports 0-3 inputs, 4-7 IO-Link), the last 8 their pin 2
+        Dim p = If(Pn, 2, 1)
         Dim modules As New Text.StringBuilder
-        For slot = 0 To 16
+        For slot = 0 To 15 + p
             modules.Append("<ModuleItem Name=""M" & slot & """ ModuleReference=""M" & slot & """ IsSelected=""false""><ParameterList>" &
-                           "<ParameterItem Name=""IdentNumber"" Value=""0x" & If(slot = 0, 1, If(slot >= 5 And slot <= 8, 11, 2)).ToString("X8") & """/>" &
+                           "<ParameterItem Name=""IdentNumber"" Value=""0x" & If(slot < p, 1, If(slot >= p + 4 And slot <= p + 7, 11, 2)).ToString("X8") & """/>" &
                            "<ParameterItem Name=""Slot"" Value=""" & slot & """/></ParameterList></ModuleItem>")
         Next
+        Dim head = If(Pn, "<ParameterItem Name=""IdentNumber"" Value=""0x0202""/><ParameterItem Name=""VendorID"" Value=""0x0378""/><ParameterItem Name=""IPAddress"" Value=""192.168.1.5""/>",
+                      "<ParameterItem Name=""IdentNumber"" Value=""0x0B1A""/>")
         Dim tpf = Path.Combine(es, "TPF_BNI.xml")
         File.WriteAllText(tpf, "<?xml version=""1.0"" encoding=""utf-8""?><InvocationInterface>" &
-            "<General CurrentLanguage=""en"" ProjectRelatedPath=""" & es & """ CommServer-ProgID=""IOLDT.FdtCommServer"" BusCategory=""036D1499-387B-11D4-86E1-00E0987270B9"" PlcID=""1"" PlcName=""PLC1""/>" &
+            "<General CurrentLanguage=""en"" ProjectRelatedPath=""" & es & """ CommServer-ProgID=""IOLDT.FdtCommServer"" BusCategory=""" & If(Pn, "DFC98364-DAB8-493B-BB92-23B3F92FEBCD", "036D1499-387B-11D4-86E1-00E0987270B9") & """ PlcID=""1"" PlcName=""PLC1""/>" &
             "<SubsystemItem ID=""1"" Name=""PROFIBUS_1""><DeviceList><DeviceItem DeviceReference=""5"" DeviceCommReference=""5"" Name=""BNI DP"" IsSelected=""true""><ParameterList>" &
-            "<ParameterItem Name=""BusAddress"" Value=""5""/><ParameterItem Name=""IdentNumber"" Value=""0x0B1A""/><ParameterItem Name=""UsedConfigFile"" Value=""" & Path.Combine(es, "BNI.gsd") & """/>" &
+            "<ParameterItem Name=""BusAddress"" Value=""5""/>" & head & "<ParameterItem Name=""UsedConfigFile"" Value=""" & gsdFile & """/>" &
             "</ParameterList><ModuleList>" & modules.ToString & "</ModuleList></DeviceItem></DeviceList></SubsystemItem></InvocationInterface>")
         Return tpf
     End Function
 
-    <Fact>
-    Public Sub Tpf_OpensTheBniThroughTheCommServer_ReadConfigurationPlacesThePortsDevices()
+    <Theory>
+    <InlineData(False, "6:32766:1:2", "7:32766:2:4")>
+    <InlineData(True, "7:32766:1:2", "8:32766:2:4")>
+    Public Sub Tpf_OpensTheBniThroughTheCommServer_ReadConfigurationPlacesThePortsDevices(Pn As Boolean, Port5 As String, Port6 As String)
         Using s As New GuiSession
-            Dim tpf = InstallAndWriteTpf(s)
+            Dim tpf = InstallAndWriteTpf(s, Pn:=Pn)
             s.Run(tpf)
             s.LogIn()
             ' the TPF is moved into TPF\; the BNI panel is open on the selected head
@@ -58,7 +67,19 @@ Public Class TciTests
             ' the devices the head reports on its ports 5 and 6 (none on 4 and 7) are placed there
             Dim ports = XDocument.Load(prj).Descendants().Where(Function(e) e.Name.LocalName = "Pin4" AndAlso CStr(e.Attribute("IOLname")) <> "").
                 Select(Function(e) CStr(e.Attribute("SlotNumber")) & ":" & CStr(e.Attribute("VendorID")) & ":" & CStr(e.Attribute("DeviceID")) & ":" & CStr(e.Attribute("NbOfInputDataIOLD")))
-            Assert.Equal({"6:32766:1:2", "7:32766:2:4"}, ports)
+            Assert.Equal({Port5, Port6}, ports)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Tpf_AlreadyInTheTpfFolder_IsReadWhereItLies()
+        Using s As New GuiSession
+            Dim tpf = Path.Combine(s.AppDir, "TPF", "TPF_BNI.xml")
+            File.Move(InstallAndWriteTpf(s), tpf)
+            s.Run(tpf)
+            s.LogIn()
+            Assert.NotNull(s.WaitForWindow("^Config$"))
+            Assert.Contains("IOLDT.FdtCommServer", File.ReadAllText(tpf))
         End Using
     End Sub
 
