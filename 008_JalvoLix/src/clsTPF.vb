@@ -150,8 +150,9 @@ Public Class ClsTPF
                 tpfName = Mid(fileName, i, 1) & tpfName
             Next
             ' Nothing is moved when the file already lies in the program's TPF folder, given
-            ' either as an absolute path or as "TPF\" plus the name. The comparison ignores case.
-            If UCase(fileName) <> UCase(My.Application.Info.DirectoryPath & "\TPF\" & tpfName) And UCase(fileName) <> UCase("TPF\" & tpfName) Then
+            ' either as an absolute path or as "TPF\" plus the name. The comparison ignores case
+            ' and whether a separator is "\" or "/".
+            If UCase(Replace(fileName, "/", "\")) <> UCase(Replace(My.Application.Info.DirectoryPath & "\TPF\" & tpfName, "/", "\")) And UCase(Replace(fileName, "/", "\")) <> UCase("TPF\" & tpfName) Then
                 Try
                     ' The file is copied and then deleted, which amounts to a move. Failures of
                     ' either step are swallowed, and fileName is switched to the TPF folder
