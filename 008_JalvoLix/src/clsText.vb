@@ -240,8 +240,8 @@ Public Class clsText
 
                             If LCase(cntrl.GetType.Name) = "menustrip" Then
                                 Dim mstrip As MenuStrip = CType(cntrl, MenuStrip)
-                                ' Only top-level menu items and their direct drop-down items are
-                                ' searched.
+                                ' Top-level menu items, their drop-down items and the drop-down
+                                ' items of these are searched.
                                 For Each ti As ToolStripMenuItem In mstrip.Items
                                     If t1 = LCase(ti.Name) Then
                                         SetPropertyMenuStrip(ModulIdx, k, ti)
@@ -249,6 +249,10 @@ Public Class clsText
                                         For Each sti As ToolStripItem In ti.DropDownItems
                                             If t1 = LCase(sti.Name) Then
                                                 SetPropertyMenuStrip(ModulIdx, k, sti)
+                                            ElseIf TypeOf sti Is ToolStripMenuItem Then
+                                                For Each ssti As ToolStripItem In CType(sti, ToolStripMenuItem).DropDownItems
+                                                    If t1 = LCase(ssti.Name) Then SetPropertyMenuStrip(ModulIdx, k, ssti)
+                                                Next
                                             End If
                                         Next
                                     End If
