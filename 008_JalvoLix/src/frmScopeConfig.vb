@@ -1,6 +1,7 @@
 ''' <summary>
-''' Results live in public fields, and both buttons only hide the dialog, so the caller reads
-''' resultOk and the four texts afterwards, and the last choices remain for the next showing.
+''' Results live in public fields, and both buttons close the dialog (shown modally, it is not
+''' disposed), so the caller reads resultOk and the four texts afterwards, and the last choices
+''' remain for the next showing.
 ''' </summary>
 Public Class frmScopeConfig
     Public cbA1Text As String
