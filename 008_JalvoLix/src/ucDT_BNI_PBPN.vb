@@ -59,6 +59,8 @@ Public Class ucDT_BNI_PBPN
     End Sub
 
     Sub CheckConfig()
+        ' A head without IO-Link ports of its own (a Cube head) is left as it is.
+        If IsNothing(d.IOL_Master_Ports) Then Exit Sub
         MC.CheckConfig(Me, d, Project.GetSubsystem(d), imaster)
         ShowPorts(Me, d)
     End Sub
