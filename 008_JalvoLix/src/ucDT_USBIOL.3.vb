@@ -93,7 +93,8 @@ Partial Public Class ucDT_USBIOL
         If IsOnline Then
             d.Config.InterfaceVersion = CSInterface.GetInterfaceVersion()
             tb_Version.Text = d.Config.InterfaceVersion
-            TimerProcessData.Enabled = TabControl1.SelectedTab Is DevTool_Manual
+            If d.Config.InterfaceVersion = "" Then MsgBox(msg("NoOnline"), MsgBoxStyle.Exclamation) : IsOnline = False
+            TimerProcessData.Enabled = IsOnline And TabControl1.SelectedTab Is DevTool_Manual
         End If
         Return IsOnline
     End Function
