@@ -29,7 +29,7 @@ Public Class GuiSession
         Next
         For n = 91 To 140
             If File.Exists("/tmp/.X11-unix/X" & n) OrElse File.Exists("/tmp/.X" & n & "-lock") Then Continue For
-            Xvfb = Process.Start(New ProcessStartInfo("Xvfb", ":" & n & " -screen 0 1280x1024x24 -nolisten tcp") With {.UseShellExecute = False, .RedirectStandardError = True})
+            Xvfb = Process.Start(New ProcessStartInfo("Xvfb", ":" & n & " -screen 0 1280x1024x24 -nolisten tcp -noreset") With {.UseShellExecute = False, .RedirectStandardError = True})
             For i = 1 To 50
                 If File.Exists("/tmp/.X11-unix/X" & n) Then Display = ":" & n : Exit For
                 Thread.Sleep(100)
