@@ -394,8 +394,8 @@ Partial Public Class clsGetMasterConfig_Valvinix
 
                 'copy Port because it will be changed from Master
                 Port_Copy(i) = New IOLDT_CI.CI.clsCIMasterPort
-                ' The copy is taken before CopyFrom, so CI_MasterPorts holds the values read here
-                ' and not the ones the master may change later.
+                ' The copy is taken before CopyFrom, so CI_MasterPorts holds the values read here;
+                ' the tool call then hands it the master's ports (clsTCI.GetMasterConfig).
                 Port_Copy(i).NbOfInputData = IOL_Master_Ports(i).NbOfInputData
                 Port_Copy(i).NbOfOutputData = IOL_Master_Ports(i).NbOfOutputData
                 Port_Copy(i).Slot = IOL_Master_Ports(i).Slot

@@ -57,25 +57,28 @@ Public Class GoOnlineTests
     Public Sub GoOnline_WritesEachPortOnceAndReportsOnlineOnce()
         Dim Dir As String = Path.Combine(Path.GetTempPath(), "IOLDT_CI_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Dir)
-        For Each F As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Devices", "Master"))
-            File.Copy(F, Path.Combine(Dir, Path.GetFileName(F)))
-        Next
-        Dim MC As New IOLDT_MC.clsMasterCatalog(Dir, IOLDT_C.clsText.e_Language.en)
-        Dim link As New SerialMaster
-        Dim usb As New IOLDT_CIUSB.clsCI_USB("COM9", 0, link, "V2")
-        Dim M As New IOLDT_M.clsMaster(MC.GetMasterType("0x7FFF", "0x000042"), usb, link, Nothing, "SUB_TOPOL_M001")
-        M.MasterInstanceData.UniqueDeviceIdentifier = "COM9"
-        M.MasterInstanceData.CommRef = "COM9"
-        Dim Results As New Concurrent.BlockingCollection(Of IOLDT_M.Master_Interface.eGoOnlineResult)
-        Dim G As New IOLDT_M.clsMasterGoOnline(M, Nothing, Nothing)
-        G.GoOnline(Sub(R) Results.Add(R), Nothing, Nothing)
-        Dim First As IOLDT_M.Master_Interface.eGoOnlineResult
-        Assert.True(Results.TryTake(First, 5000))
-        Assert.Equal(IOLDT_M.Master_Interface.eGoOnlineResult.isOnline, First)
-        Threading.Thread.Sleep(1000)
-        Assert.Equal(0, Results.Count)
-        Assert.Equal(8, link.Commands.Where(Function(C) C = &HF).Count)
-        Directory.Delete(Dir, True)
+        Try
+            For Each F As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Devices", "Master"))
+                File.Copy(F, Path.Combine(Dir, Path.GetFileName(F)))
+            Next
+            Dim MC As New IOLDT_MC.clsMasterCatalog(Dir, IOLDT_C.clsText.e_Language.en)
+            Dim link As New SerialMaster
+            Dim usb As New IOLDT_CIUSB.clsCI_USB("COM9", 0, link, "V2")
+            Dim M As New IOLDT_M.clsMaster(MC.GetMasterType("0x7FFF", "0x000042"), usb, link, Nothing, "SUB_TOPOL_M001")
+            M.MasterInstanceData.UniqueDeviceIdentifier = "COM9"
+            M.MasterInstanceData.CommRef = "COM9"
+            Dim Results As New Concurrent.BlockingCollection(Of IOLDT_M.Master_Interface.eGoOnlineResult)
+            Dim G As New IOLDT_M.clsMasterGoOnline(M, Nothing, Nothing)
+            G.GoOnline(Sub(R) Results.Add(R), Nothing, Nothing)
+            Dim First As IOLDT_M.Master_Interface.eGoOnlineResult
+            Assert.True(Results.TryTake(First, 5000))
+            Assert.Equal(IOLDT_M.Master_Interface.eGoOnlineResult.isOnline, First)
+            Threading.Thread.Sleep(1000)
+            Assert.Equal(0, Results.Count)
+            Assert.Equal(8, link.Commands.Where(Function(C) C = &HF).Count)
+        Finally
+            Directory.Delete(Dir, True)
+        End Try
     End Sub
 
     ''' <summary>

@@ -38,7 +38,7 @@ Namespace Global.IOLDT_GUI
         ''' The panel open now for each master: the communication's callbacks stay bound to the
         ''' panel that went online, also after its window was closed and the master's opened again.
         ''' </summary>
-        Private Shared ReadOnly OpenPanels As New Dictionary(Of IOLDT_M.Master_Interface, ucMaster)
+        Private Shared ReadOnly OpenPanels As New Concurrent.ConcurrentDictionary(Of IOLDT_M.Master_Interface, ucMaster)
 
         Public Sub New()
             TS.Items.AddRange({cmdOnline, cmdOffline, New ToolStripSeparator, cmdCheckConfig, New ToolStripSeparator, lblState})
@@ -200,7 +200,7 @@ Namespace Global.IOLDT_GUI
         Private Sub cmdOffline_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOffline.Click
             GoingOffline = True
             M.MCI.IOL_DisconnectReq()
-            ' The serial layer closes without calling the disconnect callback.
+            ' A layer may close without calling the disconnect callback (the serial one does).
             If Not IsOnline() Then ShowOffline()
         End Sub
 
