@@ -7,30 +7,19 @@ Public Class MainWindowTests
     Implements IDisposable
 
     Private Const Sensor As String = "IOLDT-Sensor-20200101-IODD1.1.xml"
-    Private Shared ReadOnly Folders As New List(Of String)
-
-    Private Shared Function NewFolder() As String
-        Dim F As String = Path.Combine(Path.GetTempPath(), "IOLDT_Main_" & Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(F)
-        Folders.Add(F)
-        Return F
-    End Function
 
     ''' <summary>
-    ''' The test's folders are removed when it ends.
+    ''' The test's folders (TopTests.NewFolder) are removed when it ends.
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each F As String In Folders
-            Directory.Delete(F, True)
-        Next
-        Folders.Clear()
+        TopTests.RemoveFolders()
     End Sub
 
     ''' <summary>
     ''' The settings the main window's forms read (modMain.Ini), from a file of the test's own.
     ''' </summary>
     Private Shared Function NewIni() As IOLDT_P.clsIni
-        Dim Ini As New IOLDT_P.clsIni(Path.Combine(NewFolder(), IOLDT_P.clsIni.c_FileName_Ini))
+        Dim Ini As New IOLDT_P.clsIni(Path.Combine(TopTests.NewFolder(), IOLDT_P.clsIni.c_FileName_Ini))
         GetType(IOLDT_Main.frmLogin).Assembly.GetType("IOLDT_Main.modMain").GetField("Ini").SetValue(Nothing, Ini)
         Return Ini
     End Function
@@ -107,7 +96,7 @@ Public Class MainWindowTests
     <Fact>
     Public Sub SecondStart_TellsTheRunningProgramAndWaitsForItsEnd()
         Dim Saved As String = IOLDT_C.modCommon.PathUserData
-        IOLDT_C.modCommon.PathUserData = NewFolder()
+        IOLDT_C.modCommon.PathUserData = TopTests.NewFolder()
         Try
             Dim First As New IOLDT_Main.clsNewProgramInstance
             Dim Told As New ManualResetEventSlim
@@ -131,7 +120,7 @@ Public Class MainWindowTests
     ''' </summary>
     <Fact>
     Public Sub OpenProject_Version31_ImportsMasterDeviceAndVariableValues()
-        Dim Root As String = NewFolder()
+        Dim Root As String = TopTests.NewFolder()
         Directory.CreateDirectory(Path.Combine(Root, "Old"))
         For Each F As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Devices"))
             File.Copy(F, Path.Combine(Root, "Old", Path.GetFileName(F)))
@@ -165,7 +154,7 @@ Public Class MainWindowTests
                 </Device_Tool_Project>
         X.Save(FileName)
 
-        Dim P As IOLDT_P.clsProject = TopTests.NewProject(NewFolder())
+        Dim P As IOLDT_P.clsProject = TopTests.NewProject(TopTests.NewFolder())
         Dim Update As Boolean
         Dim Opened As String = Nothing
         Dim Seen = Answer(Sub() Opened = P.OpenProject(FileName, IOLDT_D.Device_Interface.eUserRole.Specialist, Update))
@@ -182,7 +171,7 @@ Public Class MainWindowTests
     ''' </summary>
     <Fact>
     Public Sub CatalogImport_ReturnsTheResultAndShowsTheProgramsTexts()
-        Dim Root As String = NewFolder()
+        Dim Root As String = TopTests.NewFolder()
         Dim Broken As String = Path.Combine(Root, "IOLDT-Broken-20200101-IODD1.1.xml")
         File.WriteAllText(Broken, "<IODevice>")
         Dim MC As IOLDT_MC.clsMasterCatalog = Nothing

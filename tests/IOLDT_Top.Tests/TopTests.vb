@@ -10,7 +10,7 @@ Public Class TopTests
 
     Private Shared ReadOnly Folders As New List(Of String)
 
-    Private Shared Function NewFolder() As String
+    Friend Shared Function NewFolder() As String
         Dim F As String = Path.Combine(Path.GetTempPath(), "IOLDT_Top_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(F)
         Folders.Add(F)
@@ -18,9 +18,13 @@ Public Class TopTests
     End Function
 
     ''' <summary>
-    ''' The test's folders are removed when it ends.
+    ''' The test's folders are removed when it ends (also those of MainWindowTests).
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
+        RemoveFolders()
+    End Sub
+
+    Friend Shared Sub RemoveFolders()
         For Each F As String In Folders
             Directory.Delete(F, True)
         Next
