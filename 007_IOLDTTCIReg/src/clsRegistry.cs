@@ -457,7 +457,7 @@ namespace IOLDT_TCI_Reg
             {
                 key = Registry.LocalMachine.OpenSubKey(@"Software", true);
                 // The false argument means no exception is thrown if the tree is already gone.
-                key.DeleteSubKeyTree("PROFIBUS International", false);
+                key.DeleteSubKeyTree(@"PROFIBUS International\TCI", false);
             }
 
             return true;
