@@ -185,19 +185,22 @@ Public Class TopTests
 
     ''' <summary>
     ''' /TCI_Uninstall: clsTCI writes the command file and starts the registry tool from beside
-    ''' itself, which removes the tool's keys.
+    ''' itself, which removes the tool's keys and the TCI branch, and keeps the vendor key's other entries.
     ''' </summary>
     <Fact>
     Public Sub TCI_UninstallRemovesTheToolThroughTheRegistryTool()
         Dim Reg As String = NewFolder()
         Const GUID As String = "{65B51B44-6AD1-41BE-8D4A-57834C667F5C}"
         Assert.Equal(0, RunRegTool(Reg, GUID, {"0x014F-0x0A01"}, {}))
+        Dim Vendor As String = Path.Combine(Reg, "LocalMachine", "software", "profibus international")
+        Directory.CreateDirectory(Path.Combine(Vendor, "other"))
         IOLDT_C.modCommon.PathUserData = NewFolder()
         Directory.CreateDirectory(Path.Combine(IOLDT_C.modCommon.PathUserData, "Temp"))
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Reg)
         Dim TCI As New IOLDT_T.clsTCI(New IOLDT_P.clsIni(Path.Combine(IOLDT_C.modCommon.PathUserData, "ini.xml")))
         TCI.Uninstall(GUID)
-        Assert.False(Directory.Exists(Path.Combine(Reg, "LocalMachine", "software", "profibus international")))
+        Assert.False(Directory.Exists(Path.Combine(Vendor, "tci")))
+        Assert.True(Directory.Exists(Path.Combine(Vendor, "other")))
     End Sub
 
     ''' <summary>
