@@ -254,8 +254,8 @@ Public Class ClsLLI_USB_COMPORT
                     availBytes = ComPort.BytesToRead
                     ' DtrEnable is written back unchanged; any exception from this block ends the
                     ' loop as a receive failure.
-                    Dim pppp As Boolean = ComPort.DtrEnable
-                    ComPort.DtrEnable = pppp
+                    Dim dtr As Boolean = ComPort.DtrEnable
+                    ComPort.DtrEnable = dtr
                 Catch ex As Exception
                     ' --- if an exception occured, we leave the Thread
                     Mut.ReleaseMutex()  '   jetzt wieder senden erlauben
