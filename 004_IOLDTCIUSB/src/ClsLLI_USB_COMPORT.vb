@@ -336,15 +336,15 @@ Public Class ClsLLI_USB_COMPORT
                             Mut.ReleaseMutex()  '   jetzt wieder senden erlauben
                             ' A fresh array of exactly Length bytes, since ReceiveBuffer is reused
                             ' and may be longer; the callback runs on this receive thread.
-                            Dim test2(myUSBPort.Length - 1) As Byte     ' Alle angeforderten (bzw. vorhandenen) Bytes.
+                            Dim received(myUSBPort.Length - 1) As Byte     ' Alle angeforderten (bzw. vorhandenen) Bytes.
 
                             ' --- Msg Received
-                            System.Array.ConstrainedCopy(myUSBPort.ReceiveBuffer, 0, test2, 0, myUSBPort.Length)
+                            System.Array.ConstrainedCopy(myUSBPort.ReceiveBuffer, 0, received, 0, myUSBPort.Length)
 
-                            LogUsbMsg_Data(test2, "USB Receive")
+                            LogUsbMsg_Data(received, "USB Receive")
 
                             ' --- Leave The Device Event with the received Bytes 
-                            Call myUSBPort.ReceiveBlock(myUSBPort.CommRef, test2, 0)
+                            Call myUSBPort.ReceiveBlock(myUSBPort.CommRef, received, 0)
 
                         Else
                             ' The header stays in ReceiveBuffer; the next pass waits only for the
@@ -368,15 +368,15 @@ Public Class ClsLLI_USB_COMPORT
 
                     myUSBPort.UpdateData = False
 
-                    Dim test2(myUSBPort.Length - 1) As Byte     ' Alle angeforderten (bzw. vorhandenen) Bytes.
+                    Dim received(myUSBPort.Length - 1) As Byte     ' Alle angeforderten (bzw. vorhandenen) Bytes.
 
                     ' --- Msg Received
-                    System.Array.ConstrainedCopy(myUSBPort.ReceiveBuffer, 0, test2, 0, myUSBPort.Length)
+                    System.Array.ConstrainedCopy(myUSBPort.ReceiveBuffer, 0, received, 0, myUSBPort.Length)
 
-                    LogUsbMsg_Data(test2, "USB Receive")
+                    LogUsbMsg_Data(received, "USB Receive")
 
                     ' --- Leave The Device Event with the received Bytes 
-                    Call myUSBPort.ReceiveBlock(myUSBPort.CommRef, test2, 0)
+                    Call myUSBPort.ReceiveBlock(myUSBPort.CommRef, received, 0)
                 Else
                     myUSBPort.UpdateData = True
                 End If
