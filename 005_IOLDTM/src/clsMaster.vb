@@ -105,9 +105,9 @@ Public Class clsMaster
                 ' The first IO function's mode text must name an eConfiguredMode member, or
                 ' Enum.Parse throws.
                 vIOL_Master_Ports(Ch).PortMode = CType([Enum].Parse(GetType(CI.eConfiguredMode), pM), CI.eConfiguredMode)
-                Dim rndmd As New IOLDT_MC.clsMasterType.cls_iolink_modeDetails
+                Dim modeDetails As New IOLDT_MC.clsMasterType.cls_iolink_modeDetails
                 vIOL_Master_Ports(Ch).PortModeDetails = _
-                                    rndmd.value(vMasterType.IOModules(0).IOModuleType.IOChannels(Ch).IOFunction(0).modeDetails)
+                                    modeDetails.value(vMasterType.IOModules(0).IOModuleType.IOChannels(Ch).IOFunction(0).modeDetails)
                 ' Every port starts with 32 input and 32 output data entries until a read
                 ' configuration replaces them.
                 vIOL_Master_Ports(Ch).NbOfInputData = 32
