@@ -207,24 +207,24 @@ Partial Public Class clsTC
         'test -IODD1.1
         Dim ok As Boolean = True
 
-        Dim xx As String = GetFile(D.FileName)
+        Dim fileName As String = GetFile(D.FileName)
 
         Dim dt As String = ""
         ' The suffix "-YYYYMMDD-IODD1.1.xml" is 21 characters. The name needs at least one more
         ' character for vendor and device, so a name of exactly 21 characters fails.
-        If xx.Length <= Len("-YYYYMMDD-IODD1.1.xml") Then
+        If fileName.Length <= Len("-YYYYMMDD-IODD1.1.xml") Then
             ok = False
         Else
-            Dim sx As String
-            sx = Right(xx, 12)
+            Dim suffix As String
+            suffix = Right(fileName, 12)
             ' The first test compares case-insensitively. The second test makes "IODD" uppercase,
             ' so only the extension's case may vary.
-            If UCase(sx) <> "-IODD1.1.XML" Or Mid(sx, 1, 5) <> "-IODD" Then
+            If UCase(suffix) <> "-IODD1.1.XML" Or Mid(suffix, 1, 5) <> "-IODD" Then
                 ok = False
             Else
                 '-YYYYMMDD-IODD1.1.xml
                 '         1234567890
-                dt = Left(Right(xx, 20), 8)
+                dt = Left(Right(fileName, 20), 8)
                 ' Every date character must be a digit before Val is trusted. Val would read "2a"
                 ' as 2.
                 For j As Integer = 0 To 7
@@ -238,20 +238,20 @@ Partial Public Class clsTC
                 ' The day is checked only against 1..31, not against the month.
                 If t < 1 Or t > 31 Then ok = False
                 If ok Then
-                    If Left(Right(xx, 21), 1) <> "-" Then
+                    If Left(Right(fileName, 21), 1) <> "-" Then
                         ok = False
                     Else
                         ' This is the part before "-YYYYMMDD-IODD1.1.xml". For
                         ' "V-D-20230115-IODD1.1.xml" (24 characters) it is "V-D". It must contain
                         ' a dash between vendor and device.
-                        Dim xxx As String = Mid(xx, 1, xx.Length - 21)
-                        If InStr(xxx, "-") = 0 Then ok = False
+                        Dim vendorDevice As String = Mid(fileName, 1, fileName.Length - 21)
+                        If InStr(vendorDevice, "-") = 0 Then ok = False
                         Dim allowedCharacters As String
                         allowedCharacters = "ABCDEFGHIJKLMNOPQRSTUVWXYZ" & _
                                             "abcdefghijklmnopqrstuvwxyz" & _
                                             "0123456789-_#"
-                        For j As Integer = 0 To xxx.Length - 1
-                            If InStr(allowedCharacters, xxx(j)) = 0 Then
+                        For j As Integer = 0 To vendorDevice.Length - 1
+                            If InStr(allowedCharacters, vendorDevice(j)) = 0 Then
                                 ok = False
                                 Exit For
                             End If
@@ -314,18 +314,18 @@ Partial Public Class clsTC
 
         Dim ok As Boolean = True
 
-        Dim xx As String = GetFile(D.FileName)
+        Dim fileName As String = GetFile(D.FileName)
 
         Dim dt As String = ""
         ' The minimum length grows with the language code.
-        If xx.Length <= Len("-YYYYMMDD-IODD1.1-" & lang & ".xml") Then
+        If fileName.Length <= Len("-YYYYMMDD-IODD1.1-" & lang & ".xml") Then
             ok = False
         Else
-            Dim sx As String
-            sx = "-IODD1.1-" + UCase(lang) + ".XML"
+            Dim suffix As String
+            suffix = "-IODD1.1-" + UCase(lang) + ".XML"
             ' The suffix is compared case-insensitively. A mismatch returns at once with a message
             ' about the language that differs from the general one.
-            If UCase(Right(xx, sx.Length)) <> sx Then
+            If UCase(Right(fileName, suffix.Length)) <> suffix Then
                 With res
                     .myErrors += 1
                     .myErrorsMsg += vbNewLine
@@ -338,9 +338,9 @@ Partial Public Class clsTC
                 Return res
             End If
             ' InStr is case-sensitive, so this requires "IODD" in uppercase within the suffix.
-            If InStr(Right(xx, sx.Length), "IODD") = 0 Then ok = False
+            If InStr(Right(fileName, suffix.Length), "IODD") = 0 Then ok = False
             ' The date is the 8 characters just before "-IODD1.1-<LANGUAGE>.xml".
-            dt = Left(Right(xx, sx.Length + 8), 8)
+            dt = Left(Right(fileName, suffix.Length + 8), 8)
             For j As Integer = 0 To 7
                 If dt(j) < "0" Or dt(j) > "9" Then ok = False : Exit For
             Next
@@ -352,17 +352,17 @@ Partial Public Class clsTC
             If t < 1 Or t > 31 Then ok = False
             If ok Then
                 ' The character before the date must be the dash that ends the device name.
-                If Left(Right(xx, sx.Length + 9), 1) <> "-" Then
+                If Left(Right(fileName, suffix.Length + 9), 1) <> "-" Then
                     ok = False
                 Else
-                    Dim xxx As String = Mid(xx, 1, xx.Length - 21)
-                    If InStr(xxx, "-") = 0 Then ok = False
+                    Dim vendorDevice As String = Mid(fileName, 1, fileName.Length - 21)
+                    If InStr(vendorDevice, "-") = 0 Then ok = False
                     Dim allowedCharacters As String
                     allowedCharacters = "ABCDEFGHIJKLMNOPQRSTUVWXYZ" & _
                                         "abcdefghijklmnopqrstuvwxyz" & _
                                         "0123456789-_#"
-                    For j As Integer = 0 To xxx.Length - 1
-                        If InStr(allowedCharacters, xxx(j)) = 0 Then
+                    For j As Integer = 0 To vendorDevice.Length - 1
+                        If InStr(allowedCharacters, vendorDevice(j)) = 0 Then
                             ok = False
                             Exit For
                         End If
