@@ -1807,7 +1807,7 @@ Public Class clsIODD
             UIRef(ss).variableId = xLib.XmlGetValue(sIODD, sPath, "variableId")
             UIRef(ss).Zeile = 0
             UIRef(ss).Spalte = 0
-            Dim AA As String
+            Dim lineColumn As String
             If InStr(sPath, "MenuCollection") > 0 Then
                 ' XPath positions start at 1, while the indexes in the path start at 0. For
                 ' "...Menu(2)\VariableRef(0)", Val reads 2 from the text after "Menu(" and stops
@@ -1820,37 +1820,37 @@ Public Class clsIODD
                     ' In V1.0 files buttonValue is looked up as an attribute of VariableRef. In
                     ' later files the XPath selects the Button child that carries it.
                     If IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.V10 Then
-                        AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+                        lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                           "]/iodd:VariableRef[@variableId=""" & UIRef(ss).variableId & """]",
                                           "buttonValue", UIRef(ss).buttonValue, "")
                     Else
-                        AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+                        lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                           "]/iodd:VariableRef[@variableId=""" & UIRef(ss).variableId & """]" &
                                           "/iodd:Button[@buttonValue=""" & UIRef(ss).buttonValue & """]", "", "", "")
                     End If
                 Else
                     If UIRef(ss).unitCode <> "" Then
-                        AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+                        lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                           "]/iodd:VariableRef[@variableId=""" & UIRef(ss).variableId & """]",
                                           "unitCode", UIRef(ss).unitCode, "")
                     Else
-                        AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+                        lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                           "]/iodd:VariableRef[@variableId=""" & UIRef(ss).variableId & """]", "", "", "")
                     End If
                 End If
                 ' Zeile is read from the sixth character of GLC's result onward. Spalte is read
                 ' from the number that follows "column" plus one more character. Val stops at the
                 ' first character that is not part of a number, so any text after it is ignored.
-                UIRef(ss).Zeile = Val(Mid(AA, 6))
-                UIRef(ss).Spalte = Val(Mid(AA, InStr(AA, "column") + 7))
+                UIRef(ss).Zeile = Val(Mid(lineColumn, 6))
+                UIRef(ss).Spalte = Val(Mid(lineColumn, InStr(lineColumn, "column") + 7))
             Else
                 ' Any path outside MenuCollection is treated as an event path. The 0-based number
                 ' after "Event(" becomes the 1-based XPath position, the same way as for menus.
                 Dim ii As Integer = CInt(Val(Mid(sPath, InStr(sPath, "Event(") + 6))) + 1
-                AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:EventCollection/iodd:Event[" & ii &
+                lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:EventCollection/iodd:Event[" & ii &
                                      "]/iodd:VariableRef[@variableId=""" & UIRef(ss).variableId & """]", "", "", "")
-                UIRef(ss).Zeile = Val(Mid(AA, 6))
-                UIRef(ss).Spalte = Val(Mid(AA, InStr(AA, "column") + 7))
+                UIRef(ss).Zeile = Val(Mid(lineColumn, 6))
+                UIRef(ss).Spalte = Val(Mid(lineColumn, InStr(lineColumn, "column") + 7))
             End If
         Next i
         Return True
@@ -1879,33 +1879,33 @@ Public Class clsIODD
             UIRef(ss).subindex = Val(xLib.XmlGetValue(sIODD, sPath, "subindex"))
             UIRef(ss).Zeile = 0
             UIRef(ss).Spalte = 0
-            Dim AA As String
+            Dim lineColumn As String
             If InStr(sPath, "MenuCollection") > 0 Then
                 Dim ii As Integer = CInt(Val(Mid(sPath, InStr(sPath, "Menu(") + 5))) + 1
                 If UIRef(ss).buttonValue <> "" Then
                     ' Record item refs are matched on variableId and subindex together, because
                     ' one variable can be referenced once per subindex.
-                    AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+                    lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                             "]/iodd:RecordItemRef[@variableId=""" & UIRef(ss).variableId & """and @subindex=""" & UIRef(ss).subindex & """]",
                                             "buttonValue", UIRef(ss).buttonValue, "")
                 Else
                     If UIRef(ss).unitCode <> "" Then
-                        AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+                        lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                           "]/iodd:RecordItemRef[@variableId=""" & UIRef(ss).variableId & """and @subindex=""" & UIRef(ss).subindex & """]",
                                           "unitCode", UIRef(ss).unitCode, "")
                     Else
-                        AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+                        lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                           "]/iodd:RecordItemRef[@variableId=""" & UIRef(ss).variableId & """and @subindex=""" & UIRef(ss).subindex & """]", "", "", "")
                     End If
                 End If
-                UIRef(ss).Zeile = Val(Mid(AA, 6))
-                UIRef(ss).Spalte = Val(Mid(AA, InStr(AA, "column") + 7))
+                UIRef(ss).Zeile = Val(Mid(lineColumn, 6))
+                UIRef(ss).Spalte = Val(Mid(lineColumn, InStr(lineColumn, "column") + 7))
             Else
                 Dim ii As Integer = CInt(Val(Mid(sPath, InStr(sPath, "Event(") + 6))) + 1
-                AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:EventCollection/iodd:Event[" & ii &
+                lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:EventCollection/iodd:Event[" & ii &
                                 "]/iodd:RecordItemRef[@variableId=""" & UIRef(ss).variableId & """and @subindex=""" & UIRef(ss).subindex & """]", "", "", "")
-                UIRef(ss).Zeile = Val(Mid(AA, 6))
-                UIRef(ss).Spalte = Val(Mid(AA, InStr(AA, "column") + 7))
+                UIRef(ss).Zeile = Val(Mid(lineColumn, 6))
+                UIRef(ss).Spalte = Val(Mid(lineColumn, InStr(lineColumn, "column") + 7))
             End If
         Next i
         Return True
@@ -1927,14 +1927,14 @@ Public Class clsIODD
             ReadIODDCondition(sIODD, sPath, UIRef(ss).Condition)
             UIRef(ss).Zeile = 0
             UIRef(ss).Spalte = 0
-            Dim AA As String
+            Dim lineColumn As String
             ' MenuRefs are only read under menus, so "Menu(" is always present. Its first hit is
             ' the menu index, because "MenuCollection" and "MenuRef(" do not contain "Menu(".
             Dim ii As Integer = CInt(Val(Mid(sPath, InStr(sPath, "Menu(") + 5))) + 1
-            AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+            lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                       "]/iodd:MenuRef[@menuId=""" & UIRef(ss).menuId & """]", "", "", "")
-            UIRef(ss).Zeile = Val(Mid(AA, 6))
-            UIRef(ss).Spalte = Val(Mid(AA, InStr(AA, "column") + 7))
+            UIRef(ss).Zeile = Val(Mid(lineColumn, 6))
+            UIRef(ss).Spalte = Val(Mid(lineColumn, InStr(lineColumn, "column") + 7))
         Next i
         Return True
     End Function
