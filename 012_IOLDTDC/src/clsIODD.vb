@@ -2004,29 +2004,29 @@ Public Class clsIODD
         Dim ii As Integer
         ' Expects ReadIODD to have filled ExternalTextCollection.Language first; new languages are
         ' appended after the existing ones.
-        Dim bb As Integer = Aggregate ee In ExternalTextCollection.Language Into Count()
+        Dim nextLanguage As Integer = Aggregate ee In ExternalTextCollection.Language Into Count()
         For i = 1 To iVC
             Path = "ExternalTextDocument\Language(" & i - 1 & ")"
             ' IsDefined compares the exact member name, including case. An unknown language ends
             ' the read with WrongValue, and languages appended before it stay in the collection.
             If [Enum].IsDefined(GetType(e_Language), xLib.XmlGetValue(sIODD, Path, "xml:lang")) Then
-                ReDim Preserve ExternalTextCollection.Language(bb)
-                ExternalTextCollection.Language(bb).xmllang = [Enum].Parse(GetType(e_Language), xLib.XmlGetValue(sIODD, Path, "xml:lang"))
+                ReDim Preserve ExternalTextCollection.Language(nextLanguage)
+                ExternalTextCollection.Language(nextLanguage).xmllang = [Enum].Parse(GetType(e_Language), xLib.XmlGetValue(sIODD, Path, "xml:lang"))
                 Path = "ExternalTextDocument\Language(" & i - 1 & ")\Text"
                 ii = xLib.XmlGetNumberOfElements(sIODD, Path)
                 ' Only Text entries are taken from an external document; TextRedefine is not read
                 ' here.
                 For j = 0 To ii - 1
-                    ReDim Preserve ExternalTextCollection.Language(bb).Text(j)
+                    ReDim Preserve ExternalTextCollection.Language(nextLanguage).Text(j)
                     Path = "ExternalTextDocument\Language(" & i - 1 & ")\Text(" & j & ")"
-                    Dim ss As Integer = bb
+                    Dim ss As Integer = nextLanguage
                     Dim ss1 As Integer = j
                     ExternalTextCollection.Language(ss).Text(ss1).id = xLib.XmlGetValue(sIODD, Path, "id")
                     ExternalTextCollection.Language(ss).Text(ss1).value = xLib.XmlGetValue(sIODD, Path, "value")
                 Next j
-                ' bb only advances after a language has been stored, so the next language goes
+                ' nextLanguage only advances after a language has been stored, so the next language goes
                 ' into the following slot.
-                bb = bb + 1
+                nextLanguage = nextLanguage + 1
             Else
                 Return clsErr.Code.WrongValue
             End If
