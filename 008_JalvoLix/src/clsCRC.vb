@@ -230,17 +230,17 @@ Public Class clsCRC
                 End If
             Next i
 
-            Dim A2 As Boolean = False
+            Dim quoteFound As Boolean = False
             Dim QuotePos As Integer
             For QuotePos = Pos1 To Pos2
                 ' 34 is the double quote. Pos2 becomes the closing quote, which is kept, so crc=""
                 ' remains.
                 If 34 = bIODD(QuotePos) Then
-                    A2 = True
+                    quoteFound = True
                     Exit For
                 End If
             Next QuotePos
-            If A2 Then
+            If quoteFound Then
                 Pos2 = QuotePos
             End If
         End If
