@@ -276,8 +276,8 @@ Public Class ClsCSTCI
             If Err.Number > 0 Then Return False
             On Error GoTo 0
             Dim stringReader As TextReader
-            Dim i As String = TCIProgObject.GetSupportedProtocols.ToString
-            stringReader = New StringReader(i)
+            Dim protocols As String = TCIProgObject.GetSupportedProtocols.ToString
+            stringReader = New StringReader(protocols)
 
             ds.Clear()
             ' Ignoring DTDs and using no resolver keeps the parser from fetching external
