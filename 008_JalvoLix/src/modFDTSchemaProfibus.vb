@@ -28,19 +28,19 @@ Module modFDTSchemaProfibus
 
     Public Function XMLWriteRequest(ByVal cr As String, ByVal Slot As Integer, ByVal Index As Integer, ByVal Data() As Byte, ByVal Length As Integer) As String
         Dim byteCount As Int16
-        Dim i As String = ""
+        Dim hexData As String = ""
         ' Each byte becomes two uppercase hex digits, e.g. {1, 255} gives "01FF". Only the first
         ' Length bytes are encoded.
         For byteCount = 0 To (Length - 1)
             Dim hexByte As String = ""
             hexByte = Format(Data(byteCount), "X")
             If Len(hexByte) = 1 Then hexByte = "0" + hexByte
-            i = i & hexByte
+            hexData = hexData & hexByte
         Next
         Dim xmlstr As String = "<?xml version=""1.0""?>"
         xmlstr = xmlstr & "<FDT xmlns=""x-schema:FDTProfibusDPV1CommunicationSchema.xml"" xmlns:fdt=""x-schema:FDTDataTypesSchema.xml"" xmlns:fdtparam=""x-schema:DTMParameterSchema.xml"">"
         xmlstr = xmlstr & "<WriteRequest slot=""" & Slot & """ index=""" & Index & """ communicationReference=""" & cr & """ > "
-        xmlstr = xmlstr & "<fdt:CommunicationData byteArray=""" & i & """/>"
+        xmlstr = xmlstr & "<fdt:CommunicationData byteArray=""" & hexData & """/>"
         xmlstr = xmlstr & "</WriteRequest></FDT>"
         Return xmlstr
     End Function
