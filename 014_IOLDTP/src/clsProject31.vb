@@ -435,27 +435,27 @@ Public Class clsProject31
                     ' and needs no New. Fields not read below, such as Name and ModuleReference,
                     ' stay Nothing.
                     ReDim Preserve .Config.Modules(m)
-                    Dim i As String
-                    i = iMod & "(" & m & ")"
-                    .Config.Modules(m).IdentNumber = xLib.XmlGetValue(Ctg, i, "IdentNumber")
-                    .Config.Modules(m).Slot = Val(xLib.XmlGetValue(Ctg, i, "Slot"))
-                    .Config.Modules(m).IsSelected = xLib.XmlGetValue(Ctg, i, "IsSelected")
-                    .Config.Modules(m).UserComment = xLib.XmlGetValue(Ctg, i, "UserComment")
-                    Dim sNb As String = xLib.XmlGetValue(Ctg, i, "GSDNrOfOutputBytes")
+                    Dim modulePath As String
+                    modulePath = iMod & "(" & m & ")"
+                    .Config.Modules(m).IdentNumber = xLib.XmlGetValue(Ctg, modulePath, "IdentNumber")
+                    .Config.Modules(m).Slot = Val(xLib.XmlGetValue(Ctg, modulePath, "Slot"))
+                    .Config.Modules(m).IsSelected = xLib.XmlGetValue(Ctg, modulePath, "IsSelected")
+                    .Config.Modules(m).UserComment = xLib.XmlGetValue(Ctg, modulePath, "UserComment")
+                    Dim sNb As String = xLib.XmlGetValue(Ctg, modulePath, "GSDNrOfOutputBytes")
                     ' An empty element gives 0 for the byte count, the same as Val("").
                     If sNb = "" Then
                         .Config.Modules(m).GSDinfo.NbOfOutputData = 0
                     Else
                         .Config.Modules(m).GSDinfo.NbOfOutputData = Val(sNb)
                     End If
-                    sNb = xLib.XmlGetValue(Ctg, i, "GSDNrOfInputBytes")
+                    sNb = xLib.XmlGetValue(Ctg, modulePath, "GSDNrOfInputBytes")
                     If sNb = "" Then
                         .Config.Modules(m).GSDinfo.NbOfInputData = 0
                     Else
                         .Config.Modules(m).GSDinfo.NbOfInputData = Val(sNb)
                     End If
-                    .Config.Modules(m).GSDinfo.Name = xLib.XmlGetValue(Ctg, i, "GSDName")
-                    sNb = xLib.XmlGetValue(Ctg, i, "GSDRef")
+                    .Config.Modules(m).GSDinfo.Name = xLib.XmlGetValue(Ctg, modulePath, "GSDName")
+                    sNb = xLib.XmlGetValue(Ctg, modulePath, "GSDRef")
                     If sNb = "" Then
                         .Config.Modules(m).GSDinfo.Reference = 0
                     Else
