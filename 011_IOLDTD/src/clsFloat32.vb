@@ -15,15 +15,15 @@ Public Class clsFloat32
     Public Function GetBytes(ByVal Value As String) As Byte() Implements Datatype_Interface.GetBytes
         If IsNothing(Value) Then Return Nothing
 
-        Dim i As Single
-        i = CSng(Val(Value))
+        Dim number As Single
+        number = CSng(Val(Value))
 
         'Als erstes steht immer MSB (dezimal höchste Wert)
 
         Dim resultByte As Byte()
 
         Dim torg() As Byte
-        torg = System.BitConverter.GetBytes(i)
+        torg = System.BitConverter.GetBytes(number)
 
         ' BitConverter returns the bytes in machine order, least significant first on Intel;
         ' reversing them sends the most significant byte first. Example: 1.0 comes from
