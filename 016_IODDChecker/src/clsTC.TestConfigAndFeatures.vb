@@ -164,7 +164,7 @@ Partial Public Class clsTC
 
         Dim TCresult As New clsTestCases.sResult
         Dim s As String
-        Dim n As Boolean
+        Dim isDeviceFile As Boolean
         Dim StampPath As String
 
         s = "test case : ""Comments in and after Stamp element"" : "
@@ -172,15 +172,15 @@ Partial Public Class clsTC
         ' A loaded standard definition means the main device file is being checked. Otherwise the
         ' file is an external text document. The same choice selects the XPath used for the
         ' location below.
-        n = Not IsNothing(D.IODStdDef)
-        If n Then StampPath = "IODevice\Stamp" Else StampPath = "ExternalTextDocument\Stamp"
+        isDeviceFile = Not IsNothing(D.IODStdDef)
+        If isDeviceFile Then StampPath = "IODevice\Stamp" Else StampPath = "ExternalTextDocument\Stamp"
 
         ' This check takes a backslash-separated element path, while GLC takes a namespaced XPath,
         ' so the two path forms are kept separately.
         If Not xlib.XmlCheckNoCommentsAfterElementStart(D.XMLstr, StampPath) Then
             TCresult.myErrors += 1
             TCresult.myErrorsMsg &= vbCrLf & "  "
-            If n Then TCresult.myErrorsMsg &= xlib.GLC(D.XMLstr, _
+            If isDeviceFile Then TCresult.myErrorsMsg &= xlib.GLC(D.XMLstr, _
                 "/iodd:IODevice/iodd:Stamp") Else TCresult.myErrorsMsg &= _
                 xlib.GLC(D.XMLstr, "/iodd:ExternalTextDocument/iodd:Stamp")
             TCresult.myErrorsMsg &= "error : Comments shall " & _
