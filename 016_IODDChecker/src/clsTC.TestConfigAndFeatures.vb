@@ -160,8 +160,6 @@ Partial Public Class clsTC
     ''' </summary>
     Public Function StampComments(ByRef D As clsTestCases.s_GD) As clsTestCases.sResult
 
-        'CR00000006-S
-
         Dim TCresult As New clsTestCases.sResult
         Dim s As String
         Dim isDeviceFile As Boolean
@@ -198,8 +196,6 @@ Partial Public Class clsTC
         End If
 
         Return TCresult
-
-        'CR00000006-E
 
     End Function
 
