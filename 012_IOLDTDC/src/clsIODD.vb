@@ -1573,11 +1573,11 @@ Public Class clsIODD
     ''' Marks the variable that a condition refers to. It sets _IsCondition and collects each
     ''' distinct nonzero subindex in _ConditionSubindex. The lookup tries
     ''' VariableCollection.Variable first, then DirectParameterOverlay, then StdVariableRef. It
-    ''' stops as soon as one of them takes the condition (k = True). The variable collections must
+    ''' stops as soon as one of them takes the condition (taken = True). The variable collections must
     ''' already be read when this runs.
     ''' </summary>
     Private Function ReadIODDCondition(ByRef sIODD As String, Path As String, ByRef Condition As s_Condition) As Boolean
-        Dim k As Boolean
+        Dim taken As Boolean
         Dim sPath As String = Path & "\Condition"
         Condition.variableId = xLib.XmlGetValue(sIODD, sPath, "variableId")
         Condition.subindex = Val(xLib.XmlGetValue(sIODD, sPath, "subindex"))
@@ -1585,7 +1585,7 @@ Public Class clsIODD
         ' Without a variableId there is no variable to mark.
         If IsNothing(Condition.variableId) Then Return True
 
-        k = False
+        taken = False
         If Not IsNothing(ProfileBody.DeviceFunction.VariableCollection.Variable) Then
             For s = 0 To ProfileBody.DeviceFunction.VariableCollection.Variable.Length - 1
                 If ProfileBody.DeviceFunction.VariableCollection.Variable(s).id = Condition.variableId Then
@@ -1595,28 +1595,28 @@ Public Class clsIODD
                     ' ReadIODDMenuRefs and once by ReadIODDMenuRefs1. A subindex already in the
                     ' list must therefore not be added again.
                     For Each si As Integer In ProfileBody.DeviceFunction.VariableCollection.Variable(s)._ConditionSubindex
-                        If si = Condition.subindex Then k = True
+                        If si = Condition.subindex Then taken = True
                     Next
                     ' Subindex 0 is never stored in the list; it only sets _IsCondition. For
                     ' example, conditions on subindex 2, 2 and 0 leave _ConditionSubindex = {2}.
-                    If Not k And Condition.subindex > 0 Then
+                    If Not taken And Condition.subindex > 0 Then
                         ' ReDim Preserve to the old Length keeps every entry and adds one slot at
                         ' the end, which the next line fills.
                         ReDim Preserve ProfileBody.DeviceFunction.VariableCollection.Variable(s)._ConditionSubindex(ProfileBody.DeviceFunction.VariableCollection.Variable(s)._ConditionSubindex.Length)
                         ProfileBody.DeviceFunction.VariableCollection.Variable(s)._ConditionSubindex(ProfileBody.DeviceFunction.VariableCollection.Variable(s)._ConditionSubindex.Length - 1) = Condition.subindex
-                        k = True
+                        taken = True
                         Exit For
                     End If
-                    If Not k And Condition.subindex = 0 Then
+                    If Not taken And Condition.subindex = 0 Then
                         ProfileBody.DeviceFunction.VariableCollection.Variable(s)._IsCondition = True
-                        k = True
+                        taken = True
                     End If
                 End If
             Next s
         End If
 
         ' Only reached when no entry in Variable took the condition.
-        If Not k Then
+        If Not taken Then
             With ProfileBody.DeviceFunction.VariableCollection.DirectParameterOverlay
                 If Not IsNothing(ProfileBody.DeviceFunction.VariableCollection.DirectParameterOverlay) Then
                     If .id = Condition.variableId Then
@@ -1624,12 +1624,12 @@ Public Class clsIODD
 
                         If IsNothing(._ConditionSubindex) Then ._ConditionSubindex = {}
                         For Each si As Integer In ._ConditionSubindex
-                            If si = Condition.subindex Then k = True
+                            If si = Condition.subindex Then taken = True
                         Next
-                        If Not k And Condition.subindex > 0 Then
+                        If Not taken And Condition.subindex > 0 Then
                             ReDim Preserve ._ConditionSubindex(._ConditionSubindex.Length)
                             ._ConditionSubindex(._ConditionSubindex.Length - 1) = Condition.subindex
-                            k = True
+                            taken = True
                         End If
                     End If
                 End If
@@ -1637,23 +1637,23 @@ Public Class clsIODD
         End If
 
         ' Last place tried: a standard variable reference with the same id.
-        If Not k Then
+        If Not taken Then
             For s = 0 To ProfileBody.DeviceFunction.VariableCollection.StdVariableRef.Length - 1
                 If ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s).id = Condition.variableId Then
                     ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._IsCondition = True
                     If IsNothing(ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._ConditionSubindex) Then ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._ConditionSubindex = {}
                     For Each si As Integer In ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._ConditionSubindex
-                        If si = Condition.subindex Then k = True
+                        If si = Condition.subindex Then taken = True
                     Next
-                    If Not k And Condition.subindex > 0 Then
+                    If Not taken And Condition.subindex > 0 Then
                         ReDim Preserve ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._ConditionSubindex(ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._ConditionSubindex.Length)
                         ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._ConditionSubindex(ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._ConditionSubindex.Length - 1) = Condition.subindex
-                        k = True
+                        taken = True
                         Exit For
                     End If
-                    If Not k And Condition.subindex = 0 Then
+                    If Not taken And Condition.subindex = 0 Then
                         ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._IsCondition = True
-                        k = True
+                        taken = True
                     End If
                 End If
             Next s
