@@ -126,18 +126,18 @@ Public Class ClsTopSubnetTCP
     End Sub
 
     Public Function FillReceiveBlock(ByVal data As Byte(), ByVal Length As Integer) As ClsTHeader
-        Dim z As New ClsTHeader()
-        z.Length = data(1) * 256 + data(0)
-        z.Type = data(2)
-        z.Command = data(3)
-        z.Port = data(4)
-        Dim count As Integer = Math.Min(CInt(z.Length), Math.Min(Length, data.Length)) - 5
+        Dim block As New ClsTHeader()
+        block.Length = data(1) * 256 + data(0)
+        block.Type = data(2)
+        block.Command = data(3)
+        block.Port = data(4)
+        Dim count As Integer = Math.Min(CInt(block.Length), Math.Min(Length, data.Length)) - 5
         If count < 0 Then count = 0
-        ReDim z.Data(count - 1)
+        ReDim block.Data(count - 1)
         For i As Integer = 0 To count - 1
-            z.Data(i) = data(5 + i)
+            block.Data(i) = data(5 + i)
         Next
-        Return z
+        Return block
     End Function
     Public Overloads Overrides Function PollForResult(ByVal id As String) As Integer
         Dim i As Integer

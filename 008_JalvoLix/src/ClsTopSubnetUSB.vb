@@ -294,16 +294,16 @@ L0:
             n &= Hex(data(i)) & " "
         Next
 
-        Dim z As New ClsTHeader()
-        z.Length = data(1) * 256 + data(0)
-        z.Type = data(2)
-        z.Command = data(3)
-        z.Port = data(4)
-        ReDim z.Data(z.Length - 5 - 1)
-        For i As Integer = 0 To z.Length - 5 - 1
-            z.Data(i) = data(5 + i)
+        Dim block As New ClsTHeader()
+        block.Length = data(1) * 256 + data(0)
+        block.Type = data(2)
+        block.Command = data(3)
+        block.Port = data(4)
+        ReDim block.Data(block.Length - 5 - 1)
+        For i As Integer = 0 To block.Length - 5 - 1
+            block.Data(i) = data(5 + i)
         Next
-        Return z
+        Return block
     End Function
     Public Overloads Overrides Function GoOffline() As Boolean
 
