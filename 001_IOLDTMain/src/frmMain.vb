@@ -65,7 +65,7 @@ Public Class frmMain
     ''' Returns Identifier when a window with that ProjectId is open, otherwise "". Callers test the
     ''' result against "".
     ''' </summary>
-    Private Function IsFormOpen(ByVal frmType As eFormType, ByVal Identifier As String) As String
+    Private Function FindOpenFormId(ByVal frmType As eFormType, ByVal Identifier As String) As String
         Dim CMDI As clsMDI
 
         For i As Integer = 1 To frmCollection.Count
@@ -518,7 +518,7 @@ Public Class frmMain
 
         Else
             ' On delete, an open window for this device is closed.
-            OpenFormProjectId = IsFormOpen(eFormType.Device, ProjectKey)
+            OpenFormProjectId = FindOpenFormId(eFormType.Device, ProjectKey)
             If OpenFormProjectId <> "" Then
                 Dim CMDI As clsMDI = frmCollection(ProjectKey)
                 CMDI.frmD.Close()
@@ -526,7 +526,7 @@ Public Class frmMain
         End If
 
         ' An open master window is reopened so that it shows the changed port.
-        OpenFormProjectId = IsFormOpen(eFormType.Master, CMasterI.MasterInstanceData.ProjectId)
+        OpenFormProjectId = FindOpenFormId(eFormType.Master, CMasterI.MasterInstanceData.ProjectId)
         If OpenFormProjectId <> "" Then
             Dim CMDI As clsMDI = frmCollection(OpenFormProjectId)
             CMDI.frmM.reOpen()
@@ -604,7 +604,7 @@ Public Class frmMain
         ' port.
         If ProjectId.Length = 14 Then
             CMasterI = Project.GetMaster(ProjectId)
-            OpenFormProjectId = IsFormOpen(eFormType.Master, CMasterI.MasterInstanceData.ProjectId)
+            OpenFormProjectId = FindOpenFormId(eFormType.Master, CMasterI.MasterInstanceData.ProjectId)
             If OpenFormProjectId <> "" Then
                 MDI = frmCollection(ProjectId)
                 MDI.frmM.BringToFront()
@@ -798,7 +798,7 @@ Public Class frmMain
         End If
 
         If Not IsNothing(D) Then
-            Select Case IsFormOpen(eFormType.Device, D.ProjectId)
+            Select Case FindOpenFormId(eFormType.Device, D.ProjectId)
                 Case ""
                     Dim MDI As New clsMDI(D.ProjectId, eFormType.Device, New frmDevice, D.MyMaster, Nothing, D.MyMaster.GetMyMasterText)
                     MDI.frmD.MdiParent = Me
