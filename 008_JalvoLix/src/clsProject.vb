@@ -1836,8 +1836,8 @@ Public Class clsProject
         If Not IsNothing(Devices) Then
             For i As Integer = 0 To Devices.Length - 1
                 If Devices(i).Path.Name = Device.Path.IOLink Then
-                    Dim Pred As String = Right("000" & CStr(Devices(i).Config.Port), 4)
-                    Return Pred
+                    Dim port As String = Right("000" & CStr(Devices(i).Config.Port), 4)
+                    Return port
                 End If
             Next
         End If
