@@ -77,7 +77,7 @@ Public Class TopTests
         Dim M As IOLDT_M.Master_Interface = Q.GetMaster(Q.GetMasterKey(0))
         Assert.Equal(P.GetMaster(Id).GetNbOfPorts, M.GetNbOfPorts)
         Dim Back As IOLDT_M.Master_Interface.clsIOL_Master_Port = M.IOL_Master_Port_byRow(1)
-        Assert.Equal({888, 4711}, {CInt(Back.ConfiguredVendorID), CInt(Back.ConfiguredDeviceID)})
+        Assert.Equal({888, 4711}, {Back.ConfiguredVendorID, Back.ConfiguredDeviceID})
         Assert.Equal(IOLDT_CI.CI.eInspectionLevel.IDENTICAL, Back.InspectionLevel)
     End Sub
 
