@@ -21,7 +21,7 @@ Public Class CiUdpTests
             Dim m As CI_LLI.clsMasterDiscoveryGet = Assert.Single(list.MasterDiscoveryGet)
             Assert.Equal({"127.0.0.2", "0x7FFF", "0x000042", "1.3.0"}, {m.IPAddress, m.VendorID, m.DeviceID, m.Version})
 
-            Dim udp As New IOLDT_CIUDP.clsCI_UDP(m.IPAddress, CType(Lli.Value, CI_LLI), "V3")
+            Dim udp As New IOLDT_CIUDP.clsCI_UDP(m.IPAddress, Lli.Value, "V3")
             Dim answers As New Concurrent.BlockingCollection(Of String)
             Dim Answer = Function() As String
                              Dim a As String = Nothing
@@ -43,7 +43,7 @@ Public Class CiUdpTests
 
     <Fact>
     Public Sub Connect_NoMasterAtTheAddress_TimesOut()
-        Dim udp As New IOLDT_CIUDP.clsCI_UDP("127.0.0.3", CType(Lli.Value, CI_LLI), "V3")
+        Dim udp As New IOLDT_CIUDP.clsCI_UDP("127.0.0.3", Lli.Value, "V3")
         Dim result As New Concurrent.BlockingCollection(Of CI.eError)
         udp.IOL_ConnectReq("127.0.0.3", 0, 3, Sub(ByRef e As CI.eError) result.Add(e), Sub(ByRef e As CI.eError) result.Add(e), Nothing)
         Dim err As CI.eError
