@@ -279,8 +279,7 @@ Partial Public Class clsUpDownload
     ''' as a read error. A transport error gives TimeOut, which moves on to the next variable.
     ''' </summary>
     Private Sub Upload1(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef data() As Byte, ByRef IOL_ErrorCode As UInt16, ByRef err As CI.eError)
-        Dim IVs As clsVariableInstanceValue = vD.VariableInstance(Index).Value
-        IVs.PutReadResult(subindex, err <> CI.eError.no_error Or IOL_ErrorCode <> 0, IOL_ErrorCode, data)
+        vD.VariableInstance(Index).Value.PutReadResult(subindex, err <> CI.eError.no_error Or IOL_ErrorCode <> 0, IOL_ErrorCode, data)
         SyncFlag = If(err = CI.eError.no_error, eErr.ok, eErr.TimeOut)
     End Sub
 
