@@ -95,8 +95,7 @@ Namespace Global.IOLDT_GUI
                 Grid.Rows.Add()
                 Dim Row As DataGridViewRow = Grid.Rows(r)
                 Row.Tag = P.id
-                Dim Modes As DataGridViewComboBoxCell = CType(Row.Cells(cMode), DataGridViewComboBoxCell)
-                Modes.Items.AddRange(PortModes(r))
+                CType(Row.Cells(cMode), DataGridViewComboBoxCell).Items.AddRange(PortModes(r))
                 ShowPort(Row, P)
             Next
             Filling = False
