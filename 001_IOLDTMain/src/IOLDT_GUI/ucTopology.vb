@@ -98,10 +98,9 @@ Namespace Global.IOLDT_GUI
             If Not FixedConfiguration AndAlso Not IsNothing(MCtg_BL.MasterTypes) Then
                 Dim Add As New ToolStripMenuItem(msg("TopologyAddMaster", "Add master"))
                 For Each MT As IOLDT_MC.clsMasterType In MCtg_BL.MasterTypes
-                    Dim T As IOLDT_MC.clsMasterType = MT
                     ' A comm-server master comes with its server's data, from a tool call or a project file.
                     If MT.FieldbusInterface.MasterToolCommunication.type = IOLDT_MC.clsMasterType.eMasterToolCommunicationType.CS Or MT.FieldbusInterface.type = IOLDT_C.modCommNetProfile.eFBCommNetProfile.CommNetProfileCCLINK Then Continue For
-                    Add.DropDownItems.Add(MT.GetDeviceName, Nothing, Sub() ChangeMaster(T.DeviceIdentity.vendorId, T.DeviceIdentity.deviceId, c_ParentId, Nothing, False))
+                    Add.DropDownItems.Add(MT.GetDeviceName, Nothing, Sub() ChangeMaster(MT.DeviceIdentity.vendorId, MT.DeviceIdentity.deviceId, c_ParentId, Nothing, False))
                 Next
                 CM.Items.Add(Add)
             End If
@@ -150,10 +149,9 @@ Namespace Global.IOLDT_GUI
             State.Visible = True
             State.Text = msg("TopologyScanning", "Scanning for masters ...")
             For Each L As IOLDT_CI.CI_LLI In LLIs
-                Dim ThisLLI As IOLDT_CI.CI_LLI = L
                 Threading.Tasks.Task.Run(Sub()
                                              Try
-                                                 ThisLLI.LLI_MasterDiscoveryGetReq(IOLDT_Main.modMain.Ini.ScanAddress, New IOLDT_CI.CI_LLI.clsMasterDiscoveryList, Sub(F) ScanCon(ThisLLI, F))
+                                                 L.LLI_MasterDiscoveryGetReq(IOLDT_Main.modMain.Ini.ScanAddress, New IOLDT_CI.CI_LLI.clsMasterDiscoveryList, Sub(F) ScanCon(L, F))
                                              Catch ex As Exception
                                                  WriteLog("Master scan: " & ex.Message, eWriteLog.withTimestamp)
                                              End Try
