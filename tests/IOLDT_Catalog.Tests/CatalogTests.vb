@@ -173,8 +173,7 @@ Public Class CatalogTests
             File.Copy(F, Path.Combine(Repo, Path.GetFileName(F)))
         Next
 
-        Dim Cat As New clsMasterCatalog(Repo, clsText.e_Language.de)
-        Dim BL As MasterCatalogBLInterface = Cat
+        Dim BL As MasterCatalogBLInterface = New clsMasterCatalog(Repo, clsText.e_Language.de)
         Assert.Equal(2, BL.MasterTypes.Length)
         Dim M As clsMasterType = BL.GetMasterType("0x7FFF", "0x000042")
         Assert.Same(M, BL.GetMasterType("M_0"))

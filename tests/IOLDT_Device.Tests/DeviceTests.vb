@@ -122,8 +122,7 @@ Public Class DeviceTests
 
     <Fact>
     Public Sub Values_OfEachSimpleType_EncodeToDeviceBytesAndBack()
-        Dim Cat As clsDeviceCatalog = TypesCatalog()
-        Dim BL As DeviceCatalogBLInterface = Cat
+        Dim BL As DeviceCatalogBLInterface = TypesCatalog()
         Dim D As New clsDevice(BL.DeviceType(888US, 4712UI, IOLDT_IODI.iIODI.eIOLRevision.V11), Nothing, 0, Nothing, Device_Interface.eUserRole.SpecialistRole, "en", Nothing, BL.StdEventCollection, BL.StdErrorCollection)
         ' index, value, device bytes, the value read back from those bytes
         Dim Rows = {(70, "true", {&HFF}, "true"), (71, "1.5", {&H3F, &HC0, 0, 0}, "1.5"), (72, "AB", {&H41, &H42, 0, 0}, "AB" & vbNullChar & vbNullChar),
