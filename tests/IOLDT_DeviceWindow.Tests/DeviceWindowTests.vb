@@ -185,8 +185,7 @@ Public Class DeviceWindowTests
         Dim D As IOLDT_D.Device_Interface = Nothing
         Dim F As IOLDT_Main.frmDevice = OpenDeviceWindow(2, D)
         Try
-            Dim Page As Control = Panel(F).Controls.Find("DeviceGUI", True).Single
-            Dim UC As Control = Page.Controls(0)
+            Dim UC As Control = Panel(F).Controls.Find("DeviceGUI", True).Single.Controls(0)
             Assert.Equal("ucExample", UC.GetType.Name)
             Assert.Equal("V_Setpoint = 100 (initial)", UC.Controls("Value").Text)
             Row(Grid(F, "Parameter"), "Setpoint").Cells(1).Value = "250"
