@@ -60,7 +60,7 @@ Public Class Steps
         Using S As New StandIn("--udp", Addr)
             Dim Item As ListViewItem = Scan(1)(0)
             Assert.Equal({Addr, "IOLDT UDP Master 4 Port"}, UI(Function() {Item.SubItems(1).Text, Item.SubItems(5).Text}))
-            Dim M As IOLDT_M.Master_Interface = AddScannedMaster()
+            AddScannedMaster()
             Dim FileName As String = Path.Combine(IOLDT_C.modCommon.PathUserData, "Plant.xml")
             Project.FileName = FileName
             UI(Function() Project.Save(Nothing, False, False, ""))
@@ -105,8 +105,7 @@ Public Class Steps
     ''' The master panel of the master window the main window opened when the master was added.
     ''' </summary>
     Private Shared Function MasterPanel() As Control
-        Dim F As Form = OpenForm("frmMaster")
-        Return CType(Member(F, "UcMaster1"), Control)
+        Return CType(Member(OpenForm("frmMaster"), "UcMaster1"), Control)
     End Function
 
     Private Shared Function MasterState(ByVal U As Control) As String
