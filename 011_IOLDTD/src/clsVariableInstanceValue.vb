@@ -323,7 +323,7 @@ Partial Public Class clsVariableInstanceValue
         Dim data() As Byte = GetBitStringFromBytes(bytes, CInt(vVar.Datatype.RecordItem(i).bitOffset), vInstanceItemValue(i + 1).GetBitLength)
         If IsNothing(data) Then
             vInstanceItemValue(i + 1).State = e_VariableState.readerror
-            vInstanceItemValue(i + 1).Err = &H8034
+            vInstanceItemValue(i + 1).Err = IOLDT_CI.CI.eIOL_Error.AL_VAL_LENUNDRUN
         Else
             vInstanceItemValue(i + 1).PutBytes(data)
         End If
