@@ -252,6 +252,6 @@ Public Class clsFloat32
     ''' This is always 32, whatever vDT.bitLength says.
     ''' </summary>
     Public Function GetBitLength() As Integer Implements Datatype_Interface.GetBitLength
-        Return CInt(32)
+        Return 32
     End Function
 End Class
