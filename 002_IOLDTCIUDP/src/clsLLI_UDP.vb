@@ -285,7 +285,7 @@ Public Class clsLLI_UDP
         For i As Integer = ixNew To IOLMaster.MasterDiscoveryGet.Length - 2
             For j As Integer = (i + 1) To IOLMaster.MasterDiscoveryGet.Length - 1
                 If IOLMaster.MasterDiscoveryGet(j).IPAddress = IOLMaster.MasterDiscoveryGet(i).IPAddress Then
-                    MsgBox(msg("SameIPAddress", "Same IP address is used by multiple IO-Link masters. Please solve this problem first.") & vbCrLf & "IP: " & IOLMaster.MasterDiscoveryGet(i).IPAddress & " MAC: " & IOLMaster.MasterDiscoveryGet(i).MACAddress & " | IP: " & IOLMaster.MasterDiscoveryGet(j).IPAddress & " MAC: " & IOLMaster.MasterDiscoveryGet(j).MACAddress, CType(MsgBoxStyle.Critical, MsgBoxStyle), cTitel)
+                    MsgBox(msg("SameIPAddress", "Same IP address is used by multiple IO-Link masters. Please solve this problem first.") & vbCrLf & "IP: " & IOLMaster.MasterDiscoveryGet(i).IPAddress & " MAC: " & IOLMaster.MasterDiscoveryGet(i).MACAddress & " | IP: " & IOLMaster.MasterDiscoveryGet(j).IPAddress & " MAC: " & IOLMaster.MasterDiscoveryGet(j).MACAddress, MsgBoxStyle.Critical, cTitel)
                     IOLMaster.MasterDiscoveryGet(i).multipleIP = True
                     IOLMaster.MasterDiscoveryGet(j).multipleIP = True
                 End If
@@ -391,7 +391,7 @@ Public Class clsLLI_UDP
             m_Client.Send(Data, Data.Length, RemoteIpEndPoint)
             DebugPrint("Send", Data)
         Catch ex As System.Exception
-            MsgBox(ex.Message, CType(MsgBoxStyle.Critical, MsgBoxStyle), cTitel)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, cTitel)
         End Try
 
     End Function
