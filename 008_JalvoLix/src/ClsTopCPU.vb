@@ -75,7 +75,7 @@ Public Class ClsTopCPU
 	Public Sub GoOffline()
 		Dim Subnet As KeyValuePair(Of String, ClsTopSubnet)
 		For Each Subnet In Subnets
-			DirectCast(Subnet.Value, ClsTopSubnet).GoOffline()
+			Subnet.Value.GoOffline()
 		Next
 	End Sub
 End Class
