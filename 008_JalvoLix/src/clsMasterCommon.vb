@@ -219,7 +219,7 @@ Public Class clsMasterCommon
         Dim iodd As New clsIODD
         ' The only thing passed on is whether the read of &H10 returned data. A failure here ends
         ' the generic path with Nothing.
-        If iodd.ReadIODDGenericDevice(CBool(Not IsNothing(bArr))) <> clsErr.Code.ok Then
+        If iodd.ReadIODDGenericDevice(Not IsNothing(bArr)) <> clsErr.Code.ok Then
             MsgBox("System Error: IO-Link generic device ressources are corrupt", MsgBoxStyle.Critical)
             Return Nothing
         End If
