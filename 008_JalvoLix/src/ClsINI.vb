@@ -675,8 +675,8 @@ Public Class ClsIni
 
             REG_GUID = Registry.LocalMachine.OpenSubKey("Software\PROFIBUS International\TCI\Tools\" & DTini.REG_Tool_GUID, True)
         End If
-        REG_GUID.SetValue("PID-File", CStr(DTini.REG_Tool_PID))
-        REG_GUID.SetValue("AppPath", CStr(DTini.REG_Tool_EXE))
+        REG_GUID.SetValue("PID-File", DTini.REG_Tool_PID)
+        REG_GUID.SetValue("AppPath", DTini.REG_Tool_EXE)
         REG_GUID.Close()
 
 
@@ -972,11 +972,11 @@ Public Class ClsIni
         For k = 0 To DevList.Length - 1
             RegKey = Registry.LocalMachine.OpenSubKey("Software\ELNERO Net Series\Devices\" & DevList(k), True)
             If RegKey.GetValue("ELNERODeviceName") = DevName Then
-                RegKey.SetValue("BoardInstalled", CType(3, Int32))
-                RegKey.SetValue("HostAddress", CStr(IP))
-                RegKey.SetValue("SendTimeout_ms", CType(20000, Int32))
-                RegKey.SetValue("ELNERODeviceName", CStr(DevName))
-                RegKey.SetValue("ELNERODeviceType", CType(5, Int32))
+                RegKey.SetValue("BoardInstalled", 3)
+                RegKey.SetValue("HostAddress", IP)
+                RegKey.SetValue("SendTimeout_ms", 20000)
+                RegKey.SetValue("ELNERODeviceName", DevName)
+                RegKey.SetValue("ELNERODeviceType", 5)
                 RegKey.Close()
 
                 Return True
@@ -1001,11 +1001,11 @@ Public Class ClsIni
             RegKey = Registry.LocalMachine.OpenSubKey("Software\ELNERO Net Series\Devices\Device" & CStr(k), True)
         End If
 
-        RegKey.SetValue("BoardInstalled", CType(3, Int32))
-        RegKey.SetValue("HostAddress", CStr(IP))
-        RegKey.SetValue("SendTimeout_ms", CType(20000, Int32))
-        RegKey.SetValue("ELNERODeviceName", CStr(DevName))
-        RegKey.SetValue("ELNERODeviceType", CType(5, Int32))
+        RegKey.SetValue("BoardInstalled", 3)
+        RegKey.SetValue("HostAddress", IP)
+        RegKey.SetValue("SendTimeout_ms", 20000)
+        RegKey.SetValue("ELNERODeviceName", DevName)
+        RegKey.SetValue("ELNERODeviceType", 5)
         RegKey.Close()
 
         Return FNL_Create
