@@ -51,8 +51,8 @@ Public Class clsGetMasterConfig_ELNERO
 		'Für jede Hardware ein Port (die Slotzuordnung aus GSD wird gleich übernommen)
 		For i = 0 To DeviceItem.ModuleItem.Length - 1
 			' Slots are 1-based and ports 0-based. Slots outside 1..nbOfPorts are ignored.
-			If CInt(DeviceItem.ModuleItem(i).Slot) >= 1 And CInt(DeviceItem.ModuleItem(i).Slot) <= nbOfPorts Then
-				With Master.IOL_Master_Port(CInt(DeviceItem.ModuleItem(i).Slot) - 1)
+			If DeviceItem.ModuleItem(i).Slot >= 1 And DeviceItem.ModuleItem(i).Slot <= nbOfPorts Then
+				With Master.IOL_Master_Port(DeviceItem.ModuleItem(i).Slot - 1)
 					' Exact, case-sensitive string compare. An unknown ident number leaves the
 					' port Not_Configured.
 					Select Case DeviceItem.ModuleItem(i).IdentNumber
@@ -63,15 +63,15 @@ Public Class clsGetMasterConfig_ELNERO
 							.PortMode = IOLDT_CI.CI.eConfiguredMode.Comm_Error
 							.PortModeDetails = IOLDT_CI.CI.eConfiguredModeDetails.Comm_Error_No_Details
 						Case Is = "0x00000202"
-							SetPort(2, Master.IOL_Master_Port(CInt(DeviceItem.ModuleItem(i).Slot) - 1), DeviceItem.ModuleItem(i).RecordDataObject)
+							SetPort(2, Master.IOL_Master_Port(DeviceItem.ModuleItem(i).Slot - 1), DeviceItem.ModuleItem(i).RecordDataObject)
 						Case Is = "0x00000404"
-							SetPort(4, Master.IOL_Master_Port(CInt(DeviceItem.ModuleItem(i).Slot) - 1), DeviceItem.ModuleItem(i).RecordDataObject)
+							SetPort(4, Master.IOL_Master_Port(DeviceItem.ModuleItem(i).Slot - 1), DeviceItem.ModuleItem(i).RecordDataObject)
 						Case Is = "0x00000808"
-							SetPort(8, Master.IOL_Master_Port(CInt(DeviceItem.ModuleItem(i).Slot) - 1), DeviceItem.ModuleItem(i).RecordDataObject)
+							SetPort(8, Master.IOL_Master_Port(DeviceItem.ModuleItem(i).Slot - 1), DeviceItem.ModuleItem(i).RecordDataObject)
 						Case Is = "0x00001010"
-							SetPort(16, Master.IOL_Master_Port(CInt(DeviceItem.ModuleItem(i).Slot) - 1), DeviceItem.ModuleItem(i).RecordDataObject)
+							SetPort(16, Master.IOL_Master_Port(DeviceItem.ModuleItem(i).Slot - 1), DeviceItem.ModuleItem(i).RecordDataObject)
 						Case Is = "0x00002020"
-							SetPort(32, Master.IOL_Master_Port(CInt(DeviceItem.ModuleItem(i).Slot) - 1), DeviceItem.ModuleItem(i).RecordDataObject)
+							SetPort(32, Master.IOL_Master_Port(DeviceItem.ModuleItem(i).Slot - 1), DeviceItem.ModuleItem(i).RecordDataObject)
 						Case Else
 					End Select
 				End With
