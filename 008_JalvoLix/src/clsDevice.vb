@@ -1104,7 +1104,7 @@ Public Class clsDevice
                         ' Only instance values are restored; device values stay untouched. The
                         ' subindex attribute must be an integer for CInt. Ids not in vVariables
                         ' are ignored by the setter.
-                        VariableValue(varId, CInt(subindex), False) = CStr(value)
+                        VariableValue(varId, CInt(subindex), False) = value
                     Next
                 Case "ArrayT"
                     rItemPath = tPath & "\ArrayElements\ArrayElement"
@@ -1112,7 +1112,7 @@ Public Class clsDevice
                     For i = 0 To itemCount - 1
                         subindex = xLib.XmlGetValue(sProject, rItemPath & "(" & i & ")", "subindex")
                         value = xLib.XmlGetValue(sProject, rItemPath & "(" & i & ")", "value")
-                        VariableValue(varId, CInt(subindex), False) = CStr(value)
+                        VariableValue(varId, CInt(subindex), False) = value
                     Next
                 ' Process-data entries carry no value in the file, and entries without a type are
                 ' skipped as well.
@@ -1122,7 +1122,7 @@ Public Class clsDevice
                 Case Else
                     ' simple variable
                     varValue = xLib.XmlGetValue(sProject, tPath, "value")
-                    VariableValue(varId, 0, False) = CStr(varValue)
+                    VariableValue(varId, 0, False) = varValue
             End Select
             '
         Next
