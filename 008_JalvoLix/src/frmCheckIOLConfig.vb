@@ -41,12 +41,12 @@ Public Class frmCheckIOLConfig
                 .Item(1, tmp).Value = IOLP(X).Pin4.IOLtext
                 If DevFromCtg(X).CatalogInfo.ProductName = "" Then
                     If DevFromCtg(X).CatalogInfo.VendorId <> "" Then
-                        Dim vid_str As String = CStr(DevFromCtg(X).CatalogInfo.VendorId)
+                        Dim vid_str As String = DevFromCtg(X).CatalogInfo.VendorId
                         ' Pads to four hex digits, e.g. 42 becomes 0x002A. The device id below
                         ' gets six, e.g. 255 becomes 0x0000FF.
                         vid_str = "0x" & Strings.Right("000" & Hex(vid_str), 4)
 
-                        Dim id_str As String = CStr(DevFromCtg(X).CatalogInfo.DeviceId)
+                        Dim id_str As String = DevFromCtg(X).CatalogInfo.DeviceId
                         id_str = "0x" & Strings.Right("00000" & Hex(id_str), 6)
 
                         ' Only a valid but uncatalogued device sets Fehler and so shows the adopt
