@@ -254,8 +254,8 @@ Public Class ClsLLI_USB_COMPORT
                     availBytes = ComPort.BytesToRead
                     ' DtrEnable is written back unchanged; any exception from this block ends the
                     ' loop as a receive failure.
-                    Dim pppp As Boolean = ComPort.DtrEnable
-                    ComPort.DtrEnable = pppp
+                    Dim dtr As Boolean = ComPort.DtrEnable
+                    ComPort.DtrEnable = dtr
                 Catch ex As Exception
                     ' --- if an exception occured, we leave the Thread
                     Mut.ReleaseMutex()  '   jetzt wieder senden erlauben
@@ -336,15 +336,15 @@ Public Class ClsLLI_USB_COMPORT
                             Mut.ReleaseMutex()  '   jetzt wieder senden erlauben
                             ' A fresh array of exactly Length bytes, since ReceiveBuffer is reused
                             ' and may be longer; the callback runs on this receive thread.
-                            Dim test2(myUSBPort.Length - 1) As Byte     ' Alle angeforderten (bzw. vorhandenen) Bytes.
+                            Dim received(myUSBPort.Length - 1) As Byte     ' Alle angeforderten (bzw. vorhandenen) Bytes.
 
                             ' --- Msg Received
-                            System.Array.ConstrainedCopy(myUSBPort.ReceiveBuffer, 0, test2, 0, myUSBPort.Length)
+                            System.Array.ConstrainedCopy(myUSBPort.ReceiveBuffer, 0, received, 0, myUSBPort.Length)
 
-                            LogUsbMsg_Data(test2, "USB Receive")
+                            LogUsbMsg_Data(received, "USB Receive")
 
                             ' --- Leave The Device Event with the received Bytes 
-                            Call myUSBPort.ReceiveBlock(myUSBPort.CommRef, test2, 0)
+                            Call myUSBPort.ReceiveBlock(myUSBPort.CommRef, received, 0)
 
                         Else
                             ' The header stays in ReceiveBuffer; the next pass waits only for the
@@ -368,15 +368,15 @@ Public Class ClsLLI_USB_COMPORT
 
                     myUSBPort.UpdateData = False
 
-                    Dim test2(myUSBPort.Length - 1) As Byte     ' Alle angeforderten (bzw. vorhandenen) Bytes.
+                    Dim received(myUSBPort.Length - 1) As Byte     ' Alle angeforderten (bzw. vorhandenen) Bytes.
 
                     ' --- Msg Received
-                    System.Array.ConstrainedCopy(myUSBPort.ReceiveBuffer, 0, test2, 0, myUSBPort.Length)
+                    System.Array.ConstrainedCopy(myUSBPort.ReceiveBuffer, 0, received, 0, myUSBPort.Length)
 
-                    LogUsbMsg_Data(test2, "USB Receive")
+                    LogUsbMsg_Data(received, "USB Receive")
 
                     ' --- Leave The Device Event with the received Bytes 
-                    Call myUSBPort.ReceiveBlock(myUSBPort.CommRef, test2, 0)
+                    Call myUSBPort.ReceiveBlock(myUSBPort.CommRef, received, 0)
                 Else
                     myUSBPort.UpdateData = True
                 End If

@@ -1573,11 +1573,11 @@ Public Class clsIODD
     ''' Marks the variable that a condition refers to. It sets _IsCondition and collects each
     ''' distinct nonzero subindex in _ConditionSubindex. The lookup tries
     ''' VariableCollection.Variable first, then DirectParameterOverlay, then StdVariableRef. It
-    ''' stops as soon as one of them takes the condition (k = True). The variable collections must
+    ''' stops as soon as one of them takes the condition (taken = True). The variable collections must
     ''' already be read when this runs.
     ''' </summary>
     Private Function ReadIODDCondition(ByRef sIODD As String, Path As String, ByRef Condition As s_Condition) As Boolean
-        Dim k As Boolean
+        Dim taken As Boolean
         Dim sPath As String = Path & "\Condition"
         Condition.variableId = xLib.XmlGetValue(sIODD, sPath, "variableId")
         Condition.subindex = Val(xLib.XmlGetValue(sIODD, sPath, "subindex"))
@@ -1585,7 +1585,7 @@ Public Class clsIODD
         ' Without a variableId there is no variable to mark.
         If IsNothing(Condition.variableId) Then Return True
 
-        k = False
+        taken = False
         If Not IsNothing(ProfileBody.DeviceFunction.VariableCollection.Variable) Then
             For s = 0 To ProfileBody.DeviceFunction.VariableCollection.Variable.Length - 1
                 If ProfileBody.DeviceFunction.VariableCollection.Variable(s).id = Condition.variableId Then
@@ -1595,28 +1595,28 @@ Public Class clsIODD
                     ' ReadIODDMenuRefs and once by ReadIODDMenuRefs1. A subindex already in the
                     ' list must therefore not be added again.
                     For Each si As Integer In ProfileBody.DeviceFunction.VariableCollection.Variable(s)._ConditionSubindex
-                        If si = Condition.subindex Then k = True
+                        If si = Condition.subindex Then taken = True
                     Next
                     ' Subindex 0 is never stored in the list; it only sets _IsCondition. For
                     ' example, conditions on subindex 2, 2 and 0 leave _ConditionSubindex = {2}.
-                    If Not k And Condition.subindex > 0 Then
+                    If Not taken And Condition.subindex > 0 Then
                         ' ReDim Preserve to the old Length keeps every entry and adds one slot at
                         ' the end, which the next line fills.
                         ReDim Preserve ProfileBody.DeviceFunction.VariableCollection.Variable(s)._ConditionSubindex(ProfileBody.DeviceFunction.VariableCollection.Variable(s)._ConditionSubindex.Length)
                         ProfileBody.DeviceFunction.VariableCollection.Variable(s)._ConditionSubindex(ProfileBody.DeviceFunction.VariableCollection.Variable(s)._ConditionSubindex.Length - 1) = Condition.subindex
-                        k = True
+                        taken = True
                         Exit For
                     End If
-                    If Not k And Condition.subindex = 0 Then
+                    If Not taken And Condition.subindex = 0 Then
                         ProfileBody.DeviceFunction.VariableCollection.Variable(s)._IsCondition = True
-                        k = True
+                        taken = True
                     End If
                 End If
             Next s
         End If
 
         ' Only reached when no entry in Variable took the condition.
-        If Not k Then
+        If Not taken Then
             With ProfileBody.DeviceFunction.VariableCollection.DirectParameterOverlay
                 If Not IsNothing(ProfileBody.DeviceFunction.VariableCollection.DirectParameterOverlay) Then
                     If .id = Condition.variableId Then
@@ -1624,12 +1624,12 @@ Public Class clsIODD
 
                         If IsNothing(._ConditionSubindex) Then ._ConditionSubindex = {}
                         For Each si As Integer In ._ConditionSubindex
-                            If si = Condition.subindex Then k = True
+                            If si = Condition.subindex Then taken = True
                         Next
-                        If Not k And Condition.subindex > 0 Then
+                        If Not taken And Condition.subindex > 0 Then
                             ReDim Preserve ._ConditionSubindex(._ConditionSubindex.Length)
                             ._ConditionSubindex(._ConditionSubindex.Length - 1) = Condition.subindex
-                            k = True
+                            taken = True
                         End If
                     End If
                 End If
@@ -1637,23 +1637,23 @@ Public Class clsIODD
         End If
 
         ' Last place tried: a standard variable reference with the same id.
-        If Not k Then
+        If Not taken Then
             For s = 0 To ProfileBody.DeviceFunction.VariableCollection.StdVariableRef.Length - 1
                 If ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s).id = Condition.variableId Then
                     ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._IsCondition = True
                     If IsNothing(ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._ConditionSubindex) Then ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._ConditionSubindex = {}
                     For Each si As Integer In ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._ConditionSubindex
-                        If si = Condition.subindex Then k = True
+                        If si = Condition.subindex Then taken = True
                     Next
-                    If Not k And Condition.subindex > 0 Then
+                    If Not taken And Condition.subindex > 0 Then
                         ReDim Preserve ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._ConditionSubindex(ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._ConditionSubindex.Length)
                         ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._ConditionSubindex(ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._ConditionSubindex.Length - 1) = Condition.subindex
-                        k = True
+                        taken = True
                         Exit For
                     End If
-                    If Not k And Condition.subindex = 0 Then
+                    If Not taken And Condition.subindex = 0 Then
                         ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._IsCondition = True
-                        k = True
+                        taken = True
                     End If
                 End If
             Next s
@@ -1807,7 +1807,7 @@ Public Class clsIODD
             UIRef(ss).variableId = xLib.XmlGetValue(sIODD, sPath, "variableId")
             UIRef(ss).Zeile = 0
             UIRef(ss).Spalte = 0
-            Dim AA As String
+            Dim lineColumn As String
             If InStr(sPath, "MenuCollection") > 0 Then
                 ' XPath positions start at 1, while the indexes in the path start at 0. For
                 ' "...Menu(2)\VariableRef(0)", Val reads 2 from the text after "Menu(" and stops
@@ -1820,37 +1820,37 @@ Public Class clsIODD
                     ' In V1.0 files buttonValue is looked up as an attribute of VariableRef. In
                     ' later files the XPath selects the Button child that carries it.
                     If IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.V10 Then
-                        AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+                        lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                           "]/iodd:VariableRef[@variableId=""" & UIRef(ss).variableId & """]",
                                           "buttonValue", UIRef(ss).buttonValue, "")
                     Else
-                        AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+                        lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                           "]/iodd:VariableRef[@variableId=""" & UIRef(ss).variableId & """]" &
                                           "/iodd:Button[@buttonValue=""" & UIRef(ss).buttonValue & """]", "", "", "")
                     End If
                 Else
                     If UIRef(ss).unitCode <> "" Then
-                        AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+                        lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                           "]/iodd:VariableRef[@variableId=""" & UIRef(ss).variableId & """]",
                                           "unitCode", UIRef(ss).unitCode, "")
                     Else
-                        AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+                        lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                           "]/iodd:VariableRef[@variableId=""" & UIRef(ss).variableId & """]", "", "", "")
                     End If
                 End If
                 ' Zeile is read from the sixth character of GLC's result onward. Spalte is read
                 ' from the number that follows "column" plus one more character. Val stops at the
                 ' first character that is not part of a number, so any text after it is ignored.
-                UIRef(ss).Zeile = Val(Mid(AA, 6))
-                UIRef(ss).Spalte = Val(Mid(AA, InStr(AA, "column") + 7))
+                UIRef(ss).Zeile = Val(Mid(lineColumn, 6))
+                UIRef(ss).Spalte = Val(Mid(lineColumn, InStr(lineColumn, "column") + 7))
             Else
                 ' Any path outside MenuCollection is treated as an event path. The 0-based number
                 ' after "Event(" becomes the 1-based XPath position, the same way as for menus.
                 Dim ii As Integer = CInt(Val(Mid(sPath, InStr(sPath, "Event(") + 6))) + 1
-                AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:EventCollection/iodd:Event[" & ii &
+                lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:EventCollection/iodd:Event[" & ii &
                                      "]/iodd:VariableRef[@variableId=""" & UIRef(ss).variableId & """]", "", "", "")
-                UIRef(ss).Zeile = Val(Mid(AA, 6))
-                UIRef(ss).Spalte = Val(Mid(AA, InStr(AA, "column") + 7))
+                UIRef(ss).Zeile = Val(Mid(lineColumn, 6))
+                UIRef(ss).Spalte = Val(Mid(lineColumn, InStr(lineColumn, "column") + 7))
             End If
         Next i
         Return True
@@ -1879,33 +1879,33 @@ Public Class clsIODD
             UIRef(ss).subindex = Val(xLib.XmlGetValue(sIODD, sPath, "subindex"))
             UIRef(ss).Zeile = 0
             UIRef(ss).Spalte = 0
-            Dim AA As String
+            Dim lineColumn As String
             If InStr(sPath, "MenuCollection") > 0 Then
                 Dim ii As Integer = CInt(Val(Mid(sPath, InStr(sPath, "Menu(") + 5))) + 1
                 If UIRef(ss).buttonValue <> "" Then
                     ' Record item refs are matched on variableId and subindex together, because
                     ' one variable can be referenced once per subindex.
-                    AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+                    lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                             "]/iodd:RecordItemRef[@variableId=""" & UIRef(ss).variableId & """and @subindex=""" & UIRef(ss).subindex & """]",
                                             "buttonValue", UIRef(ss).buttonValue, "")
                 Else
                     If UIRef(ss).unitCode <> "" Then
-                        AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+                        lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                           "]/iodd:RecordItemRef[@variableId=""" & UIRef(ss).variableId & """and @subindex=""" & UIRef(ss).subindex & """]",
                                           "unitCode", UIRef(ss).unitCode, "")
                     Else
-                        AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+                        lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                                           "]/iodd:RecordItemRef[@variableId=""" & UIRef(ss).variableId & """and @subindex=""" & UIRef(ss).subindex & """]", "", "", "")
                     End If
                 End If
-                UIRef(ss).Zeile = Val(Mid(AA, 6))
-                UIRef(ss).Spalte = Val(Mid(AA, InStr(AA, "column") + 7))
+                UIRef(ss).Zeile = Val(Mid(lineColumn, 6))
+                UIRef(ss).Spalte = Val(Mid(lineColumn, InStr(lineColumn, "column") + 7))
             Else
                 Dim ii As Integer = CInt(Val(Mid(sPath, InStr(sPath, "Event(") + 6))) + 1
-                AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:EventCollection/iodd:Event[" & ii &
+                lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:EventCollection/iodd:Event[" & ii &
                                 "]/iodd:RecordItemRef[@variableId=""" & UIRef(ss).variableId & """and @subindex=""" & UIRef(ss).subindex & """]", "", "", "")
-                UIRef(ss).Zeile = Val(Mid(AA, 6))
-                UIRef(ss).Spalte = Val(Mid(AA, InStr(AA, "column") + 7))
+                UIRef(ss).Zeile = Val(Mid(lineColumn, 6))
+                UIRef(ss).Spalte = Val(Mid(lineColumn, InStr(lineColumn, "column") + 7))
             End If
         Next i
         Return True
@@ -1927,14 +1927,14 @@ Public Class clsIODD
             ReadIODDCondition(sIODD, sPath, UIRef(ss).Condition)
             UIRef(ss).Zeile = 0
             UIRef(ss).Spalte = 0
-            Dim AA As String
+            Dim lineColumn As String
             ' MenuRefs are only read under menus, so "Menu(" is always present. Its first hit is
             ' the menu index, because "MenuCollection" and "MenuRef(" do not contain "Menu(".
             Dim ii As Integer = CInt(Val(Mid(sPath, InStr(sPath, "Menu(") + 5))) + 1
-            AA = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
+            lineColumn = xLib.GLC(sIODD, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[" & ii &
                       "]/iodd:MenuRef[@menuId=""" & UIRef(ss).menuId & """]", "", "", "")
-            UIRef(ss).Zeile = Val(Mid(AA, 6))
-            UIRef(ss).Spalte = Val(Mid(AA, InStr(AA, "column") + 7))
+            UIRef(ss).Zeile = Val(Mid(lineColumn, 6))
+            UIRef(ss).Spalte = Val(Mid(lineColumn, InStr(lineColumn, "column") + 7))
         Next i
         Return True
     End Function
@@ -2004,29 +2004,29 @@ Public Class clsIODD
         Dim ii As Integer
         ' Expects ReadIODD to have filled ExternalTextCollection.Language first; new languages are
         ' appended after the existing ones.
-        Dim bb As Integer = Aggregate ee In ExternalTextCollection.Language Into Count()
+        Dim nextLanguage As Integer = Aggregate ee In ExternalTextCollection.Language Into Count()
         For i = 1 To iVC
             Path = "ExternalTextDocument\Language(" & i - 1 & ")"
             ' IsDefined compares the exact member name, including case. An unknown language ends
             ' the read with WrongValue, and languages appended before it stay in the collection.
             If [Enum].IsDefined(GetType(e_Language), xLib.XmlGetValue(sIODD, Path, "xml:lang")) Then
-                ReDim Preserve ExternalTextCollection.Language(bb)
-                ExternalTextCollection.Language(bb).xmllang = [Enum].Parse(GetType(e_Language), xLib.XmlGetValue(sIODD, Path, "xml:lang"))
+                ReDim Preserve ExternalTextCollection.Language(nextLanguage)
+                ExternalTextCollection.Language(nextLanguage).xmllang = [Enum].Parse(GetType(e_Language), xLib.XmlGetValue(sIODD, Path, "xml:lang"))
                 Path = "ExternalTextDocument\Language(" & i - 1 & ")\Text"
                 ii = xLib.XmlGetNumberOfElements(sIODD, Path)
                 ' Only Text entries are taken from an external document; TextRedefine is not read
                 ' here.
                 For j = 0 To ii - 1
-                    ReDim Preserve ExternalTextCollection.Language(bb).Text(j)
+                    ReDim Preserve ExternalTextCollection.Language(nextLanguage).Text(j)
                     Path = "ExternalTextDocument\Language(" & i - 1 & ")\Text(" & j & ")"
-                    Dim ss As Integer = bb
+                    Dim ss As Integer = nextLanguage
                     Dim ss1 As Integer = j
                     ExternalTextCollection.Language(ss).Text(ss1).id = xLib.XmlGetValue(sIODD, Path, "id")
                     ExternalTextCollection.Language(ss).Text(ss1).value = xLib.XmlGetValue(sIODD, Path, "value")
                 Next j
-                ' bb only advances after a language has been stored, so the next language goes
+                ' nextLanguage only advances after a language has been stored, so the next language goes
                 ' into the following slot.
-                bb = bb + 1
+                nextLanguage = nextLanguage + 1
             Else
                 Return clsErr.Code.WrongValue
             End If
