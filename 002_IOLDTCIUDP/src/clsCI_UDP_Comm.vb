@@ -823,7 +823,7 @@ Public Class clsCI_UDP_Comm
     Public Function IOL_SetPortConfigReq(Port As UInteger, ByRef PC As IOLDT_CI.CI.clsPortConfig, d As IOLDT_CI.CI.IOL_SetPortConfigCon) As IOLDT_CI.CI.eError
         d_IOL_SetPortConfigCon = d
         Dim Command(36) As Byte
-        Command(0) = 37 : Command(2) = 2 : Command(3) = &HF : Command(4) = CByte(Port)
+        Command(0) = 37 : Command(2) = IOLDT_CI.CI.eTelType.e2 : Command(3) = IOLDT_CI.CI.eCommCommand.SETPORTCONFIG : Command(4) = CByte(Port)
         Command(6) = PC.ModeDetails
         Command(7) = CByte(PC.ConfiguredMode)
         Command(8) = CByte(PC.ConfiguredRevisionId)
@@ -845,7 +845,7 @@ Public Class clsCI_UDP_Comm
     Public Function IOL_SetCommandReq(Port As UInteger, Command As IOLDT_CI.CI.eCommand, CycleTime As UInteger, d As IOLDT_CI.CI.IOL_SetCommandCon) As IOLDT_CI.CI.eError
         d_IOL_SetCommandCon = d
         Dim Code As Byte = (New IOLDT_CI.CI.clsPortMode).GetCycleTimeCode(CInt(CycleTime))
-        Return PrepareRetry(New Byte() {7, 0, 2, &H1, CByte(Port), Code, CByte(Command)}, Port, cRetries)
+        Return PrepareRetry(New Byte() {7, 0, IOLDT_CI.CI.eTelType.e2, IOLDT_CI.CI.eCommCommand.SETCOMMAND, CByte(Port), Code, CByte(Command)}, Port, cRetries)
     End Function
 
     ''' <summary>
@@ -853,7 +853,7 @@ Public Class clsCI_UDP_Comm
     ''' </summary>
     Public Function IOL_DSCommandReq(Port As UInteger, DSCommand As IOLDT_CI.CI.eDSCommand, d As IOLDT_CI.CI.IOL_DSCommandCon) As IOLDT_CI.CI.eError
         D_IOL_DSCommandCon = d
-        Return PrepareRetry(New Byte() {6, 0, 2, &H15, CByte(Port), CByte(DSCommand)}, Port, cRetries)
+        Return PrepareRetry(New Byte() {6, 0, IOLDT_CI.CI.eTelType.e2, IOLDT_CI.CI.eCommCommand.DSCOMMAND, CByte(Port), CByte(DSCommand)}, Port, cRetries)
     End Function
 
     Public Function IOL_ReadProcessDataInputsReq(Port As UInteger, d As IOLDT_CI.CI.IOL_ReadProcessDataInputsCon) As IOLDT_CI.CI.eError
