@@ -11,6 +11,7 @@ Public Class clsContinue
 
    Public Sub New()
       TimerContinue.Interval = 1
+      TimerContinue.AutoReset = False
       TimerContinue.Enabled = False
    End Sub
 
@@ -23,8 +24,8 @@ Public Class clsContinue
    End Sub
 
    ''' <summary>
-   ''' Runs on a thread-pool thread, not the caller's. The timer stops first, so each CallContinue
-   ''' fires the callback once.
+   ''' Runs on a thread-pool thread, not the caller's. The timer ticks once (AutoReset off), so each
+   ''' CallContinue fires the callback once.
    ''' </summary>
    Private Sub TimerContinueTick(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles TimerContinue.Elapsed
       TimerContinue.Enabled = False
