@@ -314,6 +314,7 @@ Public Class frmDevice
                 End If
             Else
                 ' A reply that carries an error code is treated as a mismatch.
+                DeviceOk = False
                 TSComm.Image = My.Resources.Device_Comm_WrongDevice
                 TSComm.ToolTipText = "wrong device"
             End If
@@ -331,14 +332,14 @@ Public Class frmDevice
     End Sub
 
     Private Sub frmMDIChild_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        ' A running transfer keeps the form open. Dynamic reading and UcDevice1 are left
+        ' untouched in that case.
+        If TSProgressBar.Value > 0 Then e.Cancel = True : Exit Sub
         vD.MenuCollapseStates = UcDevice1.GetMenuCollapseStates
 
         ActivateDynamic(False)
         vD.Selected = False
         UcDevice1.Deactivate()
-        ' A running transfer keeps the form open. Dynamic reading and UcDevice1 are already
-        ' deactivated at this point.
-        If TSProgressBar.Value > 0 Then e.Cancel = True : Exit Sub
         ' About 440 ms (11 × 40 ms) of message pumping, so pending invoked callbacks run before
         ' frmMain drops the form.
         For i As Integer = 0 To 10
@@ -412,7 +413,7 @@ Public Class frmDevice
         If WrongDevice Then Exit Sub
 
         ' Outside operate and preoperate, the changes go to the database only after confirmation.
-        If Not (vD.DCI.IOL_GetCommState() = IOLDT_CI.CI.eDeviceConnected.operate) And Not (vD.DCI.IOL_GetCommState() = IOLDT_CI.CI.eDeviceConnected.preoperate) Then
+        If IsNothing(vD.DCI) OrElse (Not (vD.DCI.IOL_GetCommState() = IOLDT_CI.CI.eDeviceConnected.operate) And Not (vD.DCI.IOL_GetCommState() = IOLDT_CI.CI.eDeviceConnected.preoperate)) Then
             If MsgBox(msg("WriteBlockOffline", "Write changed values to data base?"), MsgBoxStyle.YesNo, cTitel) = MsgBoxResult.No Then Exit Sub
         End If
 
@@ -517,6 +518,8 @@ Public Class frmDevice
                 UcDevice1.RefreshValues()
                 CheckChangedValues()
                 If dynamic Then TimerDynamic.Enabled = True
+            Case Else
+                ActivateDynamic(False)
         End Select
     End Sub
 
