@@ -440,12 +440,14 @@ _Cont:  '       <--   goto target
 
         ' A call arriving during a send only queues its block and returns True; the running call
         ' sends it.
-        If Busy Then
-            Call SendQueue.Enqueue(Bytes)
-            Return True
-        End If
+        SyncLock SendQueue
+            If Busy Then
+                Call SendQueue.Enqueue(Bytes)
+                Return True
+            End If
 
-        Busy = True
+            Busy = True
+        End SyncLock
 
         Do
             LogUsbMsg_Data(arr, "USB Send")
@@ -494,9 +496,14 @@ _Cont:  '       <--   goto target
 
             End If
 
-            If SendQueue.Count = 0 Then Exit Do
+            SyncLock SendQueue
+                If SendQueue.Count = 0 Then
+                    Busy = False
+                    Return True
+                End If
 
-            arr = SendQueue.Dequeue()
+                arr = SendQueue.Dequeue()
+            End SyncLock
 
         Loop
 
