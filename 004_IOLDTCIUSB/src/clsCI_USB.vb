@@ -27,7 +27,7 @@ Public Class clsCI_USB
     Dim ServiceInWork As Boolean = False
 
     ''' <summary>
-    ''' Set only by Execute itself, just before it calls itself, to skip the second WaitOne.
+    ''' Set only by Execute itself, just before it calls itself, to undo the second WaitOne.
     ''' </summary>
     Dim ExeDummy As Boolean = False
     Sub New(ByVal pCommRef As String, ByVal pBaudrate As UInteger, ByRef pLLI As IOLDT_CI.CI_LLI, ByVal pProtocolRevision As String)
@@ -131,13 +131,14 @@ Public Class clsCI_USB
             Exit Sub
         End If
 
-        ' The recursive call from the dummy case arrives with Mut already held, so it must not
-        ' wait again. Exactly one ReleaseMutex has to run per acquisition, and
+        ' The recursive call from the dummy case arrives with Mut already held. Mutex is
+        ' reentrant, so its extra acquisition is released at once. Exactly one ReleaseMutex has
+        ' to run per acquisition, and
         ' System.Threading.Mutex must be released on the thread that acquired it.
-        If Not ExeDummy Then
-            Mut.WaitOne()
-        Else
+        Mut.WaitOne()
+        If ExeDummy Then
             ExeDummy = False
+            Mut.ReleaseMutex()
         End If
         ' When the queue is empty, Mut is still released below, so every call that acquired it
         ' also frees it.
@@ -146,6 +147,9 @@ Public Class clsCI_USB
             ' Queue is non-generic, so Dequeue returns Object, and this line relies on
             ' implicit conversion to clsQueueElement.
             Dim El As clsQueueElement = Q(CommRef).Queue.Dequeue()
+            If El.CommCommand <> IOLDT_CI.CI.eCommCommand.dummy Then
+                PutDummyFirst(El)
+            End If
 
             Select Case El.CommCommand
 
@@ -222,6 +226,20 @@ Public Class clsCI_USB
         End If
 
     End Sub
+    Private Sub PutDummyFirst(ByVal El As clsQueueElement)
+        Dim Rest() As Object = Q(CommRef).Queue.ToArray()
+        Dim QE As New clsQueueElement
+        QE.CommRef = CommRef
+        QE.CommCommand = IOLDT_CI.CI.eCommCommand.dummy
+        Q(CommRef).Queue.Clear()
+        Q(CommRef).Queue.Enqueue(QE)
+        For Each O As Object In Rest
+            Q(CommRef).Queue.Enqueue(O)
+        Next
+        If El.CommCommand <> IOLDT_CI.CI.eCommCommand.CMD_IOL_DSContentSetDataReq OrElse El.Content.Length <= El.SegmentLength Then
+            ServiceInWork = True
+        End If
+    End Sub
     Private Sub LLI_ReceiveCon(ByRef CommRef As String, ByRef Data() As Byte, ByRef err As IOLDT_CI.CI.eError)
 
         ' Byte 3 of the received frame is compared with the command code. Idle confirmations
@@ -243,8 +261,10 @@ Public Class clsCI_USB
         UDP.CommRef = pCommRef
         IOL_ConnectReq_dis = dis
         ' Pending requests for the new CommRef are dropped before connecting. This runs
-        ' without Mut.
+        ' under Mut.
+        Mut.WaitOne()
         Q(CommRef).Queue.Clear()
+        Mut.ReleaseMutex()
         Dim err As IOLDT_CI.CI.eError = LLI.LLI_Connect(CommRef, baudrate, ProtocolRevision, AddressOf LLI_ReceiveCon, AddressOf LLI_DisconnectCon)
         ' The connect result is reported back synchronously, before this method returns.
         IOL_ConnectReq_d.Invoke(err)
@@ -264,7 +284,9 @@ Public Class clsCI_USB
 
         ' Without a CommRef there was never a connect, so there is nothing to clear or close.
         If CommRef <> "" Then
+            Mut.WaitOne()
             Q(CommRef).Queue.Clear()
+            Mut.ReleaseMutex()
             ' Waits once, for up to one second, for a running service to finish. The
             ' connection is closed afterwards either way.
             If ServiceInWork Then
@@ -327,12 +349,15 @@ Public Class clsCI_USB
         Mut.ReleaseMutex()
     End Sub
     ''' <summary>
-    ''' Called once per received data-storage segment. Only a counter of 128 or more is taken as
-    ''' the final one. That call hands Data to the caller with error 0 and then calls Execute to
+    ''' Called once per received data-storage segment. Only a counter of 128 or more, or a nonzero
+    ''' err, ends the transfer. That call hands Data to the caller with err and then calls Execute to
     ''' start the next queued request. Earlier segments are not passed on from here.
     ''' </summary>
     Private Sub IOL_DSContentGetReq1(ByVal Port As UInteger, ByVal Counter As Byte, ByVal Data() As Byte, ByVal d As IOLDT_CI.CI.IOL_DSContentGetCon, ByRef err As IOLDT_CI.CI.eError)
-        If Counter >= 128 Then
+        If err <> 0 Then
+            d.Invoke(Port, Data, err)
+            Execute()
+        ElseIf Counter >= 128 Then
             d.Invoke(Port, Data, 0)
             Execute()
         End If
