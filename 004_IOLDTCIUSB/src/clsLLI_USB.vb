@@ -55,14 +55,15 @@ Public Class clsLLI_USB
                                 Implements IOLDT_CI.CI_LLI.LLI_Connect
         Dim found As Boolean = False
         For i As Integer = 0 To Connections.Length - 1
-            ' A known port that is not open is reused. Only its receive callback is replaced; its
-            ' disconnect callback keeps the earlier one.
+            ' A known port that is not open is reused. Its receive and disconnect callbacks are
+            ' replaced.
             If (Connections(i).CommRef = CommRef) Then
                 found = True
                 If (Connections(i).USBPORT.DeviceOpened) Then
                     Return IOLDT_CI.CI.eError.errPortInUse
                 End If
                 Connections(i).LLI_ReceiveCon = drec
+                Connections(i).LLI_DisconnectCon = ddis
                 Exit For
             End If
         Next
@@ -94,6 +95,8 @@ Public Class clsLLI_USB
     Private Sub Disconnect(ByRef CommRef As String, ByRef err As IOLDT_CI.CI.eError)
         For i As Integer = 0 To Connections.Length - 1
             If (Connections(i).CommRef = CommRef) Then
+                ' A port opened during discovery stores this same method; it is not called again.
+                If (Connections(i).LLI_DisconnectCon.Target Is Me) Then Exit For
                 Connections(i).LLI_DisconnectCon(CommRef, IOLDT_CI.CI.eError.errDeviceDisconnected)
                 Exit For
             End If
@@ -188,8 +191,9 @@ Public Class clsLLI_USB
         ' The confirmation is called once, after all devices are checked.
         LLI_MasterDiscoveryGetCon = d
         Dim objCol As ManagementObjectCollection
+        Dim objQuery As ManagementClass
         Try
-            Dim objQuery As New ManagementClass("Win32_PnPEntity")
+            objQuery = New ManagementClass("Win32_PnPEntity")
             objCol = objQuery.GetInstances
         Catch ex As Exception
             ' No WMI here (Mono): the ports the system lists are asked instead.
@@ -320,6 +324,7 @@ Public Class clsLLI_USB
                                         Exit For
                                     End If
                                 Next
+                                If (Not IsNothing(LLI_GetMasterInfoCon)) AndAlso (LLI_GetMasterInfoCon.Target Is Me) Then LLI_GetMasterInfoCon = Nothing
 
 
                                 If (_masterinfoPresent = False) Then
@@ -408,7 +413,10 @@ Public Class clsLLI_USB
             End If
 
 
+            p.Dispose()
         Next
+        objCol.Dispose()
+        objQuery.Dispose()
         d(IOLMasters)
     End Sub
     ''' <summary>
@@ -491,8 +499,8 @@ Public Class clsLLI_USB
     ''' Runs on the receive path; the discovery loop polls these two fields.
     ''' </summary>
     Private Sub LLI_MasterDiscoveryGetReq1(ByRef CommRef As String, ByRef MasterInfo As IOLDT_CI.CI_LLI.clsMasterInfo, ByRef err As IOLDT_CI.CI.eError)
-        vMasterInfoCR = CommRef
         vMasterInfo = MasterInfo
+        vMasterInfoCR = CommRef
     End Sub
 
     ''' <summary>
