@@ -236,6 +236,7 @@ End Enum
   Function DeviceDescription() As String
 
    '****Indentation***1**************************************************************
+   If IsNothing(Device) OrElse IsNothing(Device.DeviceType) Then Return ""
    Return Device.DeviceType.ProfileBody.DeviceIdentity.DeviceVariantCollection(SelectedVariantIndex).Description
    '********************************************************************************
 
