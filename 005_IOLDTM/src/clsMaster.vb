@@ -135,20 +135,18 @@ Public Class clsMaster
 
             Dim PCnt As Integer = vIOL_Master_Ports.Length
 
-            Dim NbOfNewGroups As Integer = Nb \ PCnt
-
             ' Preserve keeps rows 0..PCnt-1, which are the sources the copies read from.
             ReDim Preserve vIOL_Master_Ports(Nb - 1)
 
-            For i = 1 To NbOfNewGroups - 1
-                For p = 0 To PCnt - 1
+            For r = PCnt To Nb - 1
 
-                    vIOL_Master_Ports(i * PCnt + p) = New Master_Interface.clsIOL_Master_Port
-                    vIOL_Master_Ports(i * PCnt + p).CopyFrom(vIOL_Master_Ports(p))
-                    vIOL_Master_Ports(i * PCnt + p).ModuleName = (i + 1).ToString
-                    vIOL_Master_Ports(i * PCnt + p).id = i * PCnt + p
+                vIOL_Master_Ports(r) = New Master_Interface.clsIOL_Master_Port
+                If PCnt > 0 Then
+                    vIOL_Master_Ports(r).CopyFrom(vIOL_Master_Ports(r Mod PCnt))
+                    vIOL_Master_Ports(r).ModuleName = (r \ PCnt + 1).ToString
+                End If
+                vIOL_Master_Ports(r).id = r
 
-                Next
             Next
         Else
 
