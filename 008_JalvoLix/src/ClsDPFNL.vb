@@ -157,9 +157,12 @@ Public Class ClsDPFNL
 #End Region
 
     Public Function SetParameter(Board As String, Address As Integer, Baud As Integer) As Boolean
-        ' A new board name marks the class disconnected, so the next GoOnline connects to it; the
-        ' current handle is left as is.
+        ' A new board name closes the current connection and marks the class disconnected, so the
+        ' next GoOnline connects to it.
         If BoardName <> Board Then
+            If bConnected Then
+                ClsElneroNet.DisconnectBoardEx(m_Handle)
+            End If
             bConnected = False
         End If
         BoardName = Board
@@ -510,7 +513,7 @@ Public Class ClsDPFNL
         lResult = ClsElneroNet.VBSendRequestBlockInitiate(m_Handle, MailBox)
         If lResult <> 0 Then
             ELNEROErrorEvent()
-            Return False
+            Return True
         End If
 
         m_Dpv1InitiateResponse = 0
@@ -569,9 +572,10 @@ Public Class ClsDPFNL
         ' ------ Wait for DDLMAbort.con
         Do While m_bVerbindung(address)
             If Not PollResult() Then
-                Return True
+                Return False
             End If
         Loop
+        Return True
     End Function
 
     ''' <summary>
@@ -632,13 +636,13 @@ Public Class ClsDPFNL
             Layer2.Data(1) = CByte(Slot)
             Layer2.Data(2) = CByte(Index)
             Layer2.Data(3) = &HEB
-            ' Cleared before sending, so ELNEROErrorEvent on a failed send leaves -1 and the
-            ' wait below ends at once.
+            ' Cleared before sending, so ELNEROErrorEvent on a failed send leaves -1.
             m_ReadConfirmation = 0
             lResult = ClsElneroNet.VBSendRequestBlockLayer2(m_Handle, Layer2)
             If lResult <> 0 Then
                 ELNEROErrorEvent()
                 ErrResult = -1
+                Return Nothing
             End If
         Else
             Dim MailBox As New ClsElneroNet.TDDLMParameter
@@ -687,9 +691,8 @@ Public Class ClsDPFNL
 
         Dim i As Integer
         If MailBox.Header.Result = 0 Then
-            ' A successful confirmation with zero length, or a result other than 0 and 9, leaves
-            ' m_ReadConfirmation at 0. DP_Read then keeps polling until another event or a poll
-            ' error ends the wait.
+            ' A successful confirmation with zero length gives an empty array; a result other
+            ' than 0 and 9 is reported the same way as result 9.
             If MailBox.Length > 0 Then
                 ReDim MyReceiveData(MailBox.Length - 1)
 
@@ -697,8 +700,15 @@ Public Class ClsDPFNL
                     MyReceiveData(i) = MailBox.data(i)
                 Next
                 m_ReadConfirmation = 1
+            Else
+                MyReceiveData = New Byte() {}
+                m_ReadConfirmation = 1
             End If
         ElseIf MailBox.Header.Result = &H9 Then
+            ReDim MyReceiveData(0)
+            MyReceiveData(0) = MailBox.Index
+            m_ReadConfirmation = -1
+        Else
             ReDim MyReceiveData(0)
             MyReceiveData(0) = MailBox.Index
             m_ReadConfirmation = -1
@@ -764,6 +774,7 @@ Public Class ClsDPFNL
             If lResult <> 0 Then
                 ELNEROErrorEvent()
                 ErrResult = -1
+                Exit Sub
             End If
         Else
             Dim MailBox As New ClsElneroNet.TDDLMParameter
@@ -787,6 +798,7 @@ Public Class ClsDPFNL
             If lResult <> 0 Then
                 ELNEROErrorEvent()
                 ErrResult = -1
+                Exit Sub
             End If
         End If
 
@@ -1004,6 +1016,10 @@ Public Class ClsDPFNL
             Loop While j <= 2000
 
             Status = ClsElneroNet.PutProcessDataEx(m_Handle, 0, CUShort(newBuffer.Length), newBuffer, 0)
+            If Status <> 0 Then
+                ELNEROErrorEvent()
+                Exit Sub
+            End If
             MyMailBox = New ClsElneroNet.TMailboxData
             MyMailBox.Header.Service = 4
             MyMailBox.Header.Group = 8
@@ -1354,11 +1370,11 @@ Public Class ClsDPFNL
             ' Chr maps values from 128 to 255 through the current ANSI code page.
             newBuffer &= Chr(bytes(i))
         Next
-        ' A zero character is appended, so one byte more than the data is written; for example, 4
-        ' bytes at offset 1000 cover offsets 1000 to 1004.
+        ' A zero character is appended, but only the data bytes are written; for example, 4
+        ' bytes at offset 1000 cover offsets 1000 to 1003.
         newBuffer &= Chr(0)
 
-        Status = ClsElneroNet.PutProcessDataEx(Me.m_Handle, CUShort(offset), CUShort(newBuffer.Length), newBuffer, 0)
+        Status = ClsElneroNet.PutProcessDataEx(Me.m_Handle, CUShort(offset), CUShort(newBuffer.Length - 1), newBuffer, 0)
 
         If Status = 0 Then
             Return True
