@@ -32,7 +32,7 @@ Public Class ClsIMGeneric
                 Return Nothing
             End If
 
-            If (tempresult.Length <= tempresult(temp)) Then
+            If (tempresult.Length <= temp + tempresult(temp)) Then
                 Return Nothing
             End If
 
@@ -67,8 +67,8 @@ Public Class ClsIMGeneric
     End Function
 
     Public Overrides Function WriteProcessOutputs(Port As Integer, Bytes() As Byte) As Boolean
-        ' Here Port is one-based, so entry Port - 1 supplies the slot number.
-        If (myDPNet.WriteProcessData(Me, Bytes, ModuleList(Invokation.IOL_Master_Ports(Port - 1).Pin4.SlotNumber).OffsetOutputs)) Then
+        ' Port indexes IOL_Master_Ports directly, as in ReadProcessOutputs.
+        If (myDPNet.WriteProcessData(Me, Bytes, ModuleList(Invokation.IOL_Master_Ports(Port).Pin4.SlotNumber).OffsetOutputs)) Then
             Return True
         End If
         Return False
