@@ -148,7 +148,7 @@ Public Class ClsIM_Valdalio_Cube67_0xB8F
 
                 ' For [2, a, b, 3, x, y, z], the output length 3 is at index 3 and the bytes taken
                 ' are x, y, z.
-                If (PDIN.Length >= PDIN(PDIN(0) + 1)) Then
+                If (PDIN.Length > PDIN(0) + 1 + PDIN(PDIN(0) + 1)) Then
 
                     Dim Bytes(PDIN(PDIN(0) + 1) - 1) As Byte
                     For i As Integer = 1 To PDIN(PDIN(0) + 1)
