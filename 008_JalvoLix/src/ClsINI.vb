@@ -460,6 +460,7 @@ Public Class ClsIni
         Else
             Dim r As XmlReader = New XmlTextReader(AppP) With {.XmlResolver = Nothing}
 
+            Try
             With r
                 While r.Read
                     Select Case r.NodeType
@@ -498,7 +499,7 @@ Public Class ClsIni
 
                                                 Case Else
                                                     MsgBox("Error Read_Ini - Attribute: " & .Name, MsgBoxStyle.Critical)
-                                                    Stop
+                                                    If System.Diagnostics.Debugger.IsAttached Then Stop
                                             End Select
 
                                         End While
@@ -558,7 +559,7 @@ Public Class ClsIni
 
                                                 Case Else
                                                     MsgBox("Error Read_Ini - Attribute: " & .Name, MsgBoxStyle.Critical)
-                                                    Stop
+                                                    If System.Diagnostics.Debugger.IsAttached Then Stop
                                             End Select
                                         End While
                                     End If
@@ -610,7 +611,7 @@ Public Class ClsIni
                                                     DTini.LastPathImportIODD = .Value
                                                 Case Else
                                                     MsgBox("Error Read_Ini - Attribute: " & .Name, MsgBoxStyle.Critical)
-                                                    Stop
+                                                    If System.Diagnostics.Debugger.IsAttached Then Stop
                                             End Select
                                         End While
                                     End If
@@ -618,8 +619,10 @@ Public Class ClsIni
                     End Select
                 End While
 
-                .Close()
             End With
+            Finally
+                r.Close()
+            End Try
             r = Nothing
         End If
     End Function
@@ -646,7 +649,7 @@ Public Class ClsIni
         REG_ACT = Registry.LocalMachine.OpenSubKey("Software\PROFIBUS International", True)
         If IsNothing(REG_ACT) Then
             REG_ACT = Registry.LocalMachine.OpenSubKey("Software", True)
-            REG_ACT.CreateSubKey("PROFIBUS International")
+            REG_ACT.CreateSubKey("PROFIBUS International").Close()
         End If
         REG_ACT.Close()
 
@@ -654,7 +657,7 @@ Public Class ClsIni
         REG_ACT = Registry.LocalMachine.OpenSubKey("Software\PROFIBUS International\TCI", True)
         If IsNothing(REG_ACT) Then
             REG_ACT = Registry.LocalMachine.OpenSubKey("Software\PROFIBUS International", True)
-            REG_ACT.CreateSubKey("TCI")
+            REG_ACT.CreateSubKey("TCI").Close()
         End If
         REG_ACT.Close()
 
@@ -662,7 +665,7 @@ Public Class ClsIni
         REG_ACT = Registry.LocalMachine.OpenSubKey("Software\PROFIBUS International\TCI\Tools", True)
         If IsNothing(REG_ACT) Then
             REG_ACT = Registry.LocalMachine.OpenSubKey("Software\PROFIBUS International\TCI", True)
-            REG_ACT.CreateSubKey("Tools")
+            REG_ACT.CreateSubKey("Tools").Close()
         End If
         REG_ACT.Close()
 
@@ -670,7 +673,7 @@ Public Class ClsIni
         REG_GUID = Registry.LocalMachine.OpenSubKey("Software\PROFIBUS International\TCI\Tools\" & DTini.REG_Tool_GUID, True)
         If IsNothing(REG_GUID) Then
             REG_ACT = Registry.LocalMachine.OpenSubKey("Software\PROFIBUS International\TCI\Tools", True)
-            REG_ACT.CreateSubKey(DTini.REG_Tool_GUID)
+            REG_ACT.CreateSubKey(DTini.REG_Tool_GUID).Close()
             REG_ACT.Close()
 
             REG_GUID = Registry.LocalMachine.OpenSubKey("Software\PROFIBUS International\TCI\Tools\" & DTini.REG_Tool_GUID, True)
@@ -693,7 +696,7 @@ Public Class ClsIni
         REG_ACT = Registry.LocalMachine.OpenSubKey("Software\PROFIBUS International\TCI\" & DevType, True)
         If IsNothing(REG_ACT) Then
             REG_ACT = Registry.LocalMachine.OpenSubKey("Software\PROFIBUS International\TCI", True)
-            REG_ACT.CreateSubKey(DevType)
+            REG_ACT.CreateSubKey(DevType).Close()
         End If
         REG_ACT.Close()
 
@@ -705,7 +708,7 @@ Public Class ClsIni
                 If IsNothing(REG_ACT) Then
                     REG_ACT = Registry.LocalMachine.OpenSubKey("Software\PROFIBUS International\TCI\" & DevType, True)
 
-                    REG_ACT.CreateSubKey(DevList(k))
+                    REG_ACT.CreateSubKey(DevList(k)).Close()
                 End If
 
                 REG_ACT.Close()
@@ -715,7 +718,7 @@ Public Class ClsIni
                 If IsNothing(REG_ACT) Then
                     REG_ACT = Registry.LocalMachine.OpenSubKey("Software\PROFIBUS International\TCI\" & DevType & "\" & DevList(k), True)
 
-                    REG_ACT.CreateSubKey(DTini.REG_Tool_GUID)
+                    REG_ACT.CreateSubKey(DTini.REG_Tool_GUID).Close()
                 End If
 
                 REG_ACT.Close()
@@ -942,14 +945,14 @@ Public Class ClsIni
         RegKey = Registry.LocalMachine.OpenSubKey("Software\ELNERO Net Series", True)
         If IsNothing(RegKey) Then
             RegKey = Registry.LocalMachine.OpenSubKey("Software", True)
-            RegKey.CreateSubKey("ELNERO Net Series")
+            RegKey.CreateSubKey("ELNERO Net Series").Close()
         End If
         RegKey.Close()
 
         RegKey = Registry.LocalMachine.OpenSubKey("Software\ELNERO Net Series\Devices", True)
         If IsNothing(RegKey) Then
             RegKey = Registry.LocalMachine.OpenSubKey("Software\ELNERO Net Series", True)
-            RegKey.CreateSubKey("Devices")
+            RegKey.CreateSubKey("Devices").Close()
         End If
         RegKey.Close()
     End Sub
@@ -987,7 +990,7 @@ Public Class ClsIni
         'now search for next number
         k = 0
         For k = 0 To DevList.Length - 1
-            If UCase(DevList(k)) <> "DEVICE" & CStr(k) Then
+            If Not Array.Exists(DevList, Function(s) UCase(s) = "DEVICE" & CStr(k)) Then
                 Exit For
             End If
         Next k
@@ -995,7 +998,7 @@ Public Class ClsIni
         RegKey = Registry.LocalMachine.OpenSubKey("Software\ELNERO Net Series\Devices\Device" & CStr(k), True)
         If IsNothing(RegKey) Then
             RegKey = Registry.LocalMachine.OpenSubKey("Software\ELNERO Net Series\Devices", True)
-            RegKey.CreateSubKey("Device" & CStr(k))
+            RegKey.CreateSubKey("Device" & CStr(k)).Close()
             RegKey.Close()
 
             RegKey = Registry.LocalMachine.OpenSubKey("Software\ELNERO Net Series\Devices\Device" & CStr(k), True)
@@ -1008,7 +1011,7 @@ Public Class ClsIni
         RegKey.SetValue("ELNERODeviceType", 5)
         RegKey.Close()
 
-        Return FNL_Create
+        Return True
     End Function
 
     Public Function FNL_Destroy(ByVal IP As String) As Boolean
