@@ -46,6 +46,7 @@ Public Class ClsTopCPU
 		Next
 
 
+		Return True
 	End Function
 
 	Public Sub New()
