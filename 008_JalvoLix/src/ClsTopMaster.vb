@@ -147,7 +147,7 @@ Public MustInherit Class ClsTopMaster
 				' multiplier 5 → 6400 + 400·5 = 8400.
 				Select Case (CByte(IndexData(3) >> 6))
 					Case 0
-						tcycl1 = ((IndexData(3) And &H3F))
+						tcycl1 = (100 * (IndexData(3) And &H3F))
 					Case 1
 						tcycl1 = (6400 + 400 * ((IndexData(3) And &H3F)))
 					Case 2
