@@ -46,12 +46,17 @@ Public Class ClsTopSubnetDP
             Return iTci.ConnectRequest(Mid(Device.Invokation.Path.Name, 4), Device.Invokation.Config.BusAddress, Device.Invokation.Config.NameOfStation, Device.Invokation.CatalogInfo.DeviceId, Device.Invokation.CatalogInfo.VendorId)
 
         End If
-        Return iFnl.ConnectRequest(Device.Invokation.Config.BusAddress)
+        bIsConnected = iFnl.ConnectRequest(Device.Invokation.Config.BusAddress)
+        Return bIsConnected
     End Function
     Public Overloads Overrides Function Disconnect(ByRef Device As ClsTopMaster) As Boolean
         If IsNothing(iFnl) Then
             If IsNothing(iTci) Then Return True
-            bIsConnected = Not (iTci.DisconnectRequest(Mid(Device.Invokation.Path.Name, 4)))
+            If Invokation.CatalogInfo.Icon_sel = "PN" Then
+                bIsConnected = Not (iTci.DisconnectRequest(Device.Invokation.Config.DeviceCommReference))
+            Else
+                bIsConnected = Not (iTci.DisconnectRequest(Mid(Device.Invokation.Path.Name, 4)))
+            End If
             Return True
         End If
         If Not bIsConnected Then Return True
@@ -141,6 +146,7 @@ Public Class ClsTopSubnetDP
         Else
             Me.iFnl.GoOffline()
         End If
+        Return True
     End Function
     Private Function CToVB(ByVal s As String) As String
         Dim Result As String = ""
