@@ -242,7 +242,7 @@ Public Class ClsValdalio_SubModule
                 Dim M As TModule = ModuleList.Item(Slot)
                 ' Port indexes SubModule directly: 0..3 carry data, 4 has zero length, and
                 ' anything above 4 is out of range.
-                Dim Offset As Integer = M.SubModule(Port).OffsetInputs
+                Dim Offset As Integer = M.OffsetInputs + M.SubModule(Port).OffsetInputs
                 Dim Bytes(M.SubModule(Port).InputLength - 1) As Byte
                 For i As Integer = 0 To M.SubModule(Port).InputLength - 1
                     If Offset > Daten.Length - 1 Then
@@ -284,7 +284,7 @@ Public Class ClsValdalio_SubModule
         Else
             If ModuleList.ContainsKey(Slot) Then
                 Dim M As TModule = ModuleList.Item(Slot)
-                Dim Offset As Integer = M.SubModule(Port).OffsetOutputs
+                Dim Offset As Integer = M.OffsetOutputs + M.SubModule(Port).OffsetOutputs
                 Dim Bytes(M.SubModule(Port).OutputLength - 1) As Byte
                 For i As Integer = 0 To M.SubModule(Port).OutputLength - 1
                     If Offset > Daten.Length - 1 Then
