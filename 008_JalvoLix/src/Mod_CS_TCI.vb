@@ -46,8 +46,8 @@ Public Class ClsCSTCI
         End Function
 
         Public Function Connect(ByRef progobject As Fdt100.IFdtCommunication) As Boolean
-            ' Any state other than eCLOSE sends no request and reports success.
-            If Zustand = eZustand.eCLOSE Then
+            ' Any state other than eCLOSE or eERROR sends no request and reports success.
+            If Zustand = eZustand.eCLOSE OrElse Zustand = eZustand.eERROR Then
                 Dim res As Boolean
                 ' Only this exact, case-sensitive category string selects the Profibus schema.
                 ' Every other value is built with the Profinet schema.
@@ -178,6 +178,8 @@ Public Class ClsCSTCI
                 For i = 0 To lf - 1
                     RecData(i) = data(i)
                 Next
+            Else
+                RecData = Nothing
             End If
             ParamResult = 0
             bReadConfirmation = True
@@ -324,6 +326,7 @@ Public Class ClsCSTCI
             Next
             CRs.Clear()
         End If
+        Return True
     End Function
 
 End Class
@@ -351,7 +354,7 @@ Public Class clsFDTCallback
     End Sub
 
     Public Sub OnAbort(ByVal communicationReference As String) Implements Fdt100.IFdtCommunicationEvents.OnAbort
-
+        RaiseEvent ConnectionDisconnect()
     End Sub
 
     Public Sub OnConnectResponse(ByVal invokeId As String, ByVal response As String) Implements Fdt100.IFdtCommunicationEvents.OnConnectResponse
