@@ -90,7 +90,7 @@ Public Class clsCRC
                   My.Application.Info.Version.Major & "." & _
                   My.Application.Info.Version.Minor & "." & _
                   My.Application.Info.Version.Build
-            If Beta = "0" Then
+            If Beta = "" Then
                 sStamp = sStamp & """/></Stamp>"
             Else
                 sStamp = sStamp & "." & My.Application.Info.Version.Revision & """/></Stamp>"
