@@ -73,11 +73,11 @@ Public Class clsDataTypes
                     Next
                     D.VariableValue(var.id, 0, Check) = uValue.ToString
                 End If
-            Case "Float32"
+            Case "Float32T"
                 Dim sValue As Single
-                ' BitConverter reads the 4 bytes in host order. Unlike the integer cases, they are
-                ' not reversed.
-                sValue = BitConverter.ToSingle(Bytes, 0)
+                ' The 4 bytes are big-endian, like the integer cases, and are reversed for
+                ' BitConverter, which reads them least significant first.
+                sValue = BitConverter.ToSingle({Bytes(3), Bytes(2), Bytes(1), Bytes(0)}, 0)
                 D.VariableValue(var.id, 0, Check) = sValue.ToString
             Case "StringT"
                 Dim s As String
@@ -113,8 +113,8 @@ Public Class clsDataTypes
                 Next
                 ' The first 4 bytes are whole seconds, big-endian. Counts below this threshold are
                 ' taken from the later base date, all others from 1900-01-01.
-                If u < &H9DFF4400 Then
-                    t = DateTime.Parse("2036-07-02 06:28:09.6 AM")
+                If u < &H9DFF4400UL Then
+                    t = DateTime.Parse("2036-02-07 06:28:16")
                     ' Counts of &H7FFFFFFF or more are added in two steps, so no single DateAdd
                     ' step exceeds &H7FFFFFFF seconds.
                     If u < CULng(&H7FFFFFFF) Then
@@ -215,17 +215,17 @@ Public Class clsDataTypes
                 If (RecordItem.SimpleDatatype.bitLength + 7) \ 8 <> B.Length Then
                     D.VariableValue(VarId, RecordItem.subindex, Check) = "####"
                 Else
-                    Dim uValue As Integer = 0
+                    Dim uValue As ULong = 0
                     Dim i As Integer
                     For i = B.Length - 1 To 0 Step -1
-                        uValue = CInt(uValue + B(i) * 2 ^ ((B.Length - 1 - i) * 8))
+                        uValue = CULng(uValue + B(i) * 2 ^ ((B.Length - 1 - i) * 8))
                     Next
                     D.VariableValue(VarId, RecordItem.subindex, Check) = uValue.ToString
                 End If
             Case "Float32T"
                 B = GetBitStringFromBytes(Bytes, CInt(RecordItem.bitOffset), 32)
                 Dim sValue As Single
-                sValue = BitConverter.ToSingle(B, 0)
+                sValue = BitConverter.ToSingle({B(3), B(2), B(1), B(0)}, 0)
                 D.VariableValue(VarId, RecordItem.subindex, Check) = sValue.ToString
             Case "StringT"
                 B = GetBitStringFromBytes(Bytes, CInt(RecordItem.bitOffset), 8 * RecordItem.SimpleDatatype.fixedLength)
@@ -259,8 +259,8 @@ Public Class clsDataTypes
                 For i = 0 To 3
                     u = CULng(u + B(3 - i) * 256 ^ i)
                 Next
-                If u < &H9DFF4400 Then
-                    t = DateTime.Parse("2036-07-02 06:28:09.6 AM")
+                If u < &H9DFF4400UL Then
+                    t = DateTime.Parse("2036-02-07 06:28:16")
                     If u < CULng(&H7FFFFFFF) Then
                         t = DateAdd(DateInterval.Second, CDbl(u), t)
                     Else
@@ -338,17 +338,17 @@ Public Class clsDataTypes
                 If (var.Datatype.SimpleDatatype.bitLength + 7) \ 8 <> B.Length Then
                     D.VariableValue(VarId, ix + 1, Check) = "####"
                 Else
-                    Dim uValue As Integer = 0
+                    Dim uValue As ULong = 0
                     Dim i As Integer
                     For i = B.Length - 1 To 0 Step -1
-                        uValue = CInt(uValue + B(i) * 2 ^ ((B.Length - 1 - i) * 8))
+                        uValue = CULng(uValue + B(i) * 2 ^ ((B.Length - 1 - i) * 8))
                     Next
                     D.VariableValue(VarId, ix + 1, Check) = uValue.ToString
                 End If
-            Case "Float32"
+            Case "Float32T"
                 B = GetBitStringFromBytes(Bytes, pos * 32, 32)
                 Dim sValue As Single
-                sValue = BitConverter.ToSingle(B, 0)
+                sValue = BitConverter.ToSingle({B(3), B(2), B(1), B(0)}, 0)
                 D.VariableValue(VarId, ix + 1, Check) = sValue.ToString
             Case "StringT"
                 B = GetBitStringFromBytes(Bytes, pos * var.Datatype.SimpleDatatype.fixedLength * 8, var.Datatype.SimpleDatatype.fixedLength * 8)
@@ -382,8 +382,8 @@ Public Class clsDataTypes
                 For i = 0 To 3
                     u = CULng(u + B(3 - i) * 256 ^ i)
                 Next
-                If u < &H9DFF4400 Then
-                    t = DateTime.Parse("2036-07-02 06:28:09.6 AM")
+                If u < &H9DFF4400UL Then
+                    t = DateTime.Parse("2036-02-07 06:28:16")
                     If u < CULng(&H7FFFFFFF) Then
                         t = DateAdd(DateInterval.Second, CDbl(u), t)
                     Else
@@ -484,10 +484,16 @@ Public Class clsDataTypes
                 data(data.Length - 1 - ixSource) = CByte(data(data.Length - 1 - ixSource) >> (bitRight And 7))
                 ixSource = ixSource + 1
             End If
-            ' Only the most significant output byte is masked. For a field inside one byte, offset
-            ' 3 and length 4 give bitRight 3, bitLeft 6 and mask 15.
+            ' When the field reaches into the next source byte, its low bits fill the top of the
+            ' most significant output byte. Only that output byte is masked, to the bits of
+            ' bitlength left in it. For a field inside one byte, offset 3 and length 4 give mask 15.
             If ixSource = data.Length Then
-                data(data.Length - 0 - ixSource) = CByte(data(data.Length - 0 - ixSource) And CLng(2 ^ (bitLeft - bitRight + 1) - 1))
+                If j > 0 AndAlso (bitOffset + bitlength - 1) \ 8 > Bytes.Length - 1 - j Then
+                    cValue = Bytes(j - 1)
+                    cValue = CByte(cValue << ((8 - bitRight) And 7))
+                    data(data.Length - 0 - ixSource) = CByte(data(data.Length - 0 - ixSource) Or cValue)
+                End If
+                data(data.Length - 0 - ixSource) = CByte(data(data.Length - 0 - ixSource) And CLng(2 ^ ((bitlength - 1) Mod 8 + 1) - 1))
                 Exit For
             End If
         Next
@@ -533,8 +539,9 @@ Public Class clsDataTypes
                 Next
             Case "Float32T"
                 Dim sValue As Single
-                sValue = CSng(Val(var._InstanceValue(0)))
+                sValue = CSng(Val(GetVal(var._InstanceValue(0))))
                 Bytes = BitConverter.GetBytes(sValue)
+                Array.Reverse(Bytes)
             Case "StringT"
                 Bytes = System.Text.Encoding.UTF8.GetBytes(var._InstanceValue(0))
                 ' The UTF-8 bytes are padded with zeros or truncated to fixedLength bytes.
@@ -665,16 +672,17 @@ Public Class clsDataTypes
             Case "UIntegerT"
                 ReDim Byte1(CInt((RecordItem.SimpleDatatype.bitLength + 7) \ 8 - 1))
                 Dim i As Integer
-                Dim uValue As Integer = CInt(Val(RecordItem._InstanceValue))
+                Dim uValue As ULong = CULng(Val(RecordItem._InstanceValue))
                 For i = Byte1.Length - 1 To 0 Step -1
-                    Byte1(i) = CByte(uValue And 255)
+                    Byte1(i) = CByte(uValue And 255UL)
                     uValue >>= 8
                 Next
                 PutBitStringToBytes(Bytes, Byte1, CInt(RecordItem.bitOffset), CInt(RecordItem.SimpleDatatype.bitLength))
-            Case "Float32"
+            Case "Float32T"
                 Dim sValue As Single
-                sValue = CSng(Val(RecordItem._InstanceValue))
+                sValue = CSng(Val(GetVal(RecordItem._InstanceValue)))
                 Byte1 = BitConverter.GetBytes(sValue)
+                Array.Reverse(Byte1)
                 PutBitStringToBytes(Bytes, Byte1, CInt(RecordItem.bitOffset), 32)
             Case "StringT"
                 Byte1 = System.Text.Encoding.UTF8.GetBytes(RecordItem._InstanceValue)
@@ -686,7 +694,7 @@ Public Class clsDataTypes
                 cd = GetOctets(RecordItem._InstanceValue)
                 Dim i As Integer
                 For i = 0 To Byte1.Length - 1
-                    Byte1(i) = CByte(Val(cd(i)))
+                    If i < cd.Length Then Byte1(i) = CByte(Val(cd(i)))
                 Next
                 PutBitStringToBytes(Bytes, Byte1, CInt(RecordItem.bitOffset), RecordItem.SimpleDatatype.fixedLength * 8)
             Case "TimeT"
@@ -764,17 +772,18 @@ Public Class clsDataTypes
             Case "UIntegerT"
                 ReDim Byte1(CInt((var.Datatype.SimpleDatatype.bitLength + 7) \ 8 - 1))
                 Dim i As Integer
-                Dim uValue As Integer = CInt(Val(var._InstanceValue(ix)))
+                Dim uValue As ULong = CULng(Val(var._InstanceValue(ix)))
                 For i = Byte1.Length - 1 To 0 Step -1
-                    Byte1(i) = CByte(uValue And 255)
+                    Byte1(i) = CByte(uValue And 255UL)
                     uValue >>= 8
                 Next
                 PutBitStringToBytes(Bytes, Byte1, pos * GetBitLengthOfType(var.Datatype.SimpleDatatype), GetBitLengthOfType(var.Datatype.SimpleDatatype))
-            Case "Float32"
+            Case "Float32T"
                 Dim sValue As Single
-                sValue = CSng(Val(var._InstanceValue(ix)))
+                sValue = CSng(Val(GetVal(var._InstanceValue(ix))))
                 Byte1 = BitConverter.GetBytes(sValue)
-                PutBitStringToBytes(Bytes, Byte1, pos * GetBitLengthOfType(var.Datatype.SimpleDatatype), GetBitLengthOfType(var.Datatype.SimpleDatatype))
+                Array.Reverse(Byte1)
+                PutBitStringToBytes(Bytes, Byte1, pos * 32, 32)
 
             Case "StringT"
                 Byte1 = System.Text.Encoding.UTF8.GetBytes(var._InstanceValue(ix))
@@ -879,6 +888,10 @@ Public Class clsDataTypes
             'Byte unten (höherwertig) erweitern, rechter Anteil bei bitOffset Mod 8 >0
             'oder wenn bitlength größer als Reihenfolge des höchsten Bytes
             ReDim Preserve data(data.Length)
+            For i As Integer = data.Length - 1 To 1 Step -1
+                data(i) = data(i - 1)
+            Next
+            data(0) = 0
         End If
 
         ' The shift walks from the least significant data byte upwards. cValue holds the bits
@@ -1099,21 +1112,21 @@ Public Class clsDataTypes
     End Function
 
     ''' <summary>
-    ''' Shows (bitLength + 3) \ 4 hex digits. Hex$ of a negative Integer is two's complement, so -1
+    ''' Shows (bitLength + 3) \ 4 hex digits. Hex$ of a negative Long is two's complement, so -1
     ''' with bitLength 12 gives "0xFFF".
     ''' </summary>
     Private Function IntToHex(ByVal Value As String, ByVal bitLength As Integer) As String
-        Dim l As Integer = CInt(Val(Value))
+        Dim l As Long = CLng(Val(Value))
         Dim s As String
         s = "0x" & Right("0000000000000000" & Hex$(l), (bitLength + 3) \ 4)
         Return s
     End Function
     ''' <summary>
-    ''' Convert.ToString(l, 2) gives 32-bit two's complement for negative values, so -2 with
+    ''' Convert.ToString(l, 2) gives 64-bit two's complement for negative values, so -2 with
     ''' bitLength 4 gives "0b1110".
     ''' </summary>
     Private Function IntToBin(ByVal Value As String, ByVal bitLength As Integer) As String
-        Dim l As Integer = CInt(Val(Value))
+        Dim l As Long = CLng(Val(Value))
         Dim bin As String
         Dim s As String
         bin = ""
@@ -1132,7 +1145,7 @@ Public Class clsDataTypes
             ' Each octet is right-aligned to width 3, for example "  5,255".
             xw = xw & Right("  " & w, 3) & ","
         Next
-        xw = Mid$(xw, 1, xw.Length - 1)
+        If xw.Length > 0 Then xw = Mid$(xw, 1, xw.Length - 1)
         Return xw
     End Function
     Private Function OctetStringToHex(ByVal Value As String) As String
@@ -1143,7 +1156,7 @@ Public Class clsDataTypes
             w = CInt(Val(s))
             xw = xw & "0x" & Right("0" & Convert.ToString(w, 16), 2) & ","
         Next
-        xw = Mid$(xw, 1, xw.Length - 1)
+        If xw.Length > 0 Then xw = Mid$(xw, 1, xw.Length - 1)
         Return xw
     End Function
     Private Function OctetStringToBin(ByVal Value As String) As String
@@ -1154,7 +1167,7 @@ Public Class clsDataTypes
             w = CInt(Val(s))
             xw = xw & "0b" & Right("0000000" & Convert.ToString(w, 2), 8) & " "
         Next
-        xw = Mid$(xw, 1, xw.Length - 1)
+        If xw.Length > 0 Then xw = Mid$(xw, 1, xw.Length - 1)
         Return xw
     End Function
     ''' <summary>
@@ -1240,8 +1253,9 @@ Public Class clsDataTypes
                     ivar = CInt(Val(Mid(s1, ix + 1)))
                     ib2 = InStr(ix + 1, s1, "}")
                     If ib2 = 0 Then Exit Do
-                    s1 = Mid(s1, 1, ix - 1) & GetPlaceHolderValue(D, ev, ivar) & Mid(s1, ib2 + 1)
-                    ix = ib2 + 1
+                    Dim ph As String = GetPlaceHolderValue(D, ev, ivar)
+                    s1 = Mid(s1, 1, ix - 1) & ph & Mid(s1, ib2 + 1)
+                    ix = ix - 1 + ph.Length
 
                 Loop
                 Return s1
@@ -1278,7 +1292,7 @@ Public Class clsDataTypes
                 Return CInt(sdt.bitLength)
             Case "UIntegerT"
                 Return CInt(sdt.bitLength)
-            Case "Float32"
+            Case "Float32T"
                 Return 32
             Case "StringT"
                 Return sdt.fixedLength * 8
@@ -1365,8 +1379,7 @@ Public Class clsDataTypes
                     Dim g As Double = 0.0#
                     Try
                         g = CDbl(Val(Value))
-                        g = (g - VIR.offset) / VIR.gradient
-                        wert = CLng(Int(g))
+                        wert = CLng(Int((CDec(g) - CDec(VIR.offset)) / CDec(VIR.gradient)))
                     Catch
                         Return msg("InputErrorOutOfRange")
                     End Try
@@ -1396,11 +1409,8 @@ Public Class clsDataTypes
                 If w = "" Then Return msg("InputErrorOutOfRange")
                 Dim wert As ULong = CULng(w)
                 If VIR.gradient <> 0.0# Then
-                    Dim g As Single = 0.0#
                     Try
-                        g = CSng(Val(Value))
-                        g = CSng((g - VIR.offset) / VIR.gradient)
-                        wert = CULng(Int(g))
+                        wert = CULng(Int((CDec(Val(Value)) - CDec(VIR.offset)) / CDec(VIR.gradient)))
                     Catch
                         Return msg("InputErrorOutOfRange")
                     End Try
@@ -1423,7 +1433,7 @@ Public Class clsDataTypes
                 End If
                 D.VariableValue(VIR.VariableId, VIR.subindex, False) = CStr(wert)
             Case "Float32T"
-                Dim wert As Single = CSng(Val(Value))
+                Dim wert As Single = CSng(Val(GetVal(Value)))
                 If VIR.gradient <> 0.0# Then
                     wert = CSng((wert - VIR.offset) / VIR.gradient)
                 End If
@@ -1457,12 +1467,12 @@ Public Class clsDataTypes
                 ' Only these exact en-US layouts are accepted. The hour may have one or two
                 ' digits.
                 If TestTimeT(Value, "yyyy-MM-dd") Then IsValue = True
-                If TestTimeT(Value, "yyyy-MM-dd h:mm:ss") Then IsValue = True
-                If TestTimeT(Value, "yyyy-MM-dd h:mm:ss.f") Then IsValue = True
-                If TestTimeT(Value, "yyyy-MM-dd h:mm:ss.ff") Then IsValue = True
-                If TestTimeT(Value, "yyyy-MM-dd h:mm:ss.fff") Then IsValue = True
+                If TestTimeT(Value, "yyyy-MM-dd H:mm:ss") Then IsValue = True
+                If TestTimeT(Value, "yyyy-MM-dd H:mm:ss.f") Then IsValue = True
+                If TestTimeT(Value, "yyyy-MM-dd H:mm:ss.ff") Then IsValue = True
+                If TestTimeT(Value, "yyyy-MM-dd H:mm:ss.fff") Then IsValue = True
                 If Not IsValue Then
-                    D.VariableValue(VIR.VariableId, VIR.subindex, False) = "1900-00-00 00:00:00"
+                    Return msg("InputErrorOutOfRange")
                 Else
                     D.VariableValue(VIR.VariableId, VIR.subindex, False) = Value
                 End If
