@@ -950,6 +950,7 @@ Public Class clsDevice
         IODDRead.Code = IODStdDef.ReadIODDStdDef(TempPath & "\IODD-StandardDefinitions" & IODDType.Version & ".xml")
         If IODDRead.Code <> clsErr.Code.ok Then
             IODDRead.Text = "IODD-StandardDefinitions" & IODDType.Version & ".xml"
+            TempFolder.RemoveTempFolder(TempPath)
             Return IODDRead
         End If
         ' Add the language definitions from the std definitions to IOD definitions
@@ -984,14 +985,16 @@ Public Class clsDevice
         '
         ' ---------------- read standard units
         IODDRead.Code = IODUnits.ReadIODDUnitDef(TempPath & "\IODD-StandardUnitDefinitions" & IODDType.Version & ".xml")
-        ' Both failure returns above happen before the temporary folder is removed.
+        ' Both failure returns remove the temporary folder before returning.
         If IODDRead.Code <> clsErr.Code.ok Then
             IODDRead.Text = "IODD-StandardUnitDefinitions" & IODDType.Version & ".xml"
+            TempFolder.RemoveTempFolder(TempPath)
             Return IODDRead
         End If
         '
         TempFolder.RemoveTempFolder(TempPath)
         '
+        vVariables = New clsIODD.s_Variable() {}
         GetVariableCollectionFromIODD(IOD, IODStdDef, vVariables)
         SetVariableCollectionValuesToDefault()
         '
@@ -1335,7 +1338,7 @@ Public Class clsDevice
                         ' Get simpletype in record 
                         For i = 0 To Variables(n).Datatype.RecordItem.Length - 1
                             If Variables(n).Datatype.RecordItem(i).DatatypeRef.datatypeId <> "" Then
-                                Variables(n).Datatype.RecordItem(i).SimpleDatatype = SimpleDataType(IOD, sr.Datatype.RecordItem(i).DatatypeRef.datatypeId)
+                                Variables(n).Datatype.RecordItem(i).SimpleDatatype = SimpleDataType(IOD, Variables(n).Datatype.RecordItem(i).DatatypeRef.datatypeId)
                             End If
                         Next
                         ' Overwrite actual parameter data
