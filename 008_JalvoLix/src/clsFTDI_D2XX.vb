@@ -117,7 +117,7 @@ Public Class clsFTDI_D2XX
         'Othewise returns non-negative value
         Dim status As Integer
         If FT_GetModemStatus(FT_Handle, status) <> 0 Then Return -1
-        Return 0
+        Return status
     End Function
     Function Get_USB_Device_Queue_Status(ByVal FT_Handle As IntPtr) As Integer
         'Get the USB device recieve buffer queue status
