@@ -32,8 +32,10 @@ Public Class clsGSDDP
                     ' Advances i past the end marker so these lines are not read as attributes;
                     ' the block content is not stored.
                     Lines = GetSubLines(Line1, i, "EndPrmText")
+                    If IsNothing(Lines) Then Return 2
                 ElseIf UCase(Left(Line1(i), 14)) = UCase("ExtUserPrmData") Then
                     Lines = GetSubLines(Line1, i, "EndExtUserPrmData")
+                    If IsNothing(Lines) Then Return 2
 
                 ElseIf UCase(Left(Line1(i), 6)) = UCase("Module") Then
                     ' Module
@@ -41,7 +43,7 @@ Public Class clsGSDDP
 
                     ' Stops the whole import at the first bad module, and attributes and modules
                     ' read so far stay in GSDdata.
-                    If Not GetModulDefinition(Lines, GSDdata) Then
+                    If IsNothing(Lines) OrElse Not GetModulDefinition(Lines, GSDdata) Then
                         Return 3
                     End If
 
@@ -49,14 +51,16 @@ Public Class clsGSDDP
                     ' SlotDefinition
                     Lines = GetSubLines(Line1, i, "EndSlotDefinition")
 
-                    If Not GetSlotDefinition(Lines, GSDdata) Then
+                    If IsNothing(Lines) OrElse Not GetSlotDefinition(Lines, GSDdata) Then
                         Return 4
                     End If
 
                 ElseIf UCase(Left(Line1(i), 16)) = UCase("X_Unit_Diag_Area") Then
                     Lines = GetSubLines(Line1, i, "X_Unit_Diag_Area_End")
+                    If IsNothing(Lines) Then Return 2
                 ElseIf UCase(Left(Line1(i), 12)) = UCase("UnitDiagType") Then
                     Lines = GetSubLines(Line1, i, "EndUnitDiagType")
+                    If IsNothing(Lines) Then Return 2
 
                 Else
 
@@ -101,7 +105,7 @@ Public Class clsGSDDP
 
     ''' <summary>
     ''' The result holds the start line, every line in between and the end line, each cleaned. i is
-    ''' passed ByRef and left on the end line.
+    ''' passed ByRef and left on the end line. Nothing when the file ends before the end line.
     ''' </summary>
     Private Function GetSubLines(ByRef lines() As String, ByRef i As Integer, ByVal EndDef As String) As String()
         Dim ll() As String
@@ -111,6 +115,7 @@ Public Class clsGSDDP
 
         Do
 
+            If i + 1 >= lines.Length Then Return Nothing
             i = i + 1
             ReDim Preserve ll(ll.Length)
 
@@ -208,6 +213,8 @@ Public Class clsGSDDP
             End If
         Loop
 
+        If IsNothing(Config) Then Return False
+
         ' Reference
         Wert = lines(1)
 
@@ -219,6 +226,17 @@ Public Class clsGSDDP
         GSDdata.GSDdata.Modules(GSDdata.GSDdata.Modules.Length - 1).Name = Name
         GSDdata.GSDdata.Modules(GSDdata.GSDdata.Modules.Length - 1).Config = Config
         GSDdata.GSDdata.Modules(GSDdata.GSDdata.Modules.Length - 1).Reference = Wert
+
+        ' Kompaktes Format: Bit 4 = Input, Bit 5 = Output, Bits 0-3 = Länge - 1, Bit 6 = Wortformat
+        If (Config(0) And &H30) <> 0 Then
+            h = (Config(0) And &HF) + 1
+            If (Config(0) And &H40) <> 0 Then h = h * 2
+            GSDdata.GSDdata.Modules(GSDdata.GSDdata.Modules.Length - 1).NbOfInputData = 0
+            GSDdata.GSDdata.Modules(GSDdata.GSDdata.Modules.Length - 1).NbOfOutputData = 0
+            If (Config(0) And &H10) <> 0 Then GSDdata.GSDdata.Modules(GSDdata.GSDdata.Modules.Length - 1).NbOfInputData = h
+            If (Config(0) And &H20) <> 0 Then GSDdata.GSDdata.Modules(GSDdata.GSDdata.Modules.Length - 1).NbOfOutputData = h
+            Return True
+        End If
 
         ' Bits 6 and 7 of the first config byte select the data direction. The length is the low 7
         ' bits of the next byte plus one. For example &H40,&H03 gives 4 input bytes.
@@ -257,9 +275,9 @@ Public Class clsGSDDP
         For i = 0 To lines.Length - 1
             If UCase(Left(lines(i), 5)) = UCase("Slot(") Then
 
-                ' Val stops at the closing parenthesis, so Slot(2) gives 2. At most three
-                ' characters are read.
-                Slot = Val(Mid(lines(i), 6, 3))
+                ' Val skips spaces and stops at the closing parenthesis, so Slot(2) and
+                ' Slot(  2) give 2.
+                Slot = Val(Mid(lines(i), 6))
 
                 Wert = Mid(lines(i), InStr(lines(i), "=") + 1, lines(i).Length).Trim(" ")
                 If Mid(Wert, 1, 1) <> Chr(34) Then Return False
@@ -269,7 +287,8 @@ Public Class clsGSDDP
 
                 ' The default module is the text before the first space. The rest is the
                 ' comma-separated list of allowed module references.
-                DefaultModule = Left(Wert, InStr(Wert, " ") - 1)
+                If InStr(Wert, " ") = 0 Then Wert = Wert & " "
+                DefaultModule = Left(Wert, InStr(Wert, " ") - 1).Trim(",")
                 Wert = Mid(Wert, InStr(Wert, " ") + 1, Wert.Length).Trim(" ")
 
                 ModuleReference = Nothing
@@ -300,7 +319,7 @@ Public Class clsGSDDP
                 End If
                 GSDdata.GSDdata.SlotDefinitions(GSDdata.GSDdata.SlotDefinitions.Length - 1).Slot = Slot
                 GSDdata.GSDdata.SlotDefinitions(GSDdata.GSDdata.SlotDefinitions.Length - 1).Name = Module_Reference
-                GSDdata.GSDdata.SlotDefinitions(GSDdata.GSDdata.SlotDefinitions.Length - 1).Default_Module = DefaultModule
+                GSDdata.GSDdata.SlotDefinitions(GSDdata.GSDdata.SlotDefinitions.Length - 1).Default_Module = Val(DefaultModule)
                 GSDdata.GSDdata.SlotDefinitions(GSDdata.GSDdata.SlotDefinitions.Length - 1).Modules = ModuleReference
 
             End If
