@@ -184,7 +184,7 @@ Public Class clsGSDML
                 Array.Sort(Slots)
                 Return Slots
 
-            ElseIf InStr(AllowedInSlots, "..") > 0 Then
+            ElseIf InStr(AllowedInSlots, "..") > 0 AndAlso InStr(Trim(Left(AllowedInSlots, InStr(AllowedInSlots, "..") - 1)), " ") = 0 Then
                 Dim Lower As Integer = Val(Left(AllowedInSlots, InStr(AllowedInSlots, "..") - 1))
                 AllowedInSlots = Trim(Mid(AllowedInSlots, InStr(AllowedInSlots, "..") + 2, AllowedInSlots.Length))
                 Dim Upper As Integer
