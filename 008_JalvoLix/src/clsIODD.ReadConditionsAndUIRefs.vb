@@ -270,6 +270,8 @@ Partial Public Class clsIODD
             Array.Sort(S, UIRef)
         End If
 
+        Return True
+
     End Function
 
     ''' <summary>
