@@ -154,6 +154,7 @@ Partial Public Class clsIODD
             For Each language In ETC.Language
                 If language.xmllang = sCultureINFO Then Exit For
             Next
+            If language.xmllang <> sCultureINFO Then language = ETC.Language(0)
         End If
         '  FIND THE TEXT ID and RETURN VALUE
         For Each text In language.Text
@@ -198,6 +199,7 @@ Partial Public Class clsIODD
             For Each language In ETC.Language
                 If language.xmllang = sCultureINFO Then Exit For
             Next
+            If language.xmllang <> sCultureINFO Then language = ETC.Language(0)
         End If
 
         ' LOOK FOR VALUES IN CULTURE INFO
