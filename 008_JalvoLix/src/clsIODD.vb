@@ -368,7 +368,7 @@ Partial Public Class clsIODD
                 Stamp.crc = CUInt(Val(xLib.XmlGetValue(Text, Path, "crc")))
 
                 Path = "IODevice\Stamp\Checker"
-                Stamp.Checker.Name = xLib.XmlGetValue(Text, Path, "Name")
+                Stamp.Checker.Name = xLib.XmlGetValue(Text, Path, "name")
                 Stamp.Checker.version = xLib.XmlGetValue(Text, Path, "version")
 
                 Return clsErr.Code.ok
