@@ -402,13 +402,11 @@ Public Class clsOnlineSimulation
 
                         Case e_Var_335_1.V_DirectParameterPage1
                         Case Else
-                            Stop
                             Return False
                     End Select
-                    ' Subindex 0 always leaves here; any other subindex reaches the Stop below.
+                    ' Subindex 0 always leaves here; any other subindex returns False.
                     Exit Function
                 End If
-                Stop
             Case Else
         End Select
     End Function
@@ -593,21 +591,21 @@ Public Class clsOnlineSimulation
 
 
         'Teach with output bit 7
-        Static TeachActive As Boolean = False
+        Static TeachActive(7) As Boolean
         ' Teach acts on the rising edge of output bit 7: the current distance, without cam flags,
         ' becomes the basing point once and shows in the relative value from the next read.
-        ' TeachActive is Static, so edge detection is shared by all ports.
+        ' TeachActive is Static and kept per port, so each port detects its own edge.
         If (OutputData(Port).Data(0) And &H80) Then
 
-            If Not TeachActive Then
+            If Not TeachActive(Port) Then
                 Param(Port, 210, 0, 0) = (InputData(Port).Data(0) And &HF)
                 Param(Port, 210, 0, 1) = InputData(Port).Data(1)
 
             End If
 
-            TeachActive = True
+            TeachActive(Port) = True
         Else
-            TeachActive = False
+            TeachActive(Port) = False
         End If
 
     End Sub
