@@ -181,7 +181,7 @@ Public Class clsProject
 
                     ' For PN, the identifier of the slot 0 module becomes the module ident mask;
                     ' the first slot 0 module found wins.
-                    If Desig = "PN" Then
+                    If Desig = "PN" And Not IsNothing(ItemD.ModuleItem) Then
                         'foreach item in module do if slot = 0 then send IdentNumber
                         For i As Integer = 0 To ItemD.ModuleItem.Length - 1
                             If ItemD.ModuleItem(i).Slot = 0 Then
@@ -1899,6 +1899,10 @@ Public Class clsProject
             Devices(c).CatalogInfo = se.CatalogInfo
         Else
             MsgBox(msg("DeviceInCatalogReq"), MsgBoxStyle.Critical)
+            ReDim Preserve Devices(c - 1)
+            Dev.IOL_Master_Ports(Port).Pin4.IOLname = ""
+            Cursor.Current = Cursors.Default
+            Exit Sub
         End If
 
         Devices(c).IOD1 = New clsDevice
@@ -1906,6 +1910,10 @@ Public Class clsProject
         If ErrCode <> clsErr.Code.ok Then
             MsgBox("System Error: IO-Link Catalog corrupt", MsgBoxStyle.Critical)
             Devices(c).IOD1 = Nothing
+            ReDim Preserve Devices(c - 1)
+            Dev.IOL_Master_Ports(Port).Pin4.IOLname = ""
+            Cursor.Current = Cursors.Default
+            Exit Sub
         End If
         ' Pin4 of the master's port takes its identity and process data size from the IODD. These
         ' writes go to Dev; since s_Device is a class, they reach the topology only if Dev is the
