@@ -59,6 +59,7 @@ Public Class clsStructuredTables
     Public Sub WriteProcessDataStructureToGrid(ByRef D As clsDevice, ByRef Grid As DataGridView, ByRef VariablesContextMenuStrip As ContextMenuStrip)
         Grid.ShowCellToolTips = True
         Grid.RowCount = 0
+        ReDim Me.ProcessDataInRow(-1)
         Dim r As Integer = 0
 
         If D.ProcessDataInBitLength > 0 Then
@@ -299,9 +300,9 @@ Public Class clsStructuredTables
                             .Variable.VariableId = D.ProcessDataIn.id
                             .Variable.subindex = i + 1
                             .Text = D.GetText(D.ProcessDataIn.Name.textId) & "(" & i + 1 & ")"
-                            ' Inside Case "ArrayT" this stores the array's own type name, not the
-                            ' element type.
-                            .xsitype = D.ProcessDataIn.Datatype.xsitype
+                            ' Inside Case "ArrayT" this stores the element type, not the
+                            ' array's own type name.
+                            .xsitype = D.ProcessDataIn.Datatype.SimpleDatatype.xsitype
 
                             'The variable in returned in IODD-De-Informationsanteil and may be translated
                             .Variable.unit = D.GetUnitAbbr(D.GetProcessDataRecordItemInfo(D.ProcessDataIn.id, 0).unitCode)
@@ -395,7 +396,7 @@ Public Class clsStructuredTables
                             .Variable.VariableId = D.ProcessDataOut.id
                             .Variable.subindex = i + 1
                             .Text = D.GetText(D.ProcessDataOut.Name.textId) & "(" & i + 1 & ")"
-                            .xsitype = D.ProcessDataOut.Datatype.xsitype
+                            .xsitype = D.ProcessDataOut.Datatype.SimpleDatatype.xsitype
 
                             'The variable in returned in IODD-De-Informationsanteil and may be translated
                             .Variable.unit = D.GetUnitAbbr(D.GetProcessDataRecordItemInfo(D.ProcessDataOut.id, 0).unitCode)
@@ -504,6 +505,9 @@ Public Class clsStructuredTables
     Public Sub WriteMenuStructureToGrid(ByRef D As clsDevice, ByRef Grid As DataGridView, Check As Boolean, ByRef VariablesContextMenuStrip As ContextMenuStrip, UserRole As clsDevice.e_UserRole)
         Grid.ShowCellToolTips = True
         Grid.RowCount = 0
+        ' Edits not yet written stay marked on the new rows of their variable.
+        Dim OldRows() As s_VariableInRow = Me.VariableInRow
+        ReDim Me.VariableInRow(-1)
         ' The grid must have a column named "C_Unit"; otherwise Columns returns Nothing and
         ' reading Index throws.
         Dim UnitColumn As Integer = Grid.Columns("C_Unit").Index
@@ -533,6 +537,11 @@ Public Class clsStructuredTables
                 Me.VariableInRow(Row).displayFormat = Menu(i).displayFormat
                 Me.VariableInRow(Row).gradient = Menu(i).gradient
                 Me.VariableInRow(Row).offset = Menu(i).offset
+                If Not IsNothing(OldRows) Then
+                    For Each o As s_VariableInRow In OldRows
+                        If o.Edited And o.VariableId = Menu(i).VariableId Then Me.VariableInRow(Row).Edited = True
+                    Next
+                End If
 
                 If Menu(i).displayFormat <> "Button" Then
                     If Not Check Then
