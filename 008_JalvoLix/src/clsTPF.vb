@@ -156,15 +156,18 @@ Public Class ClsTPF
                 Try
                     ' The file is copied and then deleted, which amounts to a move. Failures of
                     ' either step are swallowed, and fileName is switched to the TPF folder
-                    ' regardless.
+                    ' only when both succeed.
                     FileCopy(fileName, My.Application.Info.DirectoryPath & "\TPF\" & tpfName)
                     Kill(fileName)
+                    fileName = My.Application.Info.DirectoryPath & "\TPF\" & tpfName
                 Catch
                 End Try
+            Else
+                fileName = My.Application.Info.DirectoryPath & "\TPF\" & tpfName
             End If
-            fileName = My.Application.Info.DirectoryPath & "\TPF\" & tpfName
         End If
         oReader = New XmlTextReader(fileName)
+        Try
         ' With no resolver, external DTDs and entities referenced by the file are not fetched.
         CType(oReader, XmlTextReader).XmlResolver = Nothing
         With oReader
@@ -280,11 +283,11 @@ Public Class ClsTPF
                                             End Select
                                         Case "SubsystemItem"
                                             ' This runs for every SubsystemItem attribute and
-                                            ' writes the General default each time. The
-                                            ' subsystem's own BusCategory attribute only survives
-                                            ' if it is read after the ID and Name attributes.
+                                            ' writes the General default only while no bus
+                                            ' category is set. The subsystem's own BusCategory
+                                            ' attribute survives in any attribute order.
                                             ReDim Preserve IIF.SubsystemItem(SSItNr)
-                                            IIF.SubsystemItem(SSItNr).BusCategory = IIF.General.gBusCategory
+                                            If IIF.SubsystemItem(SSItNr).BusCategory Is Nothing Then IIF.SubsystemItem(SSItNr).BusCategory = IIF.General.gBusCategory
                                             Select Case .Name
                                                 Case "BusCategory" : IIF.SubsystemItem(SSItNr).BusCategory = .Value
                                                 Case "ID" : IIF.SubsystemItem(SSItNr).ID = .Value
@@ -451,6 +454,9 @@ Public Class ClsTPF
             End While
             .Close()
         End With
+        Finally
+            oReader.Close()
+        End Try
         oReader = Nothing
         Return ""
     End Function
@@ -495,13 +501,15 @@ Public Class ClsTPF
     End Property
     ''' <summary>
     ''' Linear search with an exact, case-sensitive match on DeviceReference, where the first match
-    ''' wins. On failure, SubSys and Dev hold the last items visited. This throws if SubsystemItem,
-    ''' or any subsystem's DeviceItem, is still Nothing.
+    ''' wins. On failure, SubSys and Dev hold the last items visited. A SubsystemItem or DeviceItem
+    ''' array that is still Nothing is treated as empty.
     ''' </summary>
     Private Function FindPath(ByVal DevRef As String, ByRef SubSys As t_InvocationInterface.t_SubsystemItem, ByRef Dev As t_InvocationInterface.t_SubsystemItem.t_DeviceItem) As Boolean
         Dim SubSysIt As Integer, DevIt As Integer
+        If IIF.SubsystemItem Is Nothing Then Return False
         For SubSysIt = IIF.SubsystemItem.GetLowerBound(0) To IIF.SubsystemItem.GetUpperBound(0)
             SubSys = Me.IIF.SubsystemItem(SubSysIt)
+            If SubSys.DeviceItem Is Nothing Then Continue For
             For DevIt = SubSys.DeviceItem.GetLowerBound(0) To SubSys.DeviceItem.GetUpperBound(0)
                 Dev = SubSys.DeviceItem(DevIt)
                 If Dev.DeviceReference = DevRef Then Return True
