@@ -167,7 +167,9 @@ Public Class clsText
     Function Getmsg(ByVal Name As String) As String
         Dim i, k As Integer
         Getmsg = ""
+        If IsNothing(ModuleTexts) Then Return "#" & Name & "#"
         For i = 0 To ModuleTexts.Length - 1
+            If IsNothing(ModuleTexts(i).ObjectTexts) Then Continue For
             For k = 0 To ModuleTexts(i).ObjectTexts.Length - 1
                 ' Messages are TextItems with Object="msg" and Property set to the message name.
                 ' All modules are searched, and the first match wins.
@@ -205,6 +207,7 @@ Public Class clsText
         Dim i, k As Integer
         Dim ModulIdx As Integer = -1
         Dim t1, t2 As String
+        If IsNothing(ModuleTexts) Then Exit Sub
         For i = 0 To ModuleTexts.Length - 1
             If ModuleTexts(i).ModuleName = Modul Then
                 ModulIdx = i
@@ -212,7 +215,7 @@ Public Class clsText
             End If
         Next
 
-        If ModulIdx > -1 Then
+        If ModulIdx > -1 AndAlso Not IsNothing(ModuleTexts(ModulIdx).ObjectTexts) Then
             For k = 0 To ModuleTexts(ModulIdx).ObjectTexts.Length - 1
                 ' Names are lowercased on both sides, so matching ignores case.
                 t1 = LCase(ModuleTexts(ModulIdx).ObjectTexts(k).ObjectName)
