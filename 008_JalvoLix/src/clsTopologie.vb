@@ -293,7 +293,7 @@ Public Class clsTopologie
                                         ' Ports beyond the saved device's port count are cleared.
                                         ' With 8 imported and 4 saved ports, ports 4 to 7 end up
                                         ' empty.
-                                        If Dev.IOL_Master_Ports.Length > j Then
+                                        If IsNothing(Dev.IOL_Master_Ports) = False AndAlso Dev.IOL_Master_Ports.Length > j Then
                                             With Project.Devices(i).IOL_Master_Ports(j).Pin4
                                                 .DeviceID = Dev.IOL_Master_Ports(j).Pin4.DeviceID
                                                 .VendorID = Dev.IOL_Master_Ports(j).Pin4.VendorID
