@@ -199,7 +199,7 @@ Public Class clsXMLInfo
         StrA = Col_IODD.AllKeys
 
         For Each Str In StrA
-            If Mid(Str, 1, Path.Length) = Path Then
+            If Mid(Str, 1, Path.Length) = Path AndAlso (Str.Length = Path.Length OrElse Mid(Str, Path.Length + 1, 1) = "(" OrElse Mid(Str, Path.Length + 1, 1) = "\") Then
                 If Mid(Str, Path.Length + 1, 1) = "(" Then
                     Index1 = Path.Length + 1
                     Index2 = InStr(Mid(Str, Index1), ")") + Index1 - 1
@@ -230,6 +230,7 @@ Public Class clsXMLInfo
             StartPosOfPath = Index2 + 1
             If Val(Mid(Path, Index1 + 1, Index2 - Index1 - 1)) = 0 Then
                 Path = Mid(Path, 1, Index1 - 1) & Mid(Path, Index2 + 1)
+                StartPosOfPath = Index1
             End If
         Loop
         Return (Path)
