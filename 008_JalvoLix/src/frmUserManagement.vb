@@ -10,7 +10,7 @@ Public Class frmUserManagement
         Texts.SetLanguage(Name, Me)
 
         'gototh First Tabpage (a tabpage is the layer and needs selection!!)
-        TabC1.TabPages.Item("TP_Common").Select()
+        TabC1.SelectedTab = TabC1.TabPages.Item("TP_Common")
 
         'look to the role tabpages
         cbPwHide1.Checked = True
