@@ -120,7 +120,12 @@ Module modCommon
                 MsgBox(msg("ApplicationRunning"), MsgBoxStyle.Critical)
             End If
             If bAppActivate = True Then
-                AppActivate(System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName)(0).Id)
+                For Each P As System.Diagnostics.Process In System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName)
+                    If P.Id <> System.Diagnostics.Process.GetCurrentProcess.Id Then
+                        AppActivate(P.Id)
+                        Exit For
+                    End If
+                Next
             End If
             Return True
         End If
@@ -208,10 +213,11 @@ Module modCommon
                     Found = True
                     Exit For
                 End If
-                ' The recursive result is discarded. A match inside a child collection is
-                ' selected, but the caller receives False, and a later match can overwrite the
-                ' selection.
-                SelectNode(TV, TN.Nodes, Name)
+                ' A match inside a child collection is selected and ends the search with True.
+                If SelectNode(TV, TN.Nodes, Name) Then
+                    Found = True
+                    Exit For
+                End If
             Next
         End If
         Return Found
