@@ -35,7 +35,7 @@ Public Class ucDT_IODTgen
         SIMULATIONenable = True
 
         frmMain.MenueControl()
-        TabControl1.SelectedTab.Name = "Common"
+        TabControl1.SelectedTab = TabControl1.TabPages("Common")
         Busy = False
 
 
@@ -743,7 +743,8 @@ Public Class ucDT_IODTgen
 
         If ClosedByCR Then
             ClosedByCR = False
-        ElseIf ClosedByDialog Then
+        End If
+        If ClosedByDialog Then
             ClosedByDialog = False
 
         End If
