@@ -84,6 +84,7 @@ Public Module modCommon
 
     Public Function GetPath(ByVal fileName As String) As String
         If IsNothing(fileName) Then Return ""
+        If InStr(fileName, "\") = 0 And InStr(fileName, "/") = 0 Then Return ""
         While Right(fileName, 1) <> "\" And Right(fileName, 1) <> "/"
             fileName = Left(fileName, Len(fileName) - 1)
         End While
@@ -193,8 +194,11 @@ Public Module modCommon
         Dim result As Image = Nothing
         If My.Computer.FileSystem.FileExists(file) Then
             Dim fs As New System.IO.FileStream(file, IO.FileMode.Open, IO.FileAccess.Read)
-            result = Image.FromStream(fs)
-            fs.Close()
+            Try
+                result = Image.FromStream(fs)
+            Finally
+                fs.Close()
+            End Try
         End If
         Return result
     End Function
@@ -360,7 +364,7 @@ Public Module modCommon
 
                 Case eFormat.chr 'String: the signs of string are transfered in the System.Byte[]
                     Dim toCopy As Int32 = Bytes.Length - 1
-                    If length <> -1 Then toCopy = length - 1
+                    If length <> -1 And length - 1 < toCopy Then toCopy = length - 1
 
                     DisplayByteString = ""
                     For j = 0 To toCopy
@@ -455,7 +459,9 @@ Public Module modCommon
         AppPrevInstance = System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName).Length
         If AppPrevInstance > 1 Then
             If bAppActivate Then
-                AppActivate(System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName)(0).Id)
+                For Each p As System.Diagnostics.Process In System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName)
+                    If p.Id <> System.Diagnostics.Process.GetCurrentProcess.Id Then AppActivate(p.Id) : Exit For
+                Next
             End If
         End If
         AppPrevInstance -= 1
@@ -493,7 +499,9 @@ Public Module modCommon
         If Not vDir Is Nothing Then
             Dim fcol As Shell32.FolderItems
             'Which files have to store
-            fcol = objShell.NameSpace(File).Items
+            Dim vSrc As Shell32.Folder = objShell.NameSpace(File)
+            If vSrc Is Nothing Then Return False
+            fcol = vSrc.Items
             'store unzipped files in the directory
             vDir.CopyHere(fcol, Type.Missing)
             Return True
@@ -535,7 +543,7 @@ Public Module modCommon
 
                 LogQueue.Clear()
                 If Not My.Computer.FileSystem.DirectoryExists(PathUserData & cTempPath) Then Exit Sub 'avoid error blue message 
-                If My.Computer.FileSystem.FileExists(PathUserData & "\Temp\logfile,txt") Then My.Computer.FileSystem.DeleteFile(PathUserData & "\Temp\logfile,txt")
+                If My.Computer.FileSystem.FileExists(PathUserData & "\Temp\" & c_FileName_Logfile) Then My.Computer.FileSystem.DeleteFile(PathUserData & "\Temp\" & c_FileName_Logfile)
                 LogFileWriter = My.Computer.FileSystem.OpenTextFileWriter(PathUserData & "\Temp\" & c_FileName_Logfile, True)
                 FullControlFile(PathUserData & "\Temp\" & c_FileName_Logfile)
 
