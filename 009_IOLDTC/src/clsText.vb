@@ -205,9 +205,9 @@ Public Class clsText
                 If Texts(i).excluded Then Return ""
                 ' When the code's English default differs from the stored one, and English has
                 ' been the only language set so far, a second entry with the same textId is
-                ' appended and flagged isDefaultNotEqual. The lookup returns the first match, so
+                ' appended once and flagged isDefaultNotEqual. The lookup returns the first match, so
                 ' the appended entry is only carried into the file for translators.
-                If Texts(i).defaultText <> DefaultText And Language = e_Language.en And Language = vLanguageBeforeChange And Not Texts(i).excluded Then
+                If Texts(i).defaultText <> DefaultText And Language = e_Language.en And Language = vLanguageBeforeChange And Not Texts(i).excluded And Not HasDefaultEntry(TextId, DefaultText) Then
                     ' The loop bound was fixed when the loop started, so the loop never reaches
                     ' this appended element.
                     ReDim Preserve Texts(Texts.Length)
@@ -220,7 +220,7 @@ Public Class clsText
                 End If
                 ' The fallback order is the current language, then English, then the default
                 ' passed by the code.
-                If Texts(i).text(vLanguage) <> "" Then
+                If vLanguage < NbLng AndAlso Texts(i).text(vLanguage) <> "" Then
                     Return Texts(i).text(vLanguage)
                 ElseIf Texts(i).text(e_Language.en) <> "" Then
                     Return Texts(i).text(e_Language.en)
@@ -238,6 +238,13 @@ Public Class clsText
         Texts(Texts.Length - 1).isNew = True
         ReDim Texts(Texts.Length - 1).text(NbLng - 1)
         Return DefaultText
+    End Function
+
+    Private Function HasDefaultEntry(ByVal TextId As String, ByVal DefaultText As String) As Boolean
+        For Each t As clsTextElement In Texts
+            If t.textId = TextId And t.defaultText = DefaultText Then Return True
+        Next
+        Return False
     End Function
 
     'Rekursive Funktion die bei als Parameter übergebenen Container alle Properties Text von Objekten mit Inhalt überschreibt
