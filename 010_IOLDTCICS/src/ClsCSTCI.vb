@@ -105,12 +105,12 @@ Public Class ClsCSTCI
         Public Function Disconnect(ByRef ProgObject As IFdtCommunication) As Boolean
             Try
                 Dim ret As Boolean
-                ' Only this category value selects the Profinet disconnect schema. Every other
-                ' value uses the Profibus one.
-                If buscat = "DFC98364-DAB8-493B-BB92-23B3F92FEBCD" Then
-                    ret = ProgObject.DisconnectRequest(myUUID, modFDTSchemaProfinet.XMLDisconnectRequest(BusAddress, myCR).ToString)
-                Else
+                ' Only the Profibus category value selects the Profibus disconnect schema. Every
+                ' other value uses the Profinet one.
+                If buscat = "036D1499-387B-11D4-86E1-00E0987270B9" Then
                     ret = ProgObject.DisconnectRequest(myUUID, modFDTSchemaProfibus.XMLDisconnectRequest(BusAddress, myCR).ToString)
+                Else
+                    ret = ProgObject.DisconnectRequest(myUUID, modFDTSchemaProfinet.XMLDisconnectRequest(BusAddress, myCR).ToString)
                 End If
                 If ret Then
                     Zustand = eZustand.eCLOSE
@@ -123,7 +123,7 @@ Public Class ClsCSTCI
 
         Public Function Connect(ByRef progobject As IFdtCommunication) As Boolean
             'Sonderfall Connecting
-            If Zustand <> eZustand.eCLOSE Then
+            If Zustand <> eZustand.eCLOSE AndAlso Zustand <> eZustand.eERROR Then
                 Return True
             End If
             Dim retval As Boolean
@@ -254,6 +254,8 @@ Public Class ClsCSTCI
                 For ctr = 0 To myLen - 1
                     RecData(ctr) = data(ctr)
                 Next
+            Else
+                RecData = Nothing
             End If
             ParamResult = 0
             bReadConfirmation = True
@@ -332,6 +334,7 @@ Public Class ClsCSTCI
             Next
             CRs.Clear()
         End If
+        Return True
     End Function
 
     ''' <summary>
