@@ -32,6 +32,7 @@ Public Class clsCS_Comm
         ' messages. The Return paths clear the flag again.
         If inwork Then System.Diagnostics.Debugger.Break()
         inwork = True
+        Try
         Dim SendBytes(7) As Byte
         Dim Response() As Byte
         Dim Errc As Integer
@@ -108,7 +109,8 @@ Public Class clsCS_Comm
                             Return &H1000 ' Default reply error in case of missing response
                         End If
                     Case Else
-                        System.Diagnostics.Debugger.Break()
+                        If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
+                        Threading.Thread.Sleep(100)
                 End Select
             Next
             inwork = False
@@ -117,6 +119,9 @@ Public Class clsCS_Comm
             inwork = False
             Return &HFFF0
         End If 'if write-request ok
+        Finally
+            inwork = False
+        End Try
     End Function
     ''' <summary>
     ''' Writes parameter to connected field-device
@@ -176,6 +181,8 @@ Public Class clsCS_Comm
                             Else
                                 Return &H1000 'Default error
                             End If
+                        Else
+                            Threading.Thread.Sleep(100)
                         End If
                     Case Else
                         Return &H1000 'Default error
