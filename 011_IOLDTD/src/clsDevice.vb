@@ -254,17 +254,17 @@ Partial Public Class clsDevice
                         'Record
                         For item As Integer = 1 To VariableInstances(vicnt).varType.Datatype.RecordItem.Length
                             If VariableInstanceItemValues(i).subindex = VariableInstances(vicnt).Value.InstanceItemValues(item).subindex Then
-                                VariableInstances(vicnt).Value.InstanceItemValues(item).State = VariableInstanceItemValues(i).State
-                                VariableInstances(vicnt).Value.InstanceItemValues(item).Value = VariableInstanceItemValues(i).Value
-                                VariableInstances(vicnt).Value.InstanceItemValues(item).Err = VariableInstanceItemValues(i).Err
+                                VariableInstance(VariableInstanceItemValues(i).index).Value.InstanceItemValues(item).State = VariableInstanceItemValues(i).State
+                                VariableInstance(VariableInstanceItemValues(i).index).Value.InstanceItemValues(item).Value = VariableInstanceItemValues(i).Value
+                                VariableInstance(VariableInstanceItemValues(i).index).Value.InstanceItemValues(item).Err = VariableInstanceItemValues(i).Err
                                 Exit For
                             End If
                         Next item
                     Else
                         'Wert eintragen
-                        VariableInstances(vicnt).Value.InstanceItemValues(0).State = VariableInstanceItemValues(i).State
-                        VariableInstances(vicnt).Value.InstanceItemValues(0).Value = VariableInstanceItemValues(i).Value
-                        VariableInstances(vicnt).Value.InstanceItemValues(0).Err = VariableInstanceItemValues(i).Err
+                        VariableInstance(VariableInstanceItemValues(i).index).Value.InstanceItemValues(0).State = VariableInstanceItemValues(i).State
+                        VariableInstance(VariableInstanceItemValues(i).index).Value.InstanceItemValues(0).Value = VariableInstanceItemValues(i).Value
+                        VariableInstance(VariableInstanceItemValues(i).index).Value.InstanceItemValues(0).Err = VariableInstanceItemValues(i).Err
                         Exit For
                     End If
                 End If
