@@ -197,11 +197,11 @@ Public Class clsFloat32
             ' With several ranges, a value outside all of them is rejected. With exactly one
             ' range, it is clamped to the nearer bound and still reported as ok.
             If vDT.ValueRange.Length > 1 Then Return Datatype_Interface.eUIInputError.notValid
-            If Value < CSng(vDT.ValueRange(0).LowerValue) Then
+            If Value < CSng(Val(vDT.ValueRange(0).LowerValue)) Then
                 xmlValue = vDT.ValueRange(0).LowerValue.ToString
                 xmlValue = xmlValue.Replace(",", ".")           '30.09.2015: Problematisch für die Online-Dokumentation: Komma ersetzen
                 Return Datatype_Interface.eUIInputError.ok
-            ElseIf Value > CSng(vDT.ValueRange(0).UpperValue) Then
+            ElseIf Value > CSng(Val(vDT.ValueRange(0).UpperValue)) Then
                 xmlValue = vDT.ValueRange(0).UpperValue.ToString
                 xmlValue = xmlValue.Replace(",", ".")                 '30.09.2015: Problematisch für die Online-Dokumentation: Komma ersetzen
                 Return Datatype_Interface.eUIInputError.ok
