@@ -173,6 +173,7 @@ Partial Public Class clsIODI
         End If
     End Function
     Private ReadVariable_Flag As Boolean = False
+    Private ReadVariable_Token As Object
     Private ReadVariable_IOLEC As System.UInt16 = 0
     Private ReadVariable_Data() As Byte
     Private sync As Boolean = False
@@ -256,7 +257,7 @@ Partial Public Class clsIODI
             ss = Mid(ItemName, InStr(ItemName, "(") + 1, InStr(ItemName, ")") - InStr(ItemName, "(") - 1)
             If Not IsNumeric(ss) Then Return IOLDT_IODI.iIODI.eIODIError.NoNumber_Or_SizeZero
             ' A subindex of 0 is rejected here because element numbers start at 1.
-            If Val(ss) = 0 Then Return IOLDT_IODI.iIODI.eIODIError.NoNumber_Or_SizeZero
+            If Val(ss) <= 0 Then Return IOLDT_IODI.iIODI.eIODIError.NoNumber_Or_SizeZero
             RecordItem = vDev.DeviceType.ProfileBody.DeviceFunction.GetVariable(VarName)
             If IsNothing(RecordItem) Then Return IOLDT_IODI.iIODI.eIODIError.Variable_Not_Found
             Index = RecordItem.index
@@ -340,7 +341,11 @@ Partial Public Class clsIODI
         If vDev.DCI.IOL_GetCommState() = CI.eDeviceConnected.COM Or vDev.DCI.IOL_GetCommState() = CI.eDeviceConnected.SIO Then
             If ParComm() = True Then
                 ReadVariableDirect_Flag = False
-                vDev.DCI.IOL_ReadReq(Index, Subindex, AddressOf ReadVariableDirect1)
+                Dim token As New Object
+                ReadVariableDirect_Token = token
+                vDev.DCI.IOL_ReadReq(Index, Subindex, Sub(Port As UInteger, Idx As Integer, si As Integer, ByRef d() As Byte, ByRef ec As UInt16, ByRef er As CI.eError)
+                                                          If token Is ReadVariableDirect_Token Then ReadVariableDirect1(Port, Idx, si, d, ec, er)
+                                                      End Sub)
                 ' 251 polls of 20 ms, so the wait lasts about 5 s.
                 For i = 0 To 250
                     If ReadVariableDirect_Flag = True Then
@@ -368,6 +373,7 @@ Partial Public Class clsIODI
         Return 999
     End Function
     Private ReadVariableDirect_Flag As Boolean = False
+    Private ReadVariableDirect_Token As Object
     Private ReadVariableDirect_Data() As Byte
     Private ReadVariableDirect_IOLEC As System.UInt16
     Private ReadVariableDirect_EC As IOLDT_CI.CI.eError
@@ -402,13 +408,13 @@ Partial Public Class clsIODI
         End If
     End Function
     Private Sub WriteVariableDirect1(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef IOL_ErrorCode As UInt16, ByRef err As CI.eError)
-        WriteVariableDirectSync = True
         WriteVariableDirectErr = IOL_ErrorCode
         ' A transport error replaces the IOL code with 999, so callers cannot tell it apart
         ' from a timeout.
         If err <> CI.eError.no_error Then
             WriteVariableDirectErr = 999
         End If
+        WriteVariableDirectSync = True
     End Sub
 
     ''' <summary>
@@ -422,7 +428,11 @@ Partial Public Class clsIODI
         If ReadFromDevice Then
             If Not ParComm() Then Return iIODI.eIODIError.timeout
             ReadVariable_Flag = False
-            vDev.DCI.IOL_ReadReq(Index, Subindex, AddressOf ReadVariable1)
+            Dim token As New Object
+            ReadVariable_Token = token
+            vDev.DCI.IOL_ReadReq(Index, Subindex, Sub(Port As UInteger, Idx As Integer, si As Integer, ByRef d() As Byte, ByRef ec As UInt16, ByRef er As CI.eError)
+                                                      If token Is ReadVariable_Token Then ReadVariable1(Port, Idx, si, d, ec, er)
+                                                  End Sub)
             For i As Integer = 0 To 250
                 If ReadVariable_Flag Then Exit For
                 System.Windows.Forms.Application.DoEvents()
