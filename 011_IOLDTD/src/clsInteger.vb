@@ -184,13 +184,13 @@ Public Class clsInteger
         Dim i64 As Long = 0
         ' The first byte is the most significant: 01 2C gives 300.
         For i = bytes.Length - 1 To 0 Step -1
-            i64 += bytes(i) * (2 ^ ((bytes.Length - 1 - i) * 8))
+            i64 = i64 Or (CLng(bytes(i)) << ((bytes.Length - 1 - i) * 8))
         Next i
 
 
         ' This sign-extends from bit bitLength-1. With 16 bits 65535 becomes -1; with 12 bits
         ' in two bytes 4095 becomes -1.
-        If i64 >= 2 ^ (vDT.bitLength - 1) Then i64 -= 2 ^ (vDT.bitLength)
+        If vDT.bitLength < 64 AndAlso i64 >= (1L << (vDT.bitLength - 1)) Then i64 = i64 - (1L << (vDT.bitLength - 1)) - (1L << (vDT.bitLength - 1))
         value = i64.ToString
         Return Datatype_Interface.eDataReadError.ok
     End Function
@@ -246,6 +246,9 @@ Public Class clsInteger
                     If LCase(Mid(inputValue, 1, 2)) = "0x" Then
                         aktValueLng = CLng("&H" & Mid(inputValue, 3))
                         Return CheckRange(aktValueLng, xmlValue)
+                    ElseIf LCase(Mid(inputValue, 1, 2)) = "0b" Then
+                        aktValueLng = Convert.ToInt64(Mid(inputValue, 3), 2)
+                        Return CheckRange(aktValueLng, xmlValue)
                     End If
                 Catch ex1 As Exception
                     Try
@@ -284,10 +287,10 @@ Public Class clsInteger
             End If
         End If
         ' Without ValueRange the value is clamped to the signed range of bitLength.
-        Dim minVal As Long = -CLng(2 ^ (vDT.bitLength - 1))
+        Dim minVal As Long = If(vDT.bitLength = 64, Long.MinValue, -CLng(2 ^ (vDT.bitLength - 1)))
         ' The maximum is built as (2^(n-2) - 1) + 2^(n-2); for 8 bits that is 63 + 64 = 127,
         ' with a minimum of -128.
-        Dim maxVal As Long = CLng(2 ^ (vDT.bitLength - 2) - 1) + CLng(2 ^ (vDT.bitLength - 2))
+        Dim maxVal As Long = If(vDT.bitLength = 64, Long.MaxValue, CLng(2 ^ (vDT.bitLength - 2) - 1) + CLng(2 ^ (vDT.bitLength - 2)))
         If Value < minVal Then
             xmlValue = minVal.ToString
         ElseIf Value > maxVal Then
