@@ -229,14 +229,15 @@ Public Class clsUInteger
                         Return CheckRange(uival, xmlValue)
                     End If
                 Catch ex1 As Exception
-                    Try                                                                 'binary value
-                        If LCase(Mid(inputValue, 1, 2)) = "0b" Then
-                            uival = CULng("&B" & Mid(inputValue, 3))
-                            Return CheckRange(uival, xmlValue)
-                        End If
-                    Catch ex2 As Exception              'no good value
-                        Return Datatype_Interface.eUIInputError.notValid
-                    End Try
+                    Return Datatype_Interface.eUIInputError.notValid
+                End Try
+                Try                                                                     'binary value
+                    If LCase(Mid(inputValue, 1, 2)) = "0b" Then
+                        uival = Convert.ToUInt64(Mid(inputValue, 3), 2)
+                        Return CheckRange(uival, xmlValue)
+                    End If
+                Catch ex2 As Exception              'no good value
+                    Return Datatype_Interface.eUIInputError.notValid
                 End Try
                 Return Datatype_Interface.eUIInputError.notValid
             End Try
