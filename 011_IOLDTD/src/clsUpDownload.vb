@@ -111,6 +111,10 @@ Partial Public Class clsUpDownload
         Dim data() As Byte
         If vD.DeviceType.IOLCommNetProfile.IOLRevision <> iIODI.eIOLRevision.V1_0_1 Then
             If vD.DeviceType.ProfileBody.DeviceFunction.Features.blockParameter = True Then
+                If IsNothing(vD.DCI) = True Then
+                    UpDownActive = False
+                    Return eErr.noConnection
+                End If
                 data = New Byte() {1}
                 vD.DCI.IOL_WriteReq(2, 0, data, AddressOf Upload2)
                 ' 601 polls of 10 ms give about 6 s. Exit For leaves time at 0 or above, and
@@ -164,11 +168,13 @@ Partial Public Class clsUpDownload
                         Exit For
                     Case eErr.waiting
                     Case Else
+                        EndBlockUpload()
                         UpDownActive = False
                         Return SyncFlag
                 End Select
             Next
             If time < 0 Then
+                EndBlockUpload()
                 UpDownActive = False
                 Return eErr.TimeOut
             Else
@@ -221,6 +227,15 @@ Partial Public Class clsUpDownload
     End Sub
     Private Sub Upload3(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef IOL_ErrorCode As UInt16, ByRef err As CI.eError)
         If (err <> CI.eError.no_error) Or (IOL_ErrorCode <> 0) Then SyncFlag = eErr.ParamUploadEndFailed Else SyncFlag = eErr.ok
+    End Sub
+    Private Sub EndBlockUpload()
+        If vD.DeviceType.IOLCommNetProfile.IOLRevision <> iIODI.eIOLRevision.V1_0_1 Then
+            If vD.DeviceType.ProfileBody.DeviceFunction.Features.blockParameter = True Then
+                vD.DCI.IOL_WriteReq(2, 0, New Byte() {2}, AddressOf EndBlockUploadDone)
+            End If
+        End If
+    End Sub
+    Private Sub EndBlockUploadDone(ByVal Port As UInteger, ByVal Index As Integer, ByVal subindex As Integer, ByRef IOL_ErrorCode As UInt16, ByRef err As CI.eError)
     End Sub
 
     ''' <summary>
