@@ -245,8 +245,12 @@ Partial Public Class clsDeviceType
         Public Overrides ReadOnly Property bitlength() As Integer
             Get
                 If vDaT.xsitype = clsIODD.eDataTypeT.ArrayT Then
-                    ' The bit length of an array is count times the element length. Example: 4
+                    ' The bit length of an array is the element count times the element length,
+                    ' where a fixed length restriction overrides count. Example: 4
                     ' elements of 16 bits give 64.
+                    If vfixedLengthRestriction <> "" Then
+                        Return CInt(Val(vfixedLengthRestriction)) * vDaT.SimpleDatatype.bitLength
+                    End If
                     Return vDaT.count * vDaT.SimpleDatatype.bitLength
                 Else
                     Return vDaT.bitLength
