@@ -418,7 +418,7 @@ Public Class clsDeviceCatalog
             item = ArrKey(Pos1)
             For i = Pos1 + 1 To Pos2 + 1
                 IsDifferent = False
-                If item = "" Then
+                If item = "" And SortLevel = 0 Then
                     POS3 = Pos2
                     IsDifferent = True
                 Else
@@ -495,13 +495,14 @@ Public Class clsDeviceCatalog
                                 ArrKey(ii) = vDeviceT(ii).IODD.IOLCommNetProfile.IODDRevTxt
                                 IsTopRevison = True
                             Case 5
-                                ArrKey(Pos1 + POS3 - ii) = vDeviceT(ii).IODD.DocumentInfo.releaseDate
+                                ArrKey(ii) = vDeviceT(ii).IODD.DocumentInfo.releaseDate
                         End Select
                     Next ii
                     ' Array.Sort moves keys and devices together over Pos1..POS3.
                     Array.Sort(Of String, clsDeviceT)(ArrKey, vDeviceT, Pos1, POS3 - Pos1 + 1)
                     If IsTopRevison Then
                         Array.Reverse(vDeviceT, Pos1, POS3 - Pos1 + 1)
+                        Array.Reverse(ArrKey, Pos1, POS3 - Pos1 + 1)
                     End If
 
                     If SortLevel < 5 Then
@@ -640,6 +641,15 @@ Public Class clsDeviceCatalog
                                 DateTime1.Attributes = DateTime1.Attributes Xor System.IO.FileAttributes.ReadOnly
                             End If
                         Next
+                        'Remove older entries with the same main file name, the new entry stays last
+                        For iOld As Integer = vDeviceT.Length - 2 To 0 Step -1
+                            If vDeviceT(iOld).IODD.AssociatedFiles(0).Name = vDeviceT(vDeviceT.Length - 1).IODD.AssociatedFiles(0).Name Then
+                                For iShift As Integer = iOld To vDeviceT.Length - 2
+                                    vDeviceT(iShift) = vDeviceT(iShift + 1)
+                                Next
+                                ReDim Preserve vDeviceT(vDeviceT.Length - 2)
+                            End If
+                        Next
                         pathLoc = ""
                         Result = DeviceGUICatalog.Import(GetPath(file), _
                                                          vDeviceT(vDeviceT.Length - 1).IODD.ProfileBody.DeviceIdentity.vendorId, _
@@ -743,9 +753,9 @@ Public Class clsDeviceCatalog
                     ModifyList = True
                     'Delete associated files
                     For i = 0 To vDeviceT(ii).IODD.AssociatedFiles.Length - 1
-                        ' Description and language files (".xml") are deleted directly, with
-                        ' errors ignored. Other files, such as images, are deleted only when no
-                        ' other entry lists the same name.
+                        ' Description and language files (".xml") are deleted directly; a failed
+                        ' delete that leaves the file in place returns False. Other files, such as
+                        ' images, are deleted only when no other entry lists the same name.
                         If InStr(LCase(vDeviceT(ii).IODD.AssociatedFiles(i).Name), ".xml") > 0 Then
                             Try
                                 If IsPlainFileName(vDeviceT(ii).IODD.AssociatedFiles(i).Name) Then
@@ -757,6 +767,7 @@ Public Class clsDeviceCatalog
                                     My.Computer.FileSystem.DeleteFile(vPathToDevices & "\" & vDeviceT(ii).IODD.AssociatedFiles(i).Name)
                                 End If
                             Catch ex As Exception
+                                If My.Computer.FileSystem.FileExists(vPathToDevices & "\" & vDeviceT(ii).IODD.AssociatedFiles(i).Name) Then Return False
                             End Try
                         Else
                             FoundInOtherDevice = False
@@ -854,9 +865,14 @@ Public Class clsDeviceCatalog
                                                          vLanguage, _
                                                          l_devicet.IODD.ExternalTextCollection)
         If l_devicet.IODD.IOLCommNetProfile.IOLRevision = iIODI.eIOLRevision.V10 Then
-            ' For 1.0.1 entries the textId already holds display text. Sort level 3 wrote it there
-            ' (either the 1.1.1 name or the untouched original id), so it is not looked up again.
-            cci.DeviceName = l_devicet.IODD.ProfileBody.DeviceIdentity.DeviceName.textId
+            ' For 1.0.1 entries the textId may already hold display text written by sort level 3
+            ' (the 1.1.1 name). It is looked up first and used as it is when no text is found.
+            cci.DeviceName = xLib.GetInternationalText(l_devicet.IODD.ProfileBody.DeviceIdentity.DeviceName.textId, _
+                                                       vLanguage, _
+                                                       l_devicet.IODD.ExternalTextCollection)
+            If cci.DeviceName = "" Then
+                cci.DeviceName = l_devicet.IODD.ProfileBody.DeviceIdentity.DeviceName.textId
+            End If
         Else
             cci.DeviceName = xLib.GetInternationalText(l_devicet.IODD.ProfileBody.DeviceIdentity.DeviceName.textId, _
                                                        vLanguage, _
