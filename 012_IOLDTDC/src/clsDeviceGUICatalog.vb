@@ -58,11 +58,10 @@ Public Class clsDeviceGUICatalog
         For Each filename As String In FilesTemp
             Dim found As Boolean = False
             For Each f In Files
-                If f <> filename Then
+                If UCase(GetFile(f)) = UCase(GetFile(filename)) Then
+                    found = True
                     Exit For
                 End If
-                found = True
-                Exit For
             Next
             If Not found Then
                 My.Computer.FileSystem.DeleteFile(filename)
