@@ -1153,7 +1153,7 @@ Public Class clsIODD
                     ReDim Preserve CommNetworkProfile.TransportLayers.PhysicalLayer.Connection(i)
                     Path = "IODevice\CommNetworkProfile\TransportLayers\PhysicalLayer\Connection(" & i & ")"
                     Dim ss As Integer = i
-                    Dim Path1 As String = "IODevice\CommNetworkProfile\TransportLayers\PhysicalLayer\Connection\ProductRef"
+                    Dim Path1 As String = "IODevice\CommNetworkProfile\TransportLayers\PhysicalLayer\Connection(" & i & ")\ProductRef"
                     iVND = xLib.XmlGetNumberOfElements(sIODD, Path1)
                     For j = 0 To iVND - 1
                         ReDim Preserve CommNetworkProfile.TransportLayers.PhysicalLayer.Connection(i).ProductRef(j)
