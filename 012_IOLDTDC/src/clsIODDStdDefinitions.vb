@@ -160,6 +160,7 @@ Public Class clsIODDStdDefinitions
             For k = 0 To ExternalTextCollection.Language.Length - 1
                 If ExternalTextCollection.Language(k).xmllang = lx Then
                     MsgBox("system error 1001: ReadIODDStdDef", vbCritical, cTitel)
+                    bl = True
                 End If
             Next
             If bl = False Then
