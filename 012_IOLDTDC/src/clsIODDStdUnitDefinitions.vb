@@ -104,6 +104,7 @@ Public Class clsIODDStdUnitDefinitions
             For k = 0 To ExternalTextCollection.Language.Length - 1
                 If ExternalTextCollection.Language(k).xmllang = lx Then
                     MsgBox("system error 1001: ReadIODDUnitDef", vbCritical, cTitel)
+                    bl = True
                 End If
             Next
             If bl = False Then
