@@ -215,14 +215,15 @@ Public Class clsProject
       End If
     End If
 
-    ' With saveAs and a cancelled dialog, an existing file name is kept and the project is still
-    ' written there. With no name and a cancelled dialog, nothing is written and "" is returned.
+    ' With a cancelled or refused dialog, nothing is written and "" is returned.
     If vFileName = "" Or saveAs Then
       NewFileName = SaveAsDialog(LastPathSaveAsOpen)
-      If NewFileName <> "" Then vFileName = NewFileName
+      If NewFileName = "" Then Return ""
+      vFileName = NewFileName
     End If
     If vFileName <> "" Then
       WriteProjectFile()
+      If Not vWriteOk Then Return ""
       WriteProjectFolder()
       vChanged = False
     End If
@@ -261,7 +262,9 @@ Public Class clsProject
     End With
   End Function
   Private PathToDevices As String
+  Private vWriteOk As Boolean = False
   Private Sub WriteProjectFile()
+    vWriteOk = False
     ' The existing file is deleted first. If deletion fails, nothing is written and the old file
     ' stays.
     If Dir(FileName) <> "" Then
@@ -334,6 +337,7 @@ Public Class clsProject
       .Close()
     End With
     XMLWriter = Nothing
+    vWriteOk = True
     FullControlFile(FileName)
   End Sub
   Private Sub WriteProjectFolder()
@@ -373,7 +377,7 @@ Public Class clsProject
         My.Computer.FileSystem.CopyFile(PathToDevices & "\Master\" & FileToCopy, DirFolder & "\Master\" & FileToCopy, True)
         FullControlFile(DirFolder & "\Master\" & FileToCopy)
       Catch ex As Exception
-        If Not My.Computer.FileSystem.FileExists(DirFolder & "\" & FileToCopy) Then MsgBox(msg.Invoke("ContentIOLMFolderCorrupt", "Content of Master Folder is corrupt"), MsgBoxStyle.Critical)
+        If Not My.Computer.FileSystem.FileExists(DirFolder & "\Master\" & FileToCopy) Then MsgBox(msg.Invoke("ContentIOLMFolderCorrupt", "Content of Master Folder is corrupt"), MsgBoxStyle.Critical)
       End Try
       Dim nb As Integer
       For nb = 0 To IOLM.GetNbOfPorts - 1
@@ -391,7 +395,7 @@ Public Class clsProject
             My.Computer.FileSystem.CopyFile(PathToDevices & "\IO-Link\" & AssociatedFile.Name, DirFolder & "\IO-Link\" & AssociatedFile.Name, True)
             FullControlFile(DirFolder & "\IO-Link\" & AssociatedFile.Name)
           Catch ex As Exception
-            If Not My.Computer.FileSystem.FileExists(DirFolder & "\" & AssociatedFile.Name) Then MsgBox(msg.Invoke("ContentIOLFolderCorrupt", "Content of IO-Link Folder is corrupt. File missing: " & AssociatedFile.Name), MsgBoxStyle.Critical)
+            If Not My.Computer.FileSystem.FileExists(DirFolder & "\IO-Link\" & AssociatedFile.Name) Then MsgBox(msg.Invoke("ContentIOLFolderCorrupt", "Content of IO-Link Folder is corrupt. File missing: " & AssociatedFile.Name), MsgBoxStyle.Critical)
           End Try
         Next AssociatedFile
 
