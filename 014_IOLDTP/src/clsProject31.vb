@@ -6,8 +6,8 @@ Public Class clsProject31
     Public Changes() As s_Change
     Public SelectedPathAtTCII As New s_LastPath
     Public Const VALIDATION_MODE_NONE As Byte = &H0
-    Public Const VALIDATION_MODE_COMPATIBLE As Byte = &H0
-    Public Const VALIDATION_MODE_IDENTICAL As Byte = &H0
+    Public Const VALIDATION_MODE_COMPATIBLE As Byte = &H1
+    Public Const VALIDATION_MODE_IDENTICAL As Byte = &H2
     Public Const VALIDATION_LENGTH_NOCHECK As Byte = &H0
     Public Const VALIDATION_LENGTH_STRICT As Byte = &H10
     Public Const VALIDATION_LENGTH_LOOSE As Byte = &H20
@@ -307,7 +307,7 @@ Public Class clsProject31
 
     ''' <summary>
     ''' Returns 0 when the project is loaded, 1 when the file does not exist and 2 when
-    ''' ToolVersionMajor is empty, below 3, or ToolVersionMinor is below 1. Exceptions from parsing
+    ''' ToolVersionMajor is empty, below 3, or 3 with ToolVersionMinor below 1. Exceptions from parsing
     ''' an element are not caught here and reach the caller.
     ''' </summary>
     Public Function LoadProjectFile(ByVal PrjFile As String) As Integer
@@ -331,7 +331,7 @@ Public Class clsProject31
             ' Val ignores anything after the leading number, so "3a" counts as 3 and a non-numeric
             ' value counts as 0.
             If Val(.ToolVersionMajor) < 3 Then DocumentInfo = New s_DocumentInfo : Return 2
-            If Val(.ToolVersionMinor) < 1 Then DocumentInfo = New s_DocumentInfo : Return 2
+            If Val(.ToolVersionMajor) = 3 AndAlso Val(.ToolVersionMinor) < 1 Then DocumentInfo = New s_DocumentInfo : Return 2
         End With
         'Project
         iPrj = "Device_Tool_Project\Project"
