@@ -161,6 +161,7 @@ Public Class ClsTPF
 
         For i = 0 To subEntries - 1
             Me.IIF.SubsystemItem(i) = New clsSubsystemItem
+            SubPath = "InvocationInterface\SubsystemList\SubsystemItem"
 
             Me.IIF.SubsystemItem(i).ID = xLib.XmlGetValue(TPF, SubPath & "(" & i & ")", "ID")
             Me.IIF.SubsystemItem(i).Name = xLib.XmlGetValue(TPF, SubPath & "(" & i & ")", "Name")
@@ -171,6 +172,7 @@ Public Class ClsTPF
             ReDim Me.IIF.SubsystemItem(i).DeviceItem(0 To NumberOfEntries - 1)
             For j = 0 To NumberOfEntries - 1
                 Me.IIF.SubsystemItem(i).DeviceItem(j) = New clsDeviceItem
+                ListPath = "InvocationInterface\SubsystemList\SubsystemItem" & "(" & i & ")\DeviceList\DeviceItem"
                 Me.IIF.SubsystemItem(i).DeviceItem(j).Name = xLib.XmlGetValue(TPF, ListPath & "(" & j & ")", "Name")
                 ' Only the exact text "true" counts as selected. Any other value, or a missing
                 ' attribute, gives False.
@@ -215,6 +217,7 @@ Public Class ClsTPF
                 ReDim Me.IIF.SubsystemItem(i).DeviceItem(j).ModuleItem(0 To NumberOfEntries - 1)
                 For k = 0 To NumberOfEntries - 1
                     Me.IIF.SubsystemItem(i).DeviceItem(j).ModuleItem(k) = New clsModuleItem
+                    SubPath = "InvocationInterface\SubsystemList\SubsystemItem" & "(" & i & ")\DeviceList\DeviceItem" & "(" & j & ")\ModuleList\ModuleItem"
                     Me.IIF.SubsystemItem(i).DeviceItem(j).ModuleItem(k).Name = xLib.XmlGetValue(TPF, SubPath & "(" & k & ")", "Name")
                     Me.IIF.SubsystemItem(i).DeviceItem(j).ModuleItem(k).IsSelected = (xLib.XmlGetValue(TPF, SubPath & "(" & k & ")", "IsSelected") = "true")
                     Me.IIF.SubsystemItem(i).DeviceItem(j).ModuleItem(k).ModuleReference = xLib.XmlGetValue(TPF, SubPath & "(" & k & ")", "ModuleReference")
