@@ -4,7 +4,8 @@ Public Class clsGSDDP
 #Region "Functions"
 
 	''' <summary>
-	''' Returns False for a null, empty or missing path, or on the first malformed Module section.
+	''' Returns False for a null, empty or missing path, on the first malformed Module section, or
+	''' on a section without its end line.
 	''' Modules added before that failure stay in Modules.
 	''' </summary>
 	Public Overrides Function Import(ByVal GSD As String, ByVal ModulID As String, ByVal IsSTEP7 As Boolean) As Boolean
@@ -49,23 +50,29 @@ Public Class clsGSDDP
 			If UCase(Left(CleanPDLines(i), 12)) = UCase("#Profibus_DP") Then 'Falls die Profibus_DP-Zeile übergeben wurde
 			ElseIf UCase(Left(CleanPDLines(i), 7)) = UCase("PrmText") Then  'falls PrmText-Sektion erreicht
 				SubDefLines = GetSubLines(CleanPDLines, i, "EndPrmText")
+				If IsNothing(SubDefLines) Then Return False
 
 			ElseIf UCase(Left(CleanPDLines(i), 14)) = UCase("ExtUserPrmData") Then 'falls ExtUserPrmData-Sektion erreicht
 				SubDefLines = GetSubLines(CleanPDLines, i, "EndExtUserPrmData")
+				If IsNothing(SubDefLines) Then Return False
 
 			ElseIf UCase(Left(CleanPDLines(i), 6)) = UCase("Module") Then  'falls Module-Sektion erreicht
 				' Die Modul-Sektion muß umgehend ausgewertet werden, da sie direkt in die Modules-Variable eingearbeitet wird
 				SubDefLines = GetSubLines(CleanPDLines, i, "EndModule")
 				' Modules must be parsed here, as each section is read, because GetModulDefinition
 				' appends straight into Modules.
-				If Me.GetModulDefinition(SubDefLines) = False Then Return False 'Fehler auswerten und aussteigen
+				If IsNothing(SubDefLines) OrElse Me.GetModulDefinition(SubDefLines) = False Then Return False 'Fehler auswerten und aussteigen
 
 			ElseIf UCase(Left(CleanPDLines(i), 14)) = UCase("SlotDefinition") Then 'falls SlotDefinition-Sektion erreicht
 				SubDefLines = GetSubLines(CleanPDLines, i, "EndSlotDefinition")
+				If IsNothing(SubDefLines) Then Return False
+				Me.GetSlotDefinition(SubDefLines)
 			ElseIf UCase(Left(CleanPDLines(i), 16)) = UCase("X_Unit_Diag_Area") Then 'falls X_Unit_Diag_Area-Sektion erreicht
 				SubDefLines = GetSubLines(CleanPDLines, i, "X_Unit_Diag_Area_End")
+				If IsNothing(SubDefLines) Then Return False
 			ElseIf UCase(Left(CleanPDLines(i), 12)) = UCase("UnitDiagType") Then 'falls UnitDiagType-Sektion erreicht
 				SubDefLines = GetSubLines(CleanPDLines, i, "EndUnitDiagType")
+				If IsNothing(SubDefLines) Then Return False
 			Else
 			End If
 
@@ -99,13 +106,13 @@ Public Class clsGSDDP
 		Return line
 	End Function
 	''' <summary>
-	''' Precondition: a line starting with EndDef (case-insensitive) must follow index i, otherwise
-	''' indexing runs past the array. Returns the header through the end line and leaves i on the
-	''' end line.
+	''' Returns the header through the end line (a line starting with EndDef, case-insensitive) and
+	''' leaves i on the end line. Nothing when the lines end before the end line.
 	''' </summary>
 	Private Function GetSubLines(ByRef lines As String(), ByRef i As Integer, ByVal EndDef As String) As String()
 		Dim ListLines() As String = New String() {lines(i)}
 		Do
+			If i + 1 >= lines.Length Then Return Nothing
 			i += 1
 			ReDim Preserve ListLines(ListLines.Length)
 			' Writes the cleaned text back into the caller's array as well as into the result.
@@ -175,8 +182,14 @@ Public Class clsGSDDP
 		Modules(Modules.Length - 1).Reference = Val(Ref)
 		Modules(Modules.Length - 1).ExtParDataLen = DataLen
 
-		' With a single config byte both data sizes stay 0.
-		If Config.Length > 1 Then
+		' Kompaktes Format: Bit 4 = Input, Bit 5 = Output, Bits 0-3 = Länge - 1, Bit 6 = Wortformat
+		If Config.Length > 0 AndAlso (Config(0) And &H30) <> 0 Then
+			Dim cLen As Integer = (Config(0) And &HF) + 1
+			If (Config(0) And &H40) > 0 Then cLen = cLen * 2
+			If (Config(0) And &H10) > 0 Then Modules(Modules.Length - 1).NbOfInputData = cLen
+			If (Config(0) And &H20) > 0 Then Modules(Modules.Length - 1).NbOfOutputData = cLen
+		' A special-format identifier with a single config byte leaves both data sizes at 0.
+		ElseIf Config.Length > 1 Then
 			Dim wCount As Integer
 
 			' The top two bits choose the direction: 00 none, 40 input, 80 output, C0 both. Bit 40
@@ -224,7 +237,7 @@ Public Class clsGSDDP
 			If UCase(Left(lines(i), 5)) = UCase("Slot(") Then
 
 				'Slot
-				SlotNr = Val(Mid(lines(i), 6, 3))
+				SlotNr = Val(Mid(lines(i), 6))
 
 				'Slotname
 				sVal = Mid(lines(i), InStr(lines(i), "=") + 1, lines(i).Length).Trim(" ".ToCharArray)
@@ -234,7 +247,8 @@ Public Class clsGSDDP
 				sVal = Mid(sVal, InStr(sVal, """") + 1, sVal.Length).Trim(" ".ToCharArray)
 
 				'Default Modul-Referenz aus Slot
-				Default_Module = Left(sVal, InStr(sVal, " ") - 1)
+				If InStr(sVal, " ") = 0 Then sVal = sVal & " "
+				Default_Module = Left(sVal, InStr(sVal, " ") - 1).Trim(",".ToCharArray)
 				sVal = Mid(sVal, InStr(sVal, " ") + 1, sVal.Length).Trim(" ".ToCharArray)
 
 				'Alternative Module ermitteln
