@@ -216,7 +216,7 @@ Public Class clsGSDPN
                 Array.Sort(Slots)
                 Return Slots
             Else
-                If InStr(AllowedInSlots, "..") > 0 Then
+                If InStr(AllowedInSlots, "..") > 0 AndAlso InStr(Trim(Left(AllowedInSlots, InStr(AllowedInSlots, "..") - 1)), " ") = 0 Then
                     'top level
                     Dim FromNo As Integer = CInt(Val(Left(AllowedInSlots, InStr(AllowedInSlots, "..") - 1)))
                     ' Passing the full length as the count to Mid simply takes the rest of the
