@@ -153,14 +153,14 @@ Partial Public Class clsGetMasterConfig_Valvinix
             Select Case MasterT
                 Case eMasterT.CUBE_DP
                     ' The CUBE port count per module is the channel count of the first module. MVK
-                    ' always uses 4.
+                    ' uses the port count of its single module.
                     Slot_Sum = IOLModules(0).ConfigIOL.Length
                 Case eMasterT.CUBE_PN
                     Slot_Sum = IOLModules(0).ConfigIOL.Length
                 Case eMasterT.MVK2
-                    Slot_Sum = 4
+                    Slot_Sum = IOLModules(0).ConfigIOL.Length
                 Case eMasterT.MVK4
-                    Slot_Sum = 4
+                    Slot_Sum = IOLModules(0).ConfigIOL.Length
             End Select
 
             ReDim IOL_Master_Ports(IOLModules.Length * Slot_Sum - 1)
@@ -176,13 +176,13 @@ Partial Public Class clsGetMasterConfig_Valvinix
                 ' Every port gets the same physics and pin 4, whatever its mode.
                 IOL_Master_Ports(i).Physics = New IOLDT_C.modCommNetProfile.clsIOLCommNetProfile(IOLDT_C.modCommNetProfile.eIOLCommNetProfile.DI_C_Q, "")
                 IOL_Master_Ports(i).PinName = "4"
-                ' Ports are laid out four per module. For example, port 6 is module 1, channel 2,
-                ' named "3". Port names repeat 1 to 4 for each module.
-                IOL_Master_Ports(i).PortName = (i Mod 4 + 1).ToString
+                ' Ports are laid out Slot_Sum per module. For example, with four per module, port 6
+                ' is module 1, channel 2, named "3". Port names repeat 1 to Slot_Sum for each module.
+                IOL_Master_Ports(i).PortName = (i Mod Slot_Sum + 1).ToString
                 IOL_Master_Ports(i).id = i
 
                 'set more port properties
-                Select Case IOLModules(i \ 4).ConfigIOL(i Mod 4).IOLFunction
+                Select Case IOLModules(i \ Slot_Sum).ConfigIOL(i Mod Slot_Sum).IOLFunction
                     Case eIOLFunction.DEACTIVATED
                         IOL_Master_Ports(i).PortMode = IOLDT_CI.CI.eConfiguredMode.AllDeActivated
                         IOL_Master_Ports(i).PortModeDetails = 0
@@ -205,7 +205,7 @@ Partial Public Class clsGetMasterConfig_Valvinix
                         eIOLFunction.SIOMODEINPUTCLOSED_afterParam
 
                         'set port mode
-                        Select Case IOLModules(i \ 4).ConfigIOL(i Mod 4).IOLFunction
+                        Select Case IOLModules(i \ Slot_Sum).ConfigIOL(i Mod Slot_Sum).IOLFunction
                             Case eIOLFunction.SCANMODE
                                 IOL_Master_Ports(i).PortMode = IOLDT_CI.CI.eConfiguredMode.ReadParamAndConfigPort
                                 IOL_Master_Ports(i).PortModeDetails = 0
@@ -218,7 +218,7 @@ Partial Public Class clsGetMasterConfig_Valvinix
                         End Select
 
                         'set parameter
-                        With IOLModules(i \ 4).ConfigIOL(i Mod 4)
+                        With IOLModules(i \ Slot_Sum).ConfigIOL(i Mod Slot_Sum)
                             IOL_Master_Ports(i).NbOfInputData = .InputLen
                             IOL_Master_Ports(i).NbOfOutputData = .OutputLen
 
@@ -374,21 +374,21 @@ Partial Public Class clsGetMasterConfig_Valvinix
                         ' For example, module slot 5 with channel 2 gives the name "8 (B1)" in
                         ' English and "8 (S1)" for "de". The subslot counts from 1 here, but from
                         ' 2 for CUBE PN.
-                        Dim co As Integer = IOLModules(i \ 4).Slot + (i Mod 4) + 1
-                        IOL_Master_Ports(i).ModuleName = co.ToString & " (" & tmp & IOLModules(i \ 4).Branch.ToString & ")"
-                        IOL_Master_Ports(i).Slot = IOLModules(i \ 4).Slot
-                        IOL_Master_Ports(i).SubSlot = (i Mod 4) + 1
+                        Dim co As Integer = IOLModules(i \ Slot_Sum).Slot + (i Mod Slot_Sum) + 1
+                        IOL_Master_Ports(i).ModuleName = co.ToString & " (" & tmp & IOLModules(i \ Slot_Sum).Branch.ToString & ")"
+                        IOL_Master_Ports(i).Slot = IOLModules(i \ Slot_Sum).Slot
+                        IOL_Master_Ports(i).SubSlot = (i Mod Slot_Sum) + 1
                     Case eMasterT.CUBE_PN
                         IOL_Master_Ports(i).ModuleName = IOLModules(i \ 4).Slot.ToString & " (" & tmp & IOLModules(i \ 4).Branch.ToString & ")"
                         IOL_Master_Ports(i).Slot = IOLModules(i \ 4).Slot
                         IOL_Master_Ports(i).SubSlot = (i Mod 4) + 2
                     Case eMasterT.MVK2
                         IOL_Master_Ports(i).Slot = 2
-                        IOL_Master_Ports(i).SubSlot = (i Mod 4) + 1
+                        IOL_Master_Ports(i).SubSlot = (i Mod Slot_Sum) + 1
                         IOL_Master_Ports(i).ModuleName = ""
                     Case eMasterT.MVK4
                         IOL_Master_Ports(i).Slot = 2
-                        IOL_Master_Ports(i).SubSlot = (i Mod 4) + 1
+                        IOL_Master_Ports(i).SubSlot = (i Mod Slot_Sum) + 1
                         IOL_Master_Ports(i).ModuleName = ""
                 End Select
 
