@@ -276,10 +276,14 @@ Partial Public Class clsTC
                     End If
                     ' The signed range for bitLength n is -2^(n-1) to 2^(n-1) - 1. For n = 8 that
                     ' is -128 to 127.
+                    On Error Resume Next  ' outside the Long range gives error -> Exception
                     If CType(ButtonValue, Long) < (-Pow(2, vu.Datatype.bitLength - 1)) Then
                         Return False
                     End If
                     If CType(ButtonValue, Long) > Pow(2, vu.Datatype.bitLength - 1) - 1 Then
+                        Return False
+                    End If
+                    If Err.Number <> 0 Then
                         Return False
                     End If
                     Return True
@@ -446,9 +450,9 @@ Partial Public Class clsTC
                 ' Value is the text between the prefix and the final character. For example,
                 ' "PT1.5S" gives "1.5" and "-PT12S" gives "12". The final character must then be
                 ' "S".
-                If Mid(ButtonValue, 1, 2) = "PT" Then Value = Mid(ButtonValue, 3, ButtonValue.Length - 3)
-                If Mid(ButtonValue, 1, 3) = "+PT" Then Value = Mid(ButtonValue, 4, ButtonValue.Length - 4)
-                If Mid(ButtonValue, 1, 3) = "-PT" Then Value = Mid(ButtonValue, 4, ButtonValue.Length - 4)
+                If Mid(ButtonValue, 1, 2) = "PT" AndAlso ButtonValue.Length > 2 Then Value = Mid(ButtonValue, 3, ButtonValue.Length - 3)
+                If Mid(ButtonValue, 1, 3) = "+PT" AndAlso ButtonValue.Length > 3 Then Value = Mid(ButtonValue, 4, ButtonValue.Length - 4)
+                If Mid(ButtonValue, 1, 3) = "-PT" AndAlso ButtonValue.Length > 3 Then Value = Mid(ButtonValue, 4, ButtonValue.Length - 4)
 
                 If Value = vbNullString Then
                     ' Empty when there is no PT, +PT or -PT prefix, or when nothing lies between
