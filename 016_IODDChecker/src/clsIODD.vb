@@ -1784,7 +1784,7 @@ Public Class clsIODD
             End If
         End If
 
-        If found = False Then
+        If found = False AndAlso Not IsNothing(ProfileBody.DeviceFunction.VariableCollection.StdVariableRef) Then
             ' StdVariableRef is searched last, with the same rules as Variable.
             For i = 0 To ProfileBody.DeviceFunction.VariableCollection.StdVariableRef.Length - 1
                 If ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(i).id = Condition.variableId Then
