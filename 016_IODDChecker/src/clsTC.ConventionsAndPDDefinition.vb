@@ -39,7 +39,7 @@ Partial Public Class clsTC
             .myErrors = .myErrors + 1
             .myErrorsMsg = .myErrorsMsg & vbCrLf
             .myErrorsMsg = .myErrorsMsg & "  "
-            .myErrorsMsg = .myErrorsMsg & xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:DatatypeCollection", "id", dtp.id, "id")
+            .myErrorsMsg = .myErrorsMsg & xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:DatatypeCollection/iodd:Datatype", "id", dtp.id, "id")
             .myErrorsMsg = .myErrorsMsg & "error : prefix 'STD_' is reserved for Standard[Unit]Definitions"
           End With
         End If
@@ -69,7 +69,7 @@ Partial Public Class clsTC
             .myErrors = .myErrors + 1
             .myErrorsMsg = .myErrorsMsg & vbCrLf
             .myErrorsMsg = .myErrorsMsg & "  "
-            .myErrorsMsg = .myErrorsMsg & xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:ProcessDataCollection", "id", pd.id, "id")
+            .myErrorsMsg = .myErrorsMsg & xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:ProcessDataCollection/iodd:ProcessData", "id", pd.id, "id")
             .myErrorsMsg = .myErrorsMsg & "error : prefix 'STD_' is reserved for Standard[Unit]Definitions"
           End With
         End If
@@ -80,7 +80,7 @@ Partial Public Class clsTC
             .myErrors = .myErrors + 1
             .myErrorsMsg = .myErrorsMsg & vbCrLf
             .myErrorsMsg = .myErrorsMsg & "  "
-            .myErrorsMsg = .myErrorsMsg & xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:ProcessDataCollection/iodd:ProcessDataIn", "id", pd.ProcessDataIn.id, "id")
+            .myErrorsMsg = .myErrorsMsg & xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:ProcessDataCollection/iodd:ProcessData/iodd:ProcessDataIn", "id", pd.ProcessDataIn.id, "id")
             .myErrorsMsg = .myErrorsMsg & "error : prefix 'STD_' is reserved for Standard[Unit]Definitions"
           End With
         End If
@@ -89,7 +89,7 @@ Partial Public Class clsTC
             .myErrors = .myErrors + 1
             .myErrorsMsg = .myErrorsMsg & vbCrLf
             .myErrorsMsg = .myErrorsMsg & "  "
-            .myErrorsMsg = .myErrorsMsg & xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:ProcessDataCollection/iodd:ProcessDataOut", "id", pd.ProcessDataOut.id, "id")
+            .myErrorsMsg = .myErrorsMsg & xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:ProcessDataCollection/iodd:ProcessData/iodd:ProcessDataOut", "id", pd.ProcessDataOut.id, "id")
             .myErrorsMsg = .myErrorsMsg & "error : prefix 'STD_' is reserved for Standard[Unit]Definitions"
           End With
         End If
