@@ -296,15 +296,15 @@ Partial Public Class clsTC
             If Not IsNothing(DT.RecordItem) Then
                 For Each RecItem In DT.RecordItem
                     ' check special types
-                    If Not IsNothing(DT.SimpleDatatype) Then
+                    If Not IsNothing(RecItem.SimpleDatatype) Then
                         ' number of values for simpledatatype
-                        If Not IsNothing(DT.SimpleDatatype.SingleValue) Then
-                            If DT.SimpleDatatype.SingleValue.Length > sv Then
+                        If Not IsNothing(RecItem.SimpleDatatype.SingleValue) Then
+                            If RecItem.SimpleDatatype.SingleValue.Length > sv Then
                                 bsv = True
                             End If
                         End If
-                        If Not IsNothing(DT.SimpleDatatype.ValueRange) Then
-                            If DT.SimpleDatatype.ValueRange.Length > vr Then
+                        If Not IsNothing(RecItem.SimpleDatatype.ValueRange) Then
+                            If RecItem.SimpleDatatype.ValueRange.Length > vr Then
                                 bvr = True
                             End If
                         End If
