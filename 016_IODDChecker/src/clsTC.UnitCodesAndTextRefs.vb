@@ -243,6 +243,7 @@ Partial Public Class clsTC
 
         ' Starts at 1 to skip the primary language, which is the reference for the translation
         ' check. A file with only one language gets no translation warnings.
+        If IsNothing(D.IOD.ExternalTextCollection.Language(0).Text) = False Then
         For li = 1 To D.IOD.ExternalTextCollection.Language.Length - 1
             l2 = D.IOD.ExternalTextCollection.Language(li)
             For Each t1 In D.IOD.ExternalTextCollection.Language(0).Text
@@ -267,6 +268,7 @@ Partial Public Class clsTC
                 End If
             Next
         Next
+        End If
 
         'iso code:
         'http://www.loc.gov/standards/iso639-2/php/code_list.php
@@ -412,6 +414,7 @@ Partial Public Class clsTC
         Next
 
         'Compare Text@id: all matching ids in IODevice\lang shall be used in ExternalTextDocument\lang
+        If IsNothing(IODParent.ExternalTextCollection.Language(0).Text) = False Then
         For Each t0 In IODParent.ExternalTextCollection.Language(0).Text
             tLinkOK = False
             If IsNothing(D.IOD.ExternalTextCollection.Language(0).Text) = False Then
@@ -430,6 +433,7 @@ Partial Public Class clsTC
                 m.myErrorsMsg &= "error : Text id=" & t0.id & " is not used"
             End If
         Next
+        End If
 
         'Compare Text@id: all matching ids in ExternalTextDocument\lang shall be translated in IODevice\lang
         If IsNothing(D.IOD.ExternalTextCollection.Language(0).Text) = False Then
@@ -447,9 +451,6 @@ Partial Public Class clsTC
                 End If
                 If Not tLinkOK0 Then
                     m.myWarnings += 1
-                    If m.myWarnings > 1 Then
-                        m.myWarningsMsg &= vbCrLf
-                    End If
                     m.myWarningsMsg &= vbCrLf
                     m.myWarningsMsg &= "  "
                     m.myWarningsMsg &= "warning : Text id=" & t0m.id & " is not translated"
