@@ -93,7 +93,7 @@ Partial Public Class clsTC
                 ' And binds tighter than Or here as well. These ranges never meet the error
                 ' condition above, so a variable gets at most one of the two index messages. Index
                 ' 50 or 16400 gives only this warning.
-                If myVariable.index > 12 And myVariable.index < 16 Or myVariable.index = 25 Or myVariable.index = 26 Or _
+                If myVariable.index > 12 And myVariable.index < 16 Or myVariable.index = 25 Or myVariable.index = 26 Or myVariable.index = 27 Or _
                     myVariable.index > 48 And myVariable.index < 64 Or myVariable.index > 16383 And myVariable.index < 20480 Then
                     myRes.myWarnings += 1
                     myRes.myWarningsMsg &= vbCrLf & Space(2)
