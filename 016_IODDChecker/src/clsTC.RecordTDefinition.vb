@@ -114,8 +114,8 @@ Partial Public Class clsTC
                         r.myErrorsMsg &= "error : UIntegerT and IntegerT with a length of >= 58 bit shall always be aligned on one side of an octet boundary"
                     End If
                 End If
-                ' The same alignment test, but only a warning, for lengths 9 to 57.
-                If i.SimpleDatatype.bitLength > 8 And i.SimpleDatatype.bitLength < 58 Then
+                ' The same alignment test, but only a warning, for lengths 8 to 57.
+                If i.SimpleDatatype.bitLength >= 8 And i.SimpleDatatype.bitLength < 58 Then
                     If i.bitOffset Mod 8 > 0 And ((i.bitOffset + i.SimpleDatatype.bitLength) Mod 8) > 0 Then
                         r.myWarnings += 1 : r.myWarningsMsg &= vbCrLf
                         r.myWarningsMsg &= "  " & xlib.GLC(D.XMLstr, GLC_Pfad & "/iodd:RecordItem[@subindex=""" & i.subindex & """]")
