@@ -78,10 +78,10 @@ Partial Public Class clsTC
                             ' bound. A range that fully encloses this one is caught when the two
                             ' swap roles. Example: 0..10 and 10..20 overlap because 10 lies in
                             ' both.
-                            If (CompLtEq(ValR2.lowerValue, ValR1.upperValue, DT1.xsitype) And CompGtEq(ValR2.lowerValue, ValR1.lowerValue, DT1.xsitype)) Then 'overlaping
+                            If (CompLtEq(ValR2.lowerValue, ValR1.upperValue, DT1.SimpleDatatype.xsitype) And CompGtEq(ValR2.lowerValue, ValR1.lowerValue, DT1.SimpleDatatype.xsitype)) Then 'overlaping
                                 ValueOL = True
                             End If
-                            If (CompLtEq(ValR2.upperValue, ValR1.upperValue, DT1.xsitype) And CompGtEq(ValR2.upperValue, ValR1.lowerValue, DT1.xsitype)) Then 'overlaping
+                            If (CompLtEq(ValR2.upperValue, ValR1.upperValue, DT1.SimpleDatatype.xsitype) And CompGtEq(ValR2.upperValue, ValR1.lowerValue, DT1.SimpleDatatype.xsitype)) Then 'overlaping
                                 ValueOL = True
                             End If
                         End If
