@@ -389,7 +389,7 @@ Partial Public Class clsTC
             Else
                 Dim recitem As clsIODD.s_RecordItem
                 Dim dtype As clsIODD.s_Datatype
-                If el.DatatypeRef.datatypeId <> "" Then
+                If el.DatatypeRef.datatypeId <> "" AndAlso Not IsNothing(IOD.ProfileBody.DeviceFunction.DatatypeCollection) Then
                     For Each dtype In IOD.ProfileBody.DeviceFunction.DatatypeCollection
                         If dtype.id = el.DatatypeRef.datatypeId Then
                             If dtype.xsitype = "RecordT" Then
@@ -457,8 +457,8 @@ Partial Public Class clsTC
                         End If
                     Next
                 Else
-                    ' With neither a RecordT/ArrayT inline type nor a DatatypeRef, the element is
-                    ' reported as missing.
+                    ' With neither a RecordT/ArrayT inline type nor a DatatypeRef with a datatype
+                    ' collection to resolve it in, the element is reported as missing.
                     GetVariableUFromPDRecordItem.subindex = 0
                 End If
             End If
