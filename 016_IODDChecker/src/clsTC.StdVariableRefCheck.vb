@@ -9,8 +9,10 @@ Partial Public Class clsTC
         Dim v As New clsIODD.s_Variable
         ' v is declared outside the loop so it still holds the matched variable after Exit For;
         ' every later check reads v.Datatype.
+        Dim matched As Boolean = False
         For Each v In D.IODStdDef.VariableCollection.Variable
             If v.id = SVR.id Then
+                matched = True
                 ' Without a datatype reference, v keeps whatever Datatype it already carries
                 ' instead of one from the DatatypeCollection.
                 If v.DatatypeRef.datatypeId = "" Then Exit For
@@ -26,6 +28,7 @@ Partial Public Class clsTC
                 Exit For
             End If
         Next
+        If Not matched Then Exit Sub
 
         'check for fixedLengthRestriction
         If SVR.fixedLengthRestriction <> "" Then
@@ -121,10 +124,11 @@ Partial Public Class clsTC
         If Not IsNothing(SVR.SingleValue) Then
             For Each sV As clsIODD.s_SingleValue In SVR.SingleValue
                 If SVR.id = "V_SystemCommand" Then
-                    ' CUShort throws for a value that is not a whole number in 0..65535, which
-                    ' ends this whole check. Both bounds are inclusive, so 64 and 127 each raise
+                    ' A value that is not a whole number gets no warning here; the range check
+                    ' below reports it. Both bounds are inclusive, so 64 and 127 each raise
                     ' the warning.
-                    If CUShort(sV.value) >= 64 And CUShort(sV.value) <= 127 Then
+                    Dim sysCmd As Integer
+                    If Integer.TryParse(sV.value, sysCmd) AndAlso sysCmd >= 64 And sysCmd <= 127 Then
                         'warnings
                         r.myWarnings += 1 : r.myWarningsMsg &= vbNewLine
                         r.myWarningsMsg &= "  "
