@@ -28,6 +28,7 @@ Partial Public Class clsTC
                                 ' with a matching id is used. An empty datatypeId means the type
                                 ' is given inline in SimpleDatatype.
                                 If ri_d.DatatypeRef.datatypeId <> "" Then
+                                    Datatype = ""
                                     If Not IsNothing(D.IOD.ProfileBody.DeviceFunction.DatatypeCollection) Then
                                         For Each dt As clsIODD.s_Datatype In D.IOD.ProfileBody.DeviceFunction.DatatypeCollection
                                             If dt.id = ri_d.DatatypeRef.datatypeId Then
@@ -95,6 +96,7 @@ Partial Public Class clsTC
                         If Not IsNothing(v_d.Datatype.RecordItem) Then
                             For Each ri_d As clsIODD.s_RecordItem In v_d.Datatype.RecordItem
                                 If ri_d.DatatypeRef.datatypeId <> "" Then
+                                    Datatype = ""
                                     If Not IsNothing(D.IOD.ProfileBody.DeviceFunction.DatatypeCollection) Then
                                         For Each dt As clsIODD.s_Datatype In D.IOD.ProfileBody.DeviceFunction.DatatypeCollection
                                             If dt.id = ri_d.DatatypeRef.datatypeId Then
@@ -148,6 +150,7 @@ Partial Public Class clsTC
                         If Not IsNothing(.ProfileBody.DeviceFunction.VariableCollection.DirectParameterOverlay.Datatype.RecordItem) Then
                             For Each ri_d As clsIODD.s_RecordItem In .ProfileBody.DeviceFunction.VariableCollection.DirectParameterOverlay.Datatype.RecordItem
                                 If ri_d.DatatypeRef.datatypeId <> "" Then
+                                    Datatype = ""
                                     If Not IsNothing(D.IOD.ProfileBody.DeviceFunction.DatatypeCollection) Then
                                         For Each dt As clsIODD.s_Datatype In D.IOD.ProfileBody.DeviceFunction.DatatypeCollection
                                             If dt.id = ri_d.DatatypeRef.datatypeId Then
@@ -194,6 +197,7 @@ Partial Public Class clsTC
                         If Not IsNothing(pd_d.ProcessDataIn.Datatype.RecordItem) Then
                             For Each ri_d As clsIODD.s_RecordItem In pd_d.ProcessDataIn.Datatype.RecordItem
                                 If ri_d.DatatypeRef.datatypeId <> "" Then
+                                    Datatype = ""
                                     If Not IsNothing(D.IOD.ProfileBody.DeviceFunction.DatatypeCollection) Then
                                         For Each dt As clsIODD.s_Datatype In D.IOD.ProfileBody.DeviceFunction.DatatypeCollection
                                             If dt.id = ri_d.DatatypeRef.datatypeId Then
@@ -241,6 +245,7 @@ Partial Public Class clsTC
                         If Not IsNothing(pd_d.ProcessDataOut.Datatype.RecordItem) Then
                             For Each ri_d As clsIODD.s_RecordItem In pd_d.ProcessDataOut.Datatype.RecordItem
                                 If ri_d.DatatypeRef.datatypeId <> "" Then
+                                    Datatype = ""
                                     If Not IsNothing(D.IOD.ProfileBody.DeviceFunction.DatatypeCollection) Then
                                         For Each dt As clsIODD.s_Datatype In D.IOD.ProfileBody.DeviceFunction.DatatypeCollection
                                             If dt.id = ri_d.DatatypeRef.datatypeId Then
