@@ -80,6 +80,7 @@ Partial Public Class clsTC
                                 End If
                         End Select
                     End If
+                    If bmp IsNot Nothing Then bmp.Dispose()
                 End If
             End If
         End If
@@ -217,6 +218,7 @@ Partial Public Class clsTC
                     ' A menu without MenuRef ends this branch.
                     If IsNothing(m.MenuRef) Then Exit For
                     For Each mref As clsIODD.s_MenuRef In m.MenuRef
+                        Dim MemPath As String = MenuPath
                         ' Children of a depth-3 menu are at depth 4, so each such child adds one
                         ' error with its path.
                         If Depth = 3 Then
@@ -236,8 +238,7 @@ Partial Public Class clsTC
                         End If
                         If mref.Condition.variableId <> "" Then ConditionCount += 1
                         ' MenuPath is ByRef and the recursive call appends to it; restoring
-                        ' removes the descendants' ids before the next sibling.
-                        Dim MemPath As String = MenuPath
+                        ' removes this child's and the descendants' ids before the next sibling.
                         MenuReferenceDepth11(D, r, mref.menuId, Depth + 1, MenuPath, ConditionCount)
                         MenuPath = MemPath
                         ConditionCount = 0
