@@ -150,8 +150,10 @@ Partial Public Class clsTC
                             'get condition for PD, only first is taken into account
                             Dim mcValue() As s_MCValue
                             Dim cPD As clsIODD.s_Condition = D.IOD.ProfileBody.DeviceFunction.ProcessDataCollection(0).Condition
+                            ReDim mcValue(-1)
                             If cPD.variableId <> "" Then
                                 mcValue = GetMenuConditionValueAccordingPDCondition(D, Menu, cPD)
+                            End If
                                 'define all condition, if no condition are defined for this variable
                                 If mcValue.Length = 0 Then
                                     ReDim mcValue(0)
@@ -193,11 +195,10 @@ Partial Public Class clsTC
                                             r.myWarningsMsg &= "warning : In Menu hierarchy '" & mc.MenuPath & "' 2 different condition value with the same condition reference. Menu will never be shown."
                                     End Select
                                 Next
-                            End If
                         Else
-                            r.myWarnings += 1
-                            r.myWarningsMsg &= vbCrLf & "  "
-                            r.myWarningsMsg &= xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[@id=""" & Menu.id & """]/iodd:VariableRef[@variableId=""" & VRef.variableId & """]", "", "", "")
+                            r.myErrors += 1
+                            r.myErrorsMsg &= vbCrLf & "  "
+                            r.myErrorsMsg &= xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu[@id=""" & Menu.id & """]/iodd:VariableRef[@variableId=""" & VRef.variableId & """]", "", "", "")
                             r.myErrorsMsg &= "error : VariableRef xsi:type= ProcessDataInUnionT or ProcessDataOutUnionT only allowed with V_ProcessDataInput or V_ProcessDataOutput"
                         End If
                     End If
@@ -246,7 +247,8 @@ Partial Public Class clsTC
     End Sub
 
     ''' <summary>
-    ''' Returns an empty array when no menu refers to Menu.
+    ''' Returns an empty array when no menu refers to Menu with a condition on the ProcessData
+    ''' condition variable.
     ''' </summary>
     Private Function GetMenuConditionValueAccordingPDCondition(ByRef D As clsTestCases.s_GD, Menu As clsIODD.s_Menu, PDCondition As clsIODD.s_Condition) As s_MCValue()
         Dim mcValue(-1) As s_MCValue
@@ -254,8 +256,9 @@ Partial Public Class clsTC
         Return mcValue
     End Function
     ''' <summary>
-    ''' Walks up the menu hierarchy: for each menu whose MenuRef points at Menu it appends one
-    ''' entry, then repeats the search for that parent. The MenuRef graph must be free of cycles or
+    ''' Walks up the menu hierarchy: for each menu whose MenuRef points at Menu with a condition on
+    ''' the ProcessData condition variable it appends one entry, and for every menu whose MenuRef
+    ''' points at Menu it repeats the search for that parent. The MenuRef graph must be free of cycles or
     ''' this recursion never ends.
     ''' </summary>
     Private Sub GetMenuConditionValueAccordingPDCondition1(ByRef D As clsTestCases.s_GD, Menu As clsIODD.s_Menu, PDCondition As clsIODD.s_Condition, ByRef MCValue() As s_MCValue)
@@ -263,15 +266,15 @@ Partial Public Class clsTC
             If Not IsNothing(MenuAll.MenuRef) Then
                 For Each mr As clsIODD.s_MenuRef In MenuAll.MenuRef
                     If mr.menuId = Menu.id Then
+                        ' A MenuRef whose condition names another variable or subindex adds no
+                        ' entry, so it does not limit which ProcessData is checked.
+                        If mr.Condition.variableId = PDCondition.variableId And mr.Condition.subindex = PDCondition.subindex Then
                         ' Grows the array by one, so the new entry is always the last element.
                         ReDim Preserve MCValue(MCValue.Length)
                         'default value defined to all -1
                         MCValue(MCValue.Length - 1).Value = -1
-                        ' A MenuRef whose condition names another variable or subindex keeps
-                        ' result all, so it does not limit which ProcessData is checked.
                         MCValue(MCValue.Length - 1).result = e_MCResult.all
                         MCValue(MCValue.Length - 1).MenuPath = MenuAll.id & "/" & Menu.id
-                        If mr.Condition.variableId = PDCondition.variableId And mr.Condition.subindex = PDCondition.subindex Then
                             Dim never As Boolean = False
                             For Each mc As s_MCValue In MCValue
                                 ' Each new entry is compared against every earlier one, including
