@@ -121,8 +121,8 @@ Partial Public Class clsTC
 		Dim checkMaR As Boolean = False
 		Dim checkSpR As Boolean = False
 
-		' The counter is reset once, not once per m2, so every walk started in the loop below
-		' shares one budget of 10000 calls.
+		' The counter is reset before each walk started in the loop below, so every walk has its
+		' own budget of 10000 calls.
 		recursion = 0
 		If IsNothing(D.IOD.ProfileBody.DeviceFunction.UserInterface.MenuCollection) = False Then
 			For Each m2 As clsIODD.s_Menu In D.IOD.ProfileBody.DeviceFunction.UserInterface.MenuCollection
@@ -133,6 +133,7 @@ Partial Public Class clsTC
 					If IsNothing(m2.VariableRef) = False Then
 						For Each rVR As clsIODD.s_UIVariableRef In m2.VariableRef
 							If rVR.variableId = MenuRef.Condition.variableId Then
+								recursion = 0
 								CheckUsageConditionInUserRole1(D, m2, checkOpR, checkMaR, checkSpR, recursion)
 
 							End If
@@ -142,6 +143,7 @@ Partial Public Class clsTC
 					If IsNothing(m2.RecordItemRef) = False Then
 						For Each rRIR As clsIODD.s_UIRecordItemRef In m2.RecordItemRef
 							If (rRIR.variableId = MenuRef.Condition.variableId) And (rRIR.subindex = MenuRef.Condition.subindex) Then
+								recursion = 0
 								CheckUsageConditionInUserRole1(D, m2, checkOpR, checkMaR, checkSpR, recursion)
 							End If
 						Next
@@ -239,7 +241,7 @@ Partial Public Class clsTC
 							Or IsNothing(rRIR.gradient) = False _
 							Or IsNothing(rRIR.offset) = False _
 							Or IsNothing(rRIR.unitCode) = False Then
-							buttonErr(D, r, M, rRIR.variableId, 0, "variableId", rRIR.variableId, "", "error : If element 'Button' exists @gradient, @offset, @unitCode and @displayFormat are not allowed")
+							buttonErr(D, r, M, rRIR.variableId, rRIR.subindex, "subindex", CStr(rRIR.subindex), "", "error : If element 'Button' exists @gradient, @offset, @unitCode and @displayFormat are not allowed")
 						End If
 
 						' Passing "subindex" lets the locator pick the RecordItemRef by its
