@@ -156,6 +156,8 @@ Partial Public Class clsTC
                         .myErrorsMsg &= "  "
                         If RefType = e_RefType.VariableRef Then
                             .myErrorsMsg &= xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu/iodd:VariableRef", "variableId", VRef.variableId, "")
+                        ElseIf RefType = e_RefType.ProcessDataRef Then
+                            .myErrorsMsg &= xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:ProcessDataRefCollection/iodd:ProcessDataRef", "processDataId", VRef.variableId, "")
                         Else
                             .myErrorsMsg &= xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu/iodd:RecordItemRef[@variableId=" & Chr(34) & VRef.variableId & Chr(34) & "]", "subindex", VRef.subindex, "")
                         End If
@@ -170,6 +172,8 @@ Partial Public Class clsTC
                         .myErrorsMsg &= "  "
                         If RefType = e_RefType.VariableRef Then
                             .myErrorsMsg &= xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu/iodd:VariableRef", "variableId", VRef.variableId, "")
+                        ElseIf RefType = e_RefType.ProcessDataRef Then
+                            .myErrorsMsg &= xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:ProcessDataRefCollection/iodd:ProcessDataRef", "processDataId", VRef.variableId, "")
                         Else
                             .myErrorsMsg &= xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:MenuCollection/iodd:Menu/iodd:RecordItemRef[@variableId=" & Chr(34) & VRef.variableId & Chr(34) & "]", "subindex", VRef.subindex, "")
                         End If
@@ -189,28 +193,32 @@ Partial Public Class clsTC
         Dim str As String = ""
         ' With no ProcessDataRefCollection, nothing is checked and the result is "ok".
         If Not IsNothing(D.IOD.ProfileBody.DeviceFunction.UserInterface.ProcessDataRefCollection) Then
-            ' Every ordered pair is compared, so each duplicate matches twice. str keeps only the
-            ' last duplicated id, and at most one error is counted. For example, ids A, B, A, B
-            ' give one error, reported for "B".
+            ' Every ordered pair is compared. Each duplicated id is reported once, at its first
+            ' occurrence. For example, ids A, B, A, B give two errors, for "A" and "B".
             For i As Integer = 0 To D.IOD.ProfileBody.DeviceFunction.UserInterface.ProcessDataRefCollection.Length - 1
+                found = False
                 For k As Integer = 0 To D.IOD.ProfileBody.DeviceFunction.UserInterface.ProcessDataRefCollection.Length - 1
                     If i <> k Then
                         If D.IOD.ProfileBody.DeviceFunction.UserInterface.ProcessDataRefCollection(i).processDataId = D.IOD.ProfileBody.DeviceFunction.UserInterface.ProcessDataRefCollection(k).processDataId Then
                             str = D.IOD.ProfileBody.DeviceFunction.UserInterface.ProcessDataRefCollection(i).processDataId
                             found = True
+                            If k < i Then
+                                found = False
+                                Exit For
+                            End If
                         End If
                     End If
                 Next
+                If found Then
+                    With r
+                        .myErrors += 1
+                        .myErrorsMsg &= Chr(13) & Chr(10)
+                        .myErrorsMsg &= "  "
+                        .myErrorsMsg &= xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:ProcessDataRefCollection/iodd:ProcessDataRef", "processDataId", str, "")
+                        .myErrorsMsg &= "error : @processdDataId has to be unique in ProcessDataRefCollection"
+                    End With
+                End If
             Next
-            If found Then
-                With r
-                    .myErrors += 1
-                    .myErrorsMsg &= Chr(13) & Chr(10)
-                    .myErrorsMsg &= "  "
-                    .myErrorsMsg &= xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:UserInterface/iodd:ProcessDataRefCollection/iodd:ProcessDataRef", "processDataId", str, "")
-                    .myErrorsMsg &= "error : @processdDataId has to be unique in ProcessDataRefCollection"
-                End With
-            End If
 
             Dim u As clsIODD.s_ProcessDataRef
             Dim v As clsIODD.s_VariableU
