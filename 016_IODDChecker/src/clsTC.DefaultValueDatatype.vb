@@ -160,7 +160,7 @@ Partial Public Class clsTC
                             If DT2.xsitype = "RecordT" Or DT2.xsitype = "ArrayT" Then
                                 r.myErrors += 1
                                 r.myErrorsMsg += vbNewLine & "  " & _
-                                    xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:VariableCollection/iodd:Variable[@id=""" & var.id & """]/iodd:Datatype/iodd:DatatypeRef", "datatypeId", var.DatatypeRef.datatypeId, "datatypeId") & "error : reference to RecordT or ArrayT is not allowed"
+                                    xlib.GLC(D.XMLstr, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:VariableCollection/iodd:Variable[@id=""" & var.id & """]/iodd:Datatype/iodd:DatatypeRef", "datatypeId", var.Datatype.DatatypeRef.datatypeId, "datatypeId") & "error : reference to RecordT or ArrayT is not allowed"
                                 Exit For
                             Else
                                 Exit For
