@@ -83,7 +83,7 @@ Partial Public Class clsTC
 						If Not IsNothing(vu.Datatype.RecordItem) Then
 							For Each ri In vu.Datatype.RecordItem
 								AccessRightRestrictionRITest(D.XMLstr, r, ri.accessRightRestriction, .ProfileBody.DeviceFunction.VariableCollection.DirectParameterOverlay.accessRights, .ProfileBody.DeviceFunction.VariableCollection.DirectParameterOverlay.id, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:VariableCollection/iodd:DirectParameterOverlay/iodd:Datatype")
-								AccessRightRestrictionWithNoSASRITest(D.XMLstr, r, ri.accessRightRestriction, .ProfileBody.DeviceFunction.VariableCollection.DirectParameterOverlay.accessRights, .ProfileBody.DeviceFunction.VariableCollection.DirectParameterOverlay.id, ri.subindex, vu.Datatype.subindexAccessSupported, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:VariableCollection/iodd:Variable[@id=""" & .ProfileBody.DeviceFunction.VariableCollection.DirectParameterOverlay.id & """]/iodd:Datatype")
+								AccessRightRestrictionWithNoSASRITest(D.XMLstr, r, ri.accessRightRestriction, .ProfileBody.DeviceFunction.VariableCollection.DirectParameterOverlay.accessRights, .ProfileBody.DeviceFunction.VariableCollection.DirectParameterOverlay.id, ri.subindex, vu.Datatype.subindexAccessSupported, "/iodd:IODevice/iodd:ProfileBody/iodd:DeviceFunction/iodd:VariableCollection/iodd:DirectParameterOverlay/iodd:Datatype/iodd:RecordItem[@subindex=""" & ri.subindex & """]")
 							Next ri
 						End If
 					End If
@@ -326,7 +326,7 @@ Partial Public Class clsTC
 							Exit For
 						End If
 					End If
-					If dt_used Then Exit For
+					If dt_used And dt2.id = dt.id Then Exit For
 				Next dt2
 
 				' Datatypes in DirectParameterOverlay
