@@ -155,9 +155,9 @@ Partial Public Class clsTC
     ''' </summary>
     Private pos As Integer
     ''' <summary>
-    ''' Searches the menu collection for a reference to variableId. A VariableRef or a RecordItemRef
-    ''' with no accessRightRestriction, or with "rw", counts as a match. Any other restriction, such
-    ''' as "ro", does not. Returns True on the first match.
+    ''' Searches the menu menuId and the menus it refers to for a reference to variableId. A
+    ''' VariableRef or a RecordItemRef with no accessRightRestriction, or with "rw", counts as a
+    ''' match. Any other restriction, such as "ro", does not. Returns True on the first match.
     ''' </summary>
     Private Function CheckVariableUsedRW(ByRef D As clsTestCases.s_GD, ByVal menuId As String, ByVal variableId As String, ByVal Start As Boolean) As Boolean
         Dim bool_ As Boolean
@@ -167,9 +167,9 @@ Partial Public Class clsTC
         Else
             pos += 1
         End If
-        ' pos counts every recursive call since the last call made with Start = True. It is not
-        ' the nesting depth. On the tenth recursive call the search stops and returns False, so
-        ' menus that refer to each other cannot recurse forever.
+        ' pos is the nesting depth below the last call made with Start = True. At depth ten
+        ' the search stops and returns False, so menus that refer to each other cannot recurse
+        ' forever.
         If pos > 9 Then
             bool_ = False 'Endless loop
             Return bool_
@@ -180,9 +180,14 @@ Partial Public Class clsTC
         '2. menuRef
 
         For Each M As clsIODD.s_Menu In D.IOD.ProfileBody.DeviceFunction.UserInterface.MenuCollection
+            If M.id <> menuId Then Continue For
             If Not IsNothing(M.MenuRef) Then
                 For Each SubM As clsIODD.s_MenuRef In M.MenuRef
-                    CheckVariableUsedRW(D, SubM.menuId, variableId, False)
+                    If CheckVariableUsedRW(D, SubM.menuId, variableId, False) Then
+                        bool_ = True
+                        Return bool_
+                    End If
+                    pos -= 1
                 Next
             End If
 
