@@ -108,6 +108,7 @@ Public Class clsLLI_UDP
         Next
 
         If Not err Then
+            LLI_GetMasterInfoCon = Nothing
             Dim new_MasterInfo = New CI_LLI.clsMasterInfo
             new_MasterInfo.DeviceId = "none"
             d.Invoke(CommRef, New_MasterInfo, CI.eError.timeout)
