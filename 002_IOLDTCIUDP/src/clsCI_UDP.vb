@@ -352,9 +352,12 @@ Public Class clsCI_UDP
     End Sub
 
     Private Sub IOL_DSContentGetReq1(ByVal Port As UInteger, ByVal Counter As Byte, ByVal Data() As Byte, ByVal d As CI.IOL_DSContentGetCon, ByRef err As CI.eError)
-        ' Only a counter of 128 or more calls d and frees the worker via Execute. Lower counters
-        ' return without doing anything.
-        If Counter >= 128 Then
+        ' Only a counter of 128 or more, or a nonzero err, calls d and frees the worker via
+        ' Execute. Lower counters return without doing anything.
+        If err <> CI.eError.OK Then
+            d(Port, Data, err)
+            Execute()
+        ElseIf Counter >= 128 Then
             d(Port, Data, CI.eError.OK)
             Execute()
         End If
