@@ -57,6 +57,27 @@ Public Class CiUsbTests
     End Sub
 
     <Fact>
+    Public Sub Isdu_RequestAfterQueuedOnes_WaitsForTheAnswerOnTheWire()
+        Dim link As New MasterLink
+        Dim usb As New IOLDT_CIUSB.clsCI_USB("COM7", 0, DirectCast(link, CI_LLI), "V2")
+        usb.IOL_ConnectReq("COM7", 921600, 3, Sub(ByRef e As CI.eError) Return, Nothing, Nothing)
+        Dim got As Integer = 0
+        Dim cb As CI.IOL_ReadCon = Sub(p As UInteger, i As Integer, s As Integer, ByRef d() As Byte, ByRef code As UShort, ByRef e As CI.eError) got += 1
+        usb.IOL_ReadReq(1, &H10, 0, cb)
+        usb.IOL_ReadReq(1, &H11, 0, cb)
+        usb.IOL_ReadReq(1, &H12, 0, cb)
+        link.AnswerNext()
+        link.AnswerNext()
+        ' The third request went out from the queue and is not answered yet: a fourth one waits.
+        usb.IOL_ReadReq(1, &H13, 0, cb)
+        Assert.Equal(3, link.Sent.Count)
+        link.AnswerNext()
+        Assert.Equal(New Byte() {8, 0, 2, 2, 1, &H13, 0, 0}, link.Sent(3))
+        link.AnswerNext()
+        Assert.Equal(4, got)
+    End Sub
+
+    <Fact>
     Public Sub Connect_PortThatCannotOpen_ReportsDeviceNotAvailable()
         Dim lli As New IOLDT_CIUSB.clsLLI_USB(Nothing, Nothing)
         Dim usb As New IOLDT_CIUSB.clsCI_USB("/dev/ttyIOLDT-none", 0, DirectCast(lli, CI_LLI), "V2")
