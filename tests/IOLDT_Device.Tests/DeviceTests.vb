@@ -175,6 +175,19 @@ Public Class DeviceTests
         Assert.Equal(clsUpDownload.eErr.noConnection, D.WriteChanged)
     End Sub
 
+    <Fact>
+    Public Sub Master_PortCountNotAMultiple_OrAfterNone_GivesEveryPort()
+        Dim M As Master_Interface = UDPMaster(SensorCatalog())
+        ' Six ports: the last two repeat the first two as a further module.
+        M.SetNbOfPorts(6)
+        Assert.Equal({"X2", "2"}, {M.IOL_Master_Port(5).PortName, M.IOL_Master_Port(5).ModuleName})
+        ' A master left without ports (no IO-Link module configured) takes a port count again.
+        M.SetNbOfPorts(0)
+        M.SetNbOfPorts(4)
+        Assert.Equal(4, M.GetNbOfPorts)
+        Assert.Equal(3, M.IOL_Master_Port(3).id)
+    End Sub
+
     Private Shared Function UDPMaster(ByVal Cat As DeviceCatalogBLInterface) As clsMaster
         Dim MC As MasterCatalogBLInterface = New clsMasterCatalog(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Devices", "Master"), clsText.e_Language.en)
         Return New clsMaster(MC.GetMasterType("0x7FFF", "0x000042"), Nothing, Nothing, Cat, "PRJ_M_00000042")
