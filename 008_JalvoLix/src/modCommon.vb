@@ -147,9 +147,9 @@ Module modCommon
 
     Function GetPath(Datei As String) As String
 
-        ' Only Nothing is checked here. The input must contain a separator ("\" or "/").
-        ' "C:\a\b.xml" gives "C:\a".
+        ' "C:\a\b.xml" gives "C:\a". Without a separator ("\" or "/") the result is "".
         If IsNothing(Datei) Then Return ""
+        If InStr(Datei, "\") = 0 And InStr(Datei, "/") = 0 Then Return ""
         While Right(Datei, 1) <> "\" And Right(Datei, 1) <> "/"
             Datei = Left(Datei, Len(Datei) - 1)
         End While
