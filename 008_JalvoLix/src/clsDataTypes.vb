@@ -51,13 +51,13 @@ Public Class clsDataTypes
                     Dim i As Integer
                     ' Byte 0 is the most significant byte. Example: 01 02 gives 258.
                     For i = Bytes.Length - 1 To 0 Step -1
-                        lValue = CLng(lValue + Bytes(i) * 2 ^ ((Bytes.Length - 1 - i) * 8))
+                        lValue = lValue Or (CLng(Bytes(i)) << ((Bytes.Length - 1 - i) * 8))
                     Next
                     ' Applies two's complement with the declared bitLength, not the byte count.
                     ' Example: bitLength 12 and bytes 0F FF give 4095, which is at least 2048, so
                     ' the result is 4095 - 4096 = -1.
-                    If lValue >= 2 ^ (var.Datatype.bitLength - 1) Then
-                        lValue = CLng(lValue - 2 ^ (var.Datatype.bitLength))
+                    If var.Datatype.bitLength < 64 AndAlso lValue >= (1L << CInt(var.Datatype.bitLength - 1)) Then
+                        lValue = lValue - (1L << CInt(var.Datatype.bitLength - 1)) - (1L << CInt(var.Datatype.bitLength - 1))
                     End If
                     D.VariableValue(var.id, 0, Check) = lValue.ToString
                 End If
@@ -203,10 +203,10 @@ Public Class clsDataTypes
                     Dim lValue As Long = 0
                     Dim i As Integer
                     For i = B.Length - 1 To 0 Step -1
-                        lValue = CLng(lValue + B(i) * 2 ^ ((B.Length - 1 - i) * 8))
+                        lValue = lValue Or (CLng(B(i)) << ((B.Length - 1 - i) * 8))
                     Next
-                    If lValue >= 2 ^ (RecordItem.SimpleDatatype.bitLength - 1) Then
-                        lValue = CLng(lValue - 2 ^ (RecordItem.SimpleDatatype.bitLength))
+                    If RecordItem.SimpleDatatype.bitLength < 64 AndAlso lValue >= (1L << CInt(RecordItem.SimpleDatatype.bitLength - 1)) Then
+                        lValue = lValue - (1L << CInt(RecordItem.SimpleDatatype.bitLength - 1)) - (1L << CInt(RecordItem.SimpleDatatype.bitLength - 1))
                     End If
                     D.VariableValue(VarId, RecordItem.subindex, Check) = lValue.ToString
                 End If
@@ -326,10 +326,10 @@ Public Class clsDataTypes
                     Dim lValue As Long = 0
                     Dim i As Integer
                     For i = B.Length - 1 To 0 Step -1
-                        lValue = CLng(lValue + B(i) * 2 ^ ((B.Length - 1 - i) * 8))
+                        lValue = lValue Or (CLng(B(i)) << ((B.Length - 1 - i) * 8))
                     Next
-                    If lValue >= 2 ^ (var.Datatype.SimpleDatatype.bitLength - 1) Then
-                        lValue = CLng(lValue - 2 ^ (var.Datatype.SimpleDatatype.bitLength))
+                    If var.Datatype.SimpleDatatype.bitLength < 64 AndAlso lValue >= (1L << CInt(var.Datatype.SimpleDatatype.bitLength - 1)) Then
+                        lValue = lValue - (1L << CInt(var.Datatype.SimpleDatatype.bitLength - 1)) - (1L << CInt(var.Datatype.SimpleDatatype.bitLength - 1))
                     End If
                     D.VariableValue(VarId, ix + 1, Check) = lValue.ToString
                 End If
