@@ -1447,7 +1447,7 @@ Public Class clsDataTypes
                 If Not IsNothing(vr) Then
                     Dim IsVR As Boolean = False
                     For Each r As clsIODD.s_ValueRange In vr
-                        If wert >= CDbl(r.lowerValue) And wert <= CDbl(r.upperValue) Then
+                        If wert >= CDbl(Val(r.lowerValue)) And wert <= CDbl(Val(r.upperValue)) Then
                             IsVR = True
                         End If
                     Next
