@@ -85,6 +85,25 @@ Public Class CommonStateTests
     End Sub
 
     <Fact>
+    Public Sub Texts_ChangedEnglishDefault_IsWrittenBackOnce()
+        Dim File As String = IO.Path.Combine(IO.Path.GetTempPath(), "IOLDT_Texts_" & Guid.NewGuid.ToString & ".xml")
+        Try
+            Dim T As New clsText(File)
+            T.Getmsg("Id1", "First default")
+            T.WriteTexts()
+            Dim T2 As New clsText(File)
+            T2.Language = clsText.e_Language.en
+            For i As Integer = 1 To 3
+                Assert.Equal("First default", T2.Getmsg("Id1", "Other default"))
+            Next
+            T2.WriteTexts()
+            Assert.Equal(2, IO.File.ReadAllText(File).Split({"textId=""Id1"""}, StringSplitOptions.None).Length - 1)
+        Finally
+            IO.File.Delete(File)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub WriteLog_WritesPlainAndStampedLines()
         Dim Saved As String = PathUserData
         Dim Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "IOLDT_Log_" & Guid.NewGuid.ToString)

@@ -29,7 +29,7 @@ Public Class DeviceTests
     ''' </summary>
     Private Shared Function TypesCatalog() As clsDeviceCatalog
         Dim Vars As String = String.Join("", {"70|BooleanT|", "71|Float32T|", "72|StringT|fixedLength=""4"" encoding=""US-ASCII""", "73|OctetStringT|fixedLength=""3""",
-                                             "74|TimeT|", "75|TimeSpanT|", "76|IntegerT|bitLength=""12"""}.Select(
+                                             "74|TimeT|", "75|TimeSpanT|", "76|IntegerT|bitLength=""12""", "77|IntegerT|bitLength=""64"""}.Select(
             Function(V) String.Format("<Variable id=""V_{0}"" index=""{0}"" accessRights=""rw""><Datatype xsi:type=""{1}"" {2}/><Name textId=""T""/></Variable>", V.Split("|"c))))
         Dim Text As String = "<?xml version=""1.0"" encoding=""utf-8""?><IODevice xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns=""http://www.io-link.com/IODD/2010/10"">" &
             "<DocumentInfo version=""V1.0"" releaseDate=""2020-01-01""/><ProfileBody><DeviceIdentity vendorId=""888"" vendorName=""IOLDT Test"" deviceId=""4712""><DeviceName textId=""T""/>" &
@@ -186,6 +186,25 @@ Public Class DeviceTests
         M.SetNbOfPorts(4)
         Assert.Equal(4, M.GetNbOfPorts)
         Assert.Equal(3, M.IOL_Master_Port(3).id)
+    End Sub
+
+    <Fact>
+    Public Sub Values_Integer64FromTheDevice_DecodeToTheFullRange()
+        Dim BL As DeviceCatalogBLInterface = TypesCatalog()
+        Dim D As New clsDevice(BL.DeviceType(888US, 4712UI, IOLDT_IODI.iIODI.eIOLRevision.V11), Nothing, 0, Nothing, Device_Interface.eUserRole.SpecialistRole, "en", Nothing, BL.StdEventCollection, BL.StdErrorCollection)
+        Dim IV As clsVariableInstanceItemValue = D.VariableInstance(77).Value(0)
+        Assert.Equal(Datatype_Interface.eDataReadError.ok, IV.PutBytes({&H80, 0, 0, 0, 0, 0, 0, 1}))
+        Assert.Equal("-9223372036854775807", IV.Value)
+        Assert.Equal(Datatype_Interface.eDataReadError.ok, IV.PutBytes({&H7F, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF, &HFF}))
+        Assert.Equal("9223372036854775807", IV.Value)
+    End Sub
+
+    <Fact>
+    Public Sub Upload_WithoutAConnection_IsRefusedAndLeavesTheDeviceFree()
+        Dim D As Device_Interface = NewSensor(SensorCatalog())
+        ' The sensor takes block parameters: the upload stops before its opening write.
+        Assert.Equal(clsUpDownload.eErr.noConnection, D.Upload)
+        Assert.Equal(clsUpDownload.eErr.noConnection, D.Upload)
     End Sub
 
     Private Shared Function UDPMaster(ByVal Cat As DeviceCatalogBLInterface) As clsMaster
