@@ -36,7 +36,14 @@ Public Class ClsCSTCI
 
         Public Function Disconnect(ByRef ProgObject As Fdt100.IFdtCommunication) As Boolean
             Try
-                If ProgObject.DisconnectRequest(myUUID, modFDTSchemaProfibus.XMLDisconnectRequest(BusAddress, myCR)) Then
+                Dim ret As Boolean
+                ' The schema is chosen as in Connect.
+                If buscat = "036D1499-387B-11D4-86E1-00E0987270B9" Then
+                    ret = ProgObject.DisconnectRequest(myUUID, modFDTSchemaProfibus.XMLDisconnectRequest(BusAddress, myCR))
+                Else
+                    ret = ProgObject.DisconnectRequest(myUUID, modFDTSchemaProfinet.XMLDisconnectRequest(BusAddress, myCR))
+                End If
+                If ret Then
                     Zustand = eZustand.eCLOSE
                 Else
                     Zustand = eZustand.eERROR
