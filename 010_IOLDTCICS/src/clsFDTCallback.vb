@@ -14,6 +14,7 @@ Public Class clsFDTCallback
     Public Event WriteError(ByVal Errorcode As String)
 
     Public Sub OnAbort(ByVal communicationReference As String) Implements Fdt100.IFdtCommunicationEvents.OnAbort
+        RaiseEvent ConnectionDisconnect()
     End Sub
 
     Public Sub OnConnectResponse(ByVal invokeId As String, ByVal response As String) Implements Fdt100.IFdtCommunicationEvents.OnConnectResponse
