@@ -72,6 +72,15 @@ Public Class TciTests
     End Sub
 
     <Fact>
+    Public Sub ServerAbort_RaisesTheDisconnectThatEndsAWait()
+        Dim cb As New clsFDTCallback
+        Dim closed As Boolean = False
+        AddHandler cb.ConnectionDisconnect, Sub() closed = True
+        cb.OnAbort("cr1")
+        Assert.True(closed)
+    End Sub
+
+    <Fact>
     Public Sub Tpf_AlreadyInTheTpfFolder_IsReadWhereItLies()
         Using s As New GuiSession
             Dim tpf = Path.Combine(s.AppDir, "TPF", "TPF_BNI.xml")
