@@ -721,7 +721,7 @@ Public Class clsIODD
                 ' Val gives 0 for empty or non-numeric text, and the result is narrowed to UInt32.
                 Stamp.crc = Val(xLib.XmlGetValue(sIODD, s, "crc"))
                 s = "IODevice\Stamp\Checker"
-                Stamp.Checker.Name = xLib.XmlGetValue(sIODD, s, "Name")
+                Stamp.Checker.Name = xLib.XmlGetValue(sIODD, s, "name")
                 Stamp.Checker.version = xLib.XmlGetValue(sIODD, s, "version")
 
                 Return clsErr.Code.ok
