@@ -5,7 +5,7 @@
 Public Class MainWindowJobTests
 
     ''' <summary>A device description of the test's own, stamped by the program's own stamp writer.</summary>
-    Friend Shared Function WriteIODD(dir As String) As String
+    Friend Shared Function WriteIODD(dir As String, Optional variables As String = "") As String
         Dim src = Path.Combine(dir, "src.xml"), iodd = Path.Combine(dir, "Test-Sensor-20200101-IODD1.0.1.xml")
         File.WriteAllText(src, "<?xml version=""1.0"" encoding=""utf-8""?>
 <IODevice xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns=""http://www.io-link.com/IODD/2009/11"">
@@ -24,7 +24,7 @@ Public Class MainWindowJobTests
     <DeviceFunction>
       <VariableCollection>
         <StdVariableRef id=""V_VendorName"" />
-        <StdVariableRef id=""V_ProductName"" />
+        <StdVariableRef id=""V_ProductName"" />" & variables & "
       </VariableCollection>
     </DeviceFunction>
   </ProfileBody>

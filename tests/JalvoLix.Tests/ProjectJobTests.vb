@@ -95,4 +95,57 @@ Public Class ProjectJobTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Device bytes are big-endian and record bit offsets count from the end of the record: an
+    ''' 8-bit item at bit 4 straddles two bytes, a Float32 item takes the bytes above it.
+    ''' </summary>
+    <Fact>
+    Public Sub RecordItemsGoToAndFromTheDeviceBytesAtTheirBitOffsets()
+        Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-rec-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Try
+            modCommon.TempPath = Path.Combine(dir, "temp")
+            Dim dev As New clsDevice
+            Assert.Equal(clsErr.Code.ok, dev.IODDRead(MainWindowJobTests.WriteIODD(dir,
+                "<Variable id=""V_Rec"" index=""80"" accessRights=""rw""><Datatype xsi:type=""RecordT"" bitLength=""48"">" &
+                "<RecordItem subindex=""1"" bitOffset=""4""><SimpleDatatype xsi:type=""UIntegerT"" bitLength=""8"" /><Name textId=""TI_ProductName"" /></RecordItem>" &
+                "<RecordItem subindex=""2"" bitOffset=""16""><SimpleDatatype xsi:type=""Float32T"" /><Name textId=""TI_ProductName"" /></RecordItem>" &
+                "</Datatype><Name textId=""TI_ProductName"" /></Variable>")).Code)
+            Dim DT As New clsDataTypes, b() As Byte = Nothing
+            dev.VariableValue("V_Rec", 1, False) = "171"
+            dev.VariableValue("V_Rec", 2, False) = "1.5"
+            DT.ReadBytesFromVar(b, dev("V_Rec"), dev)
+            Assert.Equal(New Byte() {&H3F, &HC0, 0, 0, &HA, &HB0}, b)
+
+            DT.WriteBytesToVar(dev, dev("V_Rec"), New Byte() {&HC0, &H40, 0, 0, &H5, &HA0}, True)
+            Assert.Equal({"90", "-3"}, {dev.VariableValue("V_Rec", 1, True), dev.VariableValue("V_Rec", 2, True)})
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A TimeT second count below &amp;H9DFF4400 counts from 2036-02-07 06:28:16, where the count
+    ''' from 1900 wraps: 2040-01-01 is sent as &amp;H0754FD00.
+    ''' </summary>
+    <Fact>
+    Public Sub TimeAfter2036ReadFromTheDeviceShowsItsOwnDate()
+        Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-time-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Try
+            modCommon.TempPath = Path.Combine(dir, "temp")
+            Dim dev As New clsDevice
+            Assert.Equal(clsErr.Code.ok, dev.IODDRead(MainWindowJobTests.WriteIODD(dir,
+                "<Variable id=""V_Time"" index=""81"" accessRights=""rw""><Datatype xsi:type=""TimeT"" /><Name textId=""TI_ProductName"" /></Variable>")).Code)
+            Dim DT As New clsDataTypes, b() As Byte = Nothing
+            DT.WriteBytesToVar(dev, dev("V_Time"), New Byte() {&H7, &H54, &HFD, 0, &H80, 0, 0, 0}, True)
+            Assert.Equal("2040-01-01 00:00:00.500", dev.VariableValue("V_Time", 0, True))
+            dev.VariableValue("V_Time", 0, False) = dev.VariableValue("V_Time", 0, True)
+            DT.ReadBytesFromVar(b, dev("V_Time"), dev)
+            Assert.Equal(New Byte() {&H7, &H54, &HFD, 0, &H80, 0, 0, 0}, b)
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
 End Class
