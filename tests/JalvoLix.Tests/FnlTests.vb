@@ -40,4 +40,44 @@ Public Class FnlTests
             top.GoOffline()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Going online with an FNL board adds its key under ELNERO Net Series\Devices with the next
+    ''' free number; the keys of the ten and more boards already there keep their values.
+    ''' </summary>
+    <Fact>
+    Public Sub FnlCreate_BesideElevenBoardKeys_AddsANewKey()
+        Const Devs As String = "Software\ELNERO Net Series\Devices"
+        Dim madeRoot As Boolean = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\ELNERO Net Series") Is Nothing
+        Dim made As New List(Of String)
+        Using k = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Devs)
+            Dim had = k.GetSubKeyNames.Select(Function(n) n.ToUpper).ToList
+            For n = 0 To 10
+                If had.Contains("DEVICE" & n) Then Continue For
+                Using d = k.CreateSubKey("Device" & n)
+                    d.SetValue("ELNERODeviceName", "other" & n)
+                End Using
+                made.Add("Device" & n)
+            Next
+        End Using
+        Dim name = "IOLDT127.0.0.9_3_" & CInt(ClsDPFNL.e_FNL_Baudrate.BAUD_12M)
+        Try
+            Call New ClsIni().FNL_Create("127.0.0.9", 3, ClsDPFNL.e_FNL_Baudrate.BAUD_12M)
+            Using k = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(Devs)
+                For Each n In made
+                    Using d = k.OpenSubKey(n)
+                        Assert.Equal("other" & n.Substring(6), d.GetValue("ELNERODeviceName"))
+                    End Using
+                Next
+                Assert.Equal(1, k.GetSubKeyNames.Count(Function(n As String) CStr(k.OpenSubKey(n).GetValue("ELNERODeviceName")) = name))
+            End Using
+        Finally
+            Using k = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(Devs, True)
+                For Each n In k.GetSubKeyNames
+                    If made.Contains(n, StringComparer.OrdinalIgnoreCase) OrElse k.OpenSubKey(n).GetValue("ELNERODeviceName") = name Then k.DeleteSubKey(n)
+                Next
+            End Using
+            If madeRoot Then Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("Software\ELNERO Net Series")
+        End Try
+    End Sub
 End Class
