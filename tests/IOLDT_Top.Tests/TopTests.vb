@@ -130,6 +130,42 @@ Public Class TopTests
     End Sub
 
     ''' <summary>
+    ''' A TPF with two subsystems, the first with two devices of two modules each: every item is
+    ''' read from its own element.
+    ''' </summary>
+    <Fact>
+    Public Sub TPF_EveryDeviceAndModuleIsReadFromItsOwnItem()
+        Dim Tpf As String = Path.Combine(NewFolder(), "call.tpf")
+        Dim X = <InvocationInterface>
+                    <SubsystemList>
+                        <SubsystemItem ID="1" Name="PN">
+                            <DeviceList>
+                                <%= From D In {1, 2} Select
+                                    <DeviceItem Name=<%= "IOLM" & D %>>
+                                        <ParameterList><ParameterItem Name="IdentNumber" Value=<%= "0x000" & D %>/></ParameterList>
+                                        <ModuleList>
+                                            <%= From M In {1, 2} Select
+                                                <ModuleItem Name=<%= "M" & D & M %>>
+                                                    <ParameterList><ParameterItem Name="Slot" Value=<%= M %>/></ParameterList>
+                                                    <SubmoduleList><SubmoduleItem Name="S"><ParameterList><ParameterItem Name="Subslot" Value="1"/></ParameterList></SubmoduleItem></SubmoduleList>
+                                                </ModuleItem> %>
+                                        </ModuleList>
+                                    </DeviceItem> %>
+                            </DeviceList>
+                        </SubsystemItem>
+                        <SubsystemItem ID="2" Name="DP"/>
+                    </SubsystemList>
+                </InvocationInterface>
+        X.Save(Tpf)
+        Dim T As New IOLDT_T.ClsTPF
+        Assert.Equal("", T.TPF_Read(Tpf))
+        Assert.Equal("DP", T.IIF.SubsystemItem(1).Name)
+        Dim Devices = T.IIF.SubsystemItem(0).DeviceItem
+        Assert.Equal({"IOLM1:0x0001", "IOLM2:0x0002"}, Devices.Select(Function(D) D.Name & ":" & D.IdentNumber))
+        Assert.Equal({"M11:1", "M12:2", "M21:1", "M22:2"}, Devices.SelectMany(Function(D) D.ModuleItem).Select(Function(M) M.Name & ":" & M.Slot))
+    End Sub
+
+    ''' <summary>
     ''' The registry tool as clsTCI starts it: one RCF file argument. Mono keeps its registry as
     ''' folders under MONO_REGISTRY_PATH (key names in lower case).
     ''' </summary>
