@@ -81,6 +81,21 @@ Public Class TciTests
     End Sub
 
     <Fact>
+    Public Sub Gsd_CompactModules_GiveTheirDataLengths()
+        Dim gsdFile = Path.Combine(Path.GetTempPath(), "JalvoLix_" & Guid.NewGuid.ToString("N") & ".gsd")
+        ' 0x13: 4 bytes input; 0x61: 2 words output
+        File.WriteAllText(gsdFile, (Gsd & "|Module = ""4 bytes in"" 0x13|12|EndModule|Module = ""2 words out"" 0x61|13|EndModule").Replace("|", vbCrLf))
+        Try
+            Dim g As New ClsGSD
+            Assert.Equal(0, g.Import(gsdFile, ""))
+            Assert.Equal({4, 0}, {g.GetModule(12).NbOfInputData, g.GetModule(12).NbOfOutputData})
+            Assert.Equal({0, 4}, {g.GetModule(13).NbOfInputData, g.GetModule(13).NbOfOutputData})
+        Finally
+            File.Delete(gsdFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Tpf_AlreadyInTheTpfFolder_IsReadWhereItLies()
         Using s As New GuiSession
             Dim tpf = Path.Combine(s.AppDir, "TPF", "TPF_BNI.xml")
