@@ -112,6 +112,33 @@ Public Class CatalogTests
     End Sub
 
     ''' <summary>
+    ''' A newer version of a stored IODD (same file name, other content, later date) replaces the
+    ''' stored one: the catalog holds it once, with the new content.
+    ''' </summary>
+    <Fact>
+    Public Sub DeviceCatalog_ImportOfANewerVersion_ReplacesTheEntry()
+        Dim Repo As String = NewFolder()
+        Dim Cat As New clsDeviceCatalog(Repo, clsText.e_Language.en)
+        Assert.Equal(clsErr.Code.WARN_CODE_NEW_IODD_VERSION, Cat.ImportDeviceTypes(DataDir("Devices"), CatalogUIInterface.eRange.FromFile, Sensor & ".xml"))
+
+        ' The same IODD with another copyright, stamped again.
+        Dim Newer As String = NewFolder()
+        For Each F As String In Directory.GetFiles(DataDir("Devices"), Sensor & "*")
+            File.Copy(F, Path.Combine(Newer, Path.GetFileName(F)))
+        Next
+        Dim Main As String = Path.Combine(Newer, Sensor & ".xml")
+        File.WriteAllText(Main, File.ReadAllText(Main).Replace("copyright=""IOLDT test""", "copyright=""IOLDT test 2"""))
+        Dim Crc As UInt32
+        Call New clsCRC().CheckCRC(File.ReadAllBytes(Main), Crc)
+        File.WriteAllText(Main, File.ReadAllText(Main).Replace("crc=""1793651747""", "crc=""" & Crc & """"))
+        File.SetLastWriteTime(Main, File.GetLastWriteTime(Path.Combine(Repo, Sensor & ".xml")).AddMinutes(1))
+
+        Assert.Equal(clsErr.Code.WARN_CODE_NEW_IODD_VERSION, Cat.ImportDeviceTypes(Newer, CatalogUIInterface.eRange.FromFile, Sensor & ".xml"))
+        Assert.Equal({Crc}, Cat.vDeviceT.Select(Function(D) D.IODD.Stamp.crc).ToArray)
+        Assert.Single(CatalogNames(Cat))
+    End Sub
+
+    ''' <summary>
     ''' Runs Action and closes the message boxes it shows, returning one entry (its buttons) per box.
     ''' </summary>
     Private Shared Function AnswerMessageBoxes(ByVal Action As Action) As List(Of String)
