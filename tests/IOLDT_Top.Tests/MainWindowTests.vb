@@ -197,4 +197,30 @@ Public Class MainWindowTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' File > Save As, cancelled in the file dialog: nothing is written (the saved file keeps its
+    ''' one master), "" goes back for the recent list and the project stays changed.
+    ''' </summary>
+    <Fact>
+    Public Sub SaveAs_CancelledInTheDialog_LeavesTheSavedFile()
+        Dim Root As String = TopTests.NewFolder()
+        Dim P As IOLDT_P.clsProject = TopTests.NewProject(Root)
+        P.CreateNewMaster("0x7FFF", "0x000042", "SUB_TOPOL", Nothing)
+        Dim FileName As String = Path.Combine(Root, "Plant.xml")
+        P.FileName = FileName
+        P.Changed = True
+        Assert.Equal(FileName, P.Save(Nothing, False, False, ""))
+        Dim Saved() As Byte = File.ReadAllBytes(FileName)
+
+        P.CreateNewMaster("0x7FFF", "0x000042", "SUB_TOPOL", Nothing)
+        P.Changed = True
+        Dim Result As String = Nothing
+        Dim Seen = Answer(Sub() Result = P.Save(Nothing, False, True, Root),
+                          Sub(D) D.Controls.OfType(Of Button).First(Function(B) B.Text = "Cancel").PerformClick())
+        Assert.Empty(Seen)
+        Assert.Equal("", Result)
+        Assert.Equal(Saved, File.ReadAllBytes(FileName))
+        Assert.True(P.Changed)
+    End Sub
+
 End Class
