@@ -111,6 +111,7 @@ Partial Public Class clsTC
                 End If
                 ' Every invalid input returns False. A malformed value therefore fails both
                 ' CompGtEq and CompLtEq.
+                On Error Resume Next  ' out of range gives error -> result stays False
                 CompGtEq = CLng(Value1) >= CLng(value2)
             Case "UIntegerT"
                 If InStr(Value1, ".") > 0 Or InStr(Value1, ",") > 0 Then
@@ -126,6 +127,7 @@ Partial Public Class clsTC
                     CompGtEq = False
                     Exit Function
                 End If
+                On Error Resume Next  ' out of range gives error -> result stays False
                 CompGtEq = CULng(Value1) >= CULng(value2)
             Case "Float32T"
                 ' The NaN checks must come before the INF checks so that NaN compares False even
@@ -166,6 +168,7 @@ Partial Public Class clsTC
                     CompLtEq = False
                     Exit Function
                 End If
+                On Error Resume Next  ' out of range gives error -> result stays False
                 CompLtEq = CLng(Value1) <= CLng(value2)
             Case "UIntegerT"
                 If InStr(Value1, ".") > 0 Or InStr(Value1, ",") > 0 Then
@@ -181,6 +184,7 @@ Partial Public Class clsTC
                     CompLtEq = False
                     Exit Function
                 End If
+                On Error Resume Next  ' out of range gives error -> result stays False
                 CompLtEq = CULng(Value1) <= CULng(value2)
             Case "Float32T"
                 If UCase(Trim(Value1)) = "NAN" Then CompLtEq = False : Exit Function
