@@ -67,7 +67,7 @@ Partial Public Class clsIODD
                 End If
             End If
         End If
-        If bAlreadyExisted = False Then
+        If bAlreadyExisted = False AndAlso Not IsNothing(ProfileBody.DeviceFunction.VariableCollection.StdVariableRef) Then
             For i As Integer = 0 To ProfileBody.DeviceFunction.VariableCollection.StdVariableRef.Length - 1
                 If ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(i).id = Condition.variableId Then
                     ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(i)._IsCondition = True
