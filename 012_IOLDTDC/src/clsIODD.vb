@@ -1637,7 +1637,7 @@ Public Class clsIODD
         End If
 
         ' Last place tried: a standard variable reference with the same id.
-        If Not taken Then
+        If Not taken AndAlso Not IsNothing(ProfileBody.DeviceFunction.VariableCollection.StdVariableRef) Then
             For s = 0 To ProfileBody.DeviceFunction.VariableCollection.StdVariableRef.Length - 1
                 If ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s).id = Condition.variableId Then
                     ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._IsCondition = True
