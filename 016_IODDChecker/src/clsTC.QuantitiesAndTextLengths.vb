@@ -200,6 +200,7 @@ Partial Public Class clsTC
         End If
 
         ' TextID
+        If IsNothing(D.IOD.ExternalTextCollection.Language(0).Text) = False Then
         For m = 0 To D.IOD.ExternalTextCollection.Language(0).Text.Length - 1
             ' Only the first Language entry is checked here, and its location is reported under
             ' PrimaryLanguage.
@@ -211,6 +212,7 @@ Partial Public Class clsTC
                 Result.myErrorsMsg = Result.myErrorsMsg & "error : length of @textId exceeds 64 characters"
             End If
         Next
+        End If
 
 
         ' maximum number of languages is 185 
