@@ -156,4 +156,35 @@ Public Class CheckerTests
         Assert.Equal(1, Run(o, F(IODD)))
         Assert.Contains("test case : ""File name convention and format of linked files""", o)
     End Sub
+
+    <Fact>
+    Sub ConditionIsReadWithoutStdVariableRef()
+        Dim o As String = ""
+        Edit(IODD, Function(s) s.Replace("<StdVariableRef id=""V_DirectParameters_1""/>" & vbLf & "        <StdVariableRef id=""V_DirectParameters_2""/>",
+                                         "<Variable id=""V_Sel"" index=""64"" accessRights=""ro""><Datatype xsi:type=""UIntegerT"" bitLength=""8""/><Name textId=""TI_PDIn""/></Variable>") _
+                                .Replace("<VariableRef variableId=""V_DirectParameters_1""/>", "<VariableRef variableId=""V_Sel""/><MenuRef menuId=""M_Sub""><Condition variableId=""V_Other"" value=""1""/></MenuRef>"))
+        Assert.Equal(1, Run(o, F(IODD)))
+        Assert.DoesNotContain("test case : ""TC_ReadIODDStructures"" : errors occured", o)
+        Assert.Contains("error : StdVariableRef id=V_DirectParameters_1 is missing", o)
+        Assert.Contains("error : variable referenced by the condition not found", o)
+    End Sub
+
+    <Fact>
+    Sub IntegerBeyondLongRangeIsOutOfRange()
+        Dim o As String = ""
+        Edit(IODD, Function(s) s.Replace("<StdVariableRef id=""V_DirectParameters_2""/>", "<StdVariableRef id=""V_DirectParameters_2""/>" &
+            "<Variable id=""V_Big"" index=""64"" accessRights=""ro""><Datatype xsi:type=""IntegerT"" bitLength=""64""><ValueRange lowerValue=""0"" upperValue=""99999999999999999999""/></Datatype><Name textId=""TI_PDIn""/></Variable>"))
+        Assert.Equal(1, Run(o, F(IODD)))
+        Assert.Contains("error : upperValue out of range", o)
+        Assert.DoesNotContain("too large or too small", o)
+    End Sub
+
+    <Fact>
+    Sub LanguageFileWithoutTexts()
+        Dim o As String = ""
+        Edit(LANG, Function(s) s.Replace("    <Text id=""TI_VendorText"" value=""Acme Sensoren""/>" & vbLf, "").Replace("    <Text id=""TI_ProductDescr"" value=""Ein kleiner Sensor""/>" & vbLf, ""))
+        Assert.Equal(0, Run(o, F(LANG)))
+        Assert.Contains("warning : Text id=TI_VendorText is not translated", o)
+        Assert.Contains("7 warnings found", o)
+    End Sub
 End Class
