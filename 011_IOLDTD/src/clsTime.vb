@@ -67,9 +67,9 @@ Public Class clsTime
             secondsSinceOrigin += (bytes(3 - i) * (256 ^ i))
         Next
 
-        ' Counts below &H9E200000 are counted from the later base date, and larger ones from 1900.
-        If secondsSinceOrigin < &H9E200000& Then
-            newDate = DateTime.Parse("2036-07-02 06:28:09.6 AM")
+        ' Counts below &H9DFF4400 (1984-01-01) are counted from the later base date, and larger ones from 1900.
+        If secondsSinceOrigin < &H9DFF4400& Then
+            newDate = DateTime.Parse("2036-02-07 06:28:16")
             ' DateAdd is called in steps of at most Int32.MaxValue seconds.
             If secondsSinceOrigin < Int32.MaxValue Then
                 newDate = DateAdd(DateInterval.Second, secondsSinceOrigin, newDate)
