@@ -36,7 +36,14 @@ Public Class ClsCSTCI
 
         Public Function Disconnect(ByRef ProgObject As Fdt100.IFdtCommunication) As Boolean
             Try
-                If ProgObject.DisconnectRequest(myUUID, modFDTSchemaProfibus.XMLDisconnectRequest(BusAddress, myCR)) Then
+                Dim ret As Boolean
+                ' The schema is chosen as in Connect.
+                If buscat = "036D1499-387B-11D4-86E1-00E0987270B9" Then
+                    ret = ProgObject.DisconnectRequest(myUUID, modFDTSchemaProfibus.XMLDisconnectRequest(BusAddress, myCR))
+                Else
+                    ret = ProgObject.DisconnectRequest(myUUID, modFDTSchemaProfinet.XMLDisconnectRequest(BusAddress, myCR))
+                End If
+                If ret Then
                     Zustand = eZustand.eCLOSE
                 Else
                     Zustand = eZustand.eERROR
@@ -46,8 +53,8 @@ Public Class ClsCSTCI
         End Function
 
         Public Function Connect(ByRef progobject As Fdt100.IFdtCommunication) As Boolean
-            ' Any state other than eCLOSE sends no request and reports success.
-            If Zustand = eZustand.eCLOSE Then
+            ' Any state other than eCLOSE or eERROR sends no request and reports success.
+            If Zustand = eZustand.eCLOSE OrElse Zustand = eZustand.eERROR Then
                 Dim res As Boolean
                 ' Only this exact, case-sensitive category string selects the Profibus schema.
                 ' Every other value is built with the Profinet schema.
@@ -178,6 +185,8 @@ Public Class ClsCSTCI
                 For i = 0 To lf - 1
                     RecData(i) = data(i)
                 Next
+            Else
+                RecData = Nothing
             End If
             ParamResult = 0
             bReadConfirmation = True
@@ -324,6 +333,7 @@ Public Class ClsCSTCI
             Next
             CRs.Clear()
         End If
+        Return True
     End Function
 
 End Class
@@ -351,7 +361,7 @@ Public Class clsFDTCallback
     End Sub
 
     Public Sub OnAbort(ByVal communicationReference As String) Implements Fdt100.IFdtCommunicationEvents.OnAbort
-
+        RaiseEvent ConnectionDisconnect()
     End Sub
 
     Public Sub OnConnectResponse(ByVal invokeId As String, ByVal response As String) Implements Fdt100.IFdtCommunicationEvents.OnConnectResponse

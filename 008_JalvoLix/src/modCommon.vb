@@ -120,7 +120,12 @@ Module modCommon
                 MsgBox(msg("ApplicationRunning"), MsgBoxStyle.Critical)
             End If
             If bAppActivate = True Then
-                AppActivate(System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName)(0).Id)
+                For Each P As System.Diagnostics.Process In System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName)
+                    If P.Id <> System.Diagnostics.Process.GetCurrentProcess.Id Then
+                        AppActivate(P.Id)
+                        Exit For
+                    End If
+                Next
             End If
             Return True
         End If
@@ -142,9 +147,9 @@ Module modCommon
 
     Function GetPath(Datei As String) As String
 
-        ' Only Nothing is checked here. The input must contain a separator ("\" or "/").
-        ' "C:\a\b.xml" gives "C:\a".
+        ' "C:\a\b.xml" gives "C:\a". Without a separator ("\" or "/") the result is "".
         If IsNothing(Datei) Then Return ""
+        If InStr(Datei, "\") = 0 And InStr(Datei, "/") = 0 Then Return ""
         While Right(Datei, 1) <> "\" And Right(Datei, 1) <> "/"
             Datei = Left(Datei, Len(Datei) - 1)
         End While
@@ -208,10 +213,11 @@ Module modCommon
                     Found = True
                     Exit For
                 End If
-                ' The recursive result is discarded. A match inside a child collection is
-                ' selected, but the caller receives False, and a later match can overwrite the
-                ' selection.
-                SelectNode(TV, TN.Nodes, Name)
+                ' A match inside a child collection is selected and ends the search with True.
+                If SelectNode(TV, TN.Nodes, Name) Then
+                    Found = True
+                    Exit For
+                End If
             Next
         End If
         Return Found

@@ -1153,7 +1153,7 @@ Public Class clsIODD
                     ReDim Preserve CommNetworkProfile.TransportLayers.PhysicalLayer.Connection(i)
                     Path = "IODevice\CommNetworkProfile\TransportLayers\PhysicalLayer\Connection(" & i & ")"
                     Dim ss As Integer = i
-                    Dim Path1 As String = "IODevice\CommNetworkProfile\TransportLayers\PhysicalLayer\Connection\ProductRef"
+                    Dim Path1 As String = "IODevice\CommNetworkProfile\TransportLayers\PhysicalLayer\Connection(" & i & ")\ProductRef"
                     iVND = xLib.XmlGetNumberOfElements(sIODD, Path1)
                     For j = 0 To iVND - 1
                         ReDim Preserve CommNetworkProfile.TransportLayers.PhysicalLayer.Connection(i).ProductRef(j)
@@ -1637,7 +1637,7 @@ Public Class clsIODD
         End If
 
         ' Last place tried: a standard variable reference with the same id.
-        If Not taken Then
+        If Not taken AndAlso Not IsNothing(ProfileBody.DeviceFunction.VariableCollection.StdVariableRef) Then
             For s = 0 To ProfileBody.DeviceFunction.VariableCollection.StdVariableRef.Length - 1
                 If ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s).id = Condition.variableId Then
                     ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(s)._IsCondition = True

@@ -721,7 +721,7 @@ Public Class clsIODD
                 ' Val gives 0 for empty or non-numeric text, and the result is narrowed to UInt32.
                 Stamp.crc = Val(xLib.XmlGetValue(sIODD, s, "crc"))
                 s = "IODevice\Stamp\Checker"
-                Stamp.Checker.Name = xLib.XmlGetValue(sIODD, s, "Name")
+                Stamp.Checker.Name = xLib.XmlGetValue(sIODD, s, "name")
                 Stamp.Checker.version = xLib.XmlGetValue(sIODD, s, "version")
 
                 Return clsErr.Code.ok
@@ -1784,7 +1784,7 @@ Public Class clsIODD
             End If
         End If
 
-        If found = False Then
+        If found = False AndAlso Not IsNothing(ProfileBody.DeviceFunction.VariableCollection.StdVariableRef) Then
             ' StdVariableRef is searched last, with the same rules as Variable.
             For i = 0 To ProfileBody.DeviceFunction.VariableCollection.StdVariableRef.Length - 1
                 If ProfileBody.DeviceFunction.VariableCollection.StdVariableRef(i).id = Condition.variableId Then

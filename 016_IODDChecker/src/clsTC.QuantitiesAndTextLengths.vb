@@ -200,6 +200,7 @@ Partial Public Class clsTC
         End If
 
         ' TextID
+        If IsNothing(D.IOD.ExternalTextCollection.Language(0).Text) = False Then
         For m = 0 To D.IOD.ExternalTextCollection.Language(0).Text.Length - 1
             ' Only the first Language entry is checked here, and its location is reported under
             ' PrimaryLanguage.
@@ -211,6 +212,7 @@ Partial Public Class clsTC
                 Result.myErrorsMsg = Result.myErrorsMsg & "error : length of @textId exceeds 64 characters"
             End If
         Next
+        End If
 
 
         ' maximum number of languages is 185 
@@ -296,15 +298,15 @@ Partial Public Class clsTC
             If Not IsNothing(DT.RecordItem) Then
                 For Each RecItem In DT.RecordItem
                     ' check special types
-                    If Not IsNothing(DT.SimpleDatatype) Then
+                    If Not IsNothing(RecItem.SimpleDatatype) Then
                         ' number of values for simpledatatype
-                        If Not IsNothing(DT.SimpleDatatype.SingleValue) Then
-                            If DT.SimpleDatatype.SingleValue.Length > sv Then
+                        If Not IsNothing(RecItem.SimpleDatatype.SingleValue) Then
+                            If RecItem.SimpleDatatype.SingleValue.Length > sv Then
                                 bsv = True
                             End If
                         End If
-                        If Not IsNothing(DT.SimpleDatatype.ValueRange) Then
-                            If DT.SimpleDatatype.ValueRange.Length > vr Then
+                        If Not IsNothing(RecItem.SimpleDatatype.ValueRange) Then
+                            If RecItem.SimpleDatatype.ValueRange.Length > vr Then
                                 bvr = True
                             End If
                         End If
