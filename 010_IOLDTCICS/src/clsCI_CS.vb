@@ -198,37 +198,37 @@ Public Class clsCI_CS
                     lWaitCIMax += 100
                     If lWaitCIMax > lWaitCIMin Then lWaitCIMax = lWaitCIMin
                 End If
-                Dim temp1 As clsQueueElement = Queue1.Dequeue
-                Select Case temp1.CommCommand
+                Dim processDataRead As clsQueueElement = Queue1.Dequeue
+                Select Case processDataRead.CommCommand
                     Case &HA
                         lResult = 0
                         If iBuscategory = IOLDT_CI.CI.eBuscategory.Parallel Then
                             ' &HC8 is index 200, the one named in the length-mismatch logs.
                             ' lResult is 0 for ok, 1 for no device and -1 for a communication
                             ' server error.
-                            PD(temp1.Port).data = iTCI.TCI_ReadReq(iDeviceCommReference, iCIMasterPort(temp1.Port).Slot, iCIMasterPort(temp1.Port).SubSlot, &HC8, lResult)
-                            PD(temp1.Port).Parse(clsProcessData.ePDIndexStructure.Cube67PN)
+                            PD(processDataRead.Port).data = iTCI.TCI_ReadReq(iDeviceCommReference, iCIMasterPort(processDataRead.Port).Slot, iCIMasterPort(processDataRead.Port).SubSlot, &HC8, lResult)
+                            PD(processDataRead.Port).Parse(clsProcessData.ePDIndexStructure.Cube67PN)
                             Select Case lResult
                                 Case 0
-                                    DPrint("ReadProcessData Port " & CStr(temp1.Port), PD(temp1.Port).data)
+                                    DPrint("ReadProcessData Port " & CStr(processDataRead.Port), PD(processDataRead.Port).data)
                                 Case 1
-                                    WriteLog("Read Process Data: Port " & temp1.Port.ToString & " failed : no device ", IOLDT_C.modCommon.eWriteLog.TraceError)
-                                    DPrint("ReadProcessData Port " & CStr(temp1.Port) & " failed : no device ")
+                                    WriteLog("Read Process Data: Port " & processDataRead.Port.ToString & " failed : no device ", IOLDT_C.modCommon.eWriteLog.TraceError)
+                                    DPrint("ReadProcessData Port " & CStr(processDataRead.Port) & " failed : no device ")
                                 Case -1
-                                    WriteLog("Read Process Data: Port " & temp1.Port.ToString & " failed : CS error", IOLDT_C.modCommon.eWriteLog.TraceError)
-                                    DPrint("ReadProcessData Port " & CStr(temp1.Port) & " failed : CS error")
+                                    WriteLog("Read Process Data: Port " & processDataRead.Port.ToString & " failed : CS error", IOLDT_C.modCommon.eWriteLog.TraceError)
+                                    DPrint("ReadProcessData Port " & CStr(processDataRead.Port) & " failed : CS error")
                             End Select
                         Else
-                            Dim lRes() As Byte = iTCI.TCI_ReadReq(iDeviceCommReference, iCIMasterPort(temp1.Port).Slot, iCIMasterPort(temp1.Port).SubSlot, &HC8, lResult)
+                            Dim lRes() As Byte = iTCI.TCI_ReadReq(iDeviceCommReference, iCIMasterPort(processDataRead.Port).Slot, iCIMasterPort(processDataRead.Port).SubSlot, &HC8, lResult)
                             Select Case lResult
                                 Case 0
-                                    DPrint("ReadProcessData Slot " & CStr(iCIMasterPort(temp1.Port).Slot), lRes)
+                                    DPrint("ReadProcessData Slot " & CStr(iCIMasterPort(processDataRead.Port).Slot), lRes)
                                 Case 1
-                                    WriteLog("Read Process Data: Slot " & iCIMasterPort(temp1.Port).Slot & " failed : no device ", IOLDT_C.modCommon.eWriteLog.TraceError)
-                                    DPrint("ReadProcessData Slot " & CStr(iCIMasterPort(temp1.Port).Slot) & " failed : no device ")
+                                    WriteLog("Read Process Data: Slot " & iCIMasterPort(processDataRead.Port).Slot & " failed : no device ", IOLDT_C.modCommon.eWriteLog.TraceError)
+                                    DPrint("ReadProcessData Slot " & CStr(iCIMasterPort(processDataRead.Port).Slot) & " failed : no device ")
                                 Case -1
-                                    WriteLog("Read Process Data: Slot " & iCIMasterPort(temp1.Port).Slot & " failed : CS error", IOLDT_C.modCommon.eWriteLog.TraceError)
-                                    DPrint("ReadProcessData Slot " & CStr(iCIMasterPort(temp1.Port).Slot) & " failed : CS error")
+                                    WriteLog("Read Process Data: Slot " & iCIMasterPort(processDataRead.Port).Slot & " failed : CS error", IOLDT_C.modCommon.eWriteLog.TraceError)
+                                    DPrint("ReadProcessData Slot " & CStr(iCIMasterPort(processDataRead.Port).Slot) & " failed : CS error")
                             End Select
                             Dim lRes1(-1) As Byte
                             Dim lRes2(-1) As Byte
@@ -259,7 +259,7 @@ Public Class clsCI_CS
                             ' out. Then lRes {3,a1,a2,b1,1,o1} gives A PDIn {a1,a2} and PDOut
                             ' {o1}, and gives B PDIn {b1}.
                             For lSlot As Integer = 0 To iCIMasterPort.Length - 1
-                                If iCIMasterPort(lSlot).Slot = iCIMasterPort(temp1.Port).Slot Then
+                                If iCIMasterPort(lSlot).Slot = iCIMasterPort(processDataRead.Port).Slot Then
                                     If DPP1(lSlot).VendorID <> 0 Then
                                         ' The whole slot buffer is stored so that
                                         ' IOL_ReadProcessDataInputsReq, which checks data for
@@ -310,18 +310,18 @@ Public Class clsCI_CS
                     lWaitPD += 500
                     If lWaitPD > lWaitPDMax Then lWaitPD = lWaitPDMax
                 End If
-                Dim temp2 As clsQueueElement = Queue2.Dequeue
-                Select Case temp2.CommCommand
+                Dim identityPoll As clsQueueElement = Queue2.Dequeue
+                Select Case identityPoll.CommCommand
                     Case &H2
-                        DPrint("ReadReq DPP1 Port " & CStr(temp2.Port))
+                        DPrint("ReadReq DPP1 Port " & CStr(identityPoll.Port))
                         ' &HFFF0 is handled as communication loss. This happens only when a
                         ' DisconnectCon is registered, and the link is taken offline before it is
                         ' told.
-                        Dim lErrcode As UShort = iTCICOMM.ReadParameter(iTCI, iDeviceCommReference, iCIMasterPort(temp2.Port).Slot, iCIMasterPort(temp2.Port).SubSlot, temp2.Index, temp2.Subindex, DPP1(temp2.Port).data)
+                        Dim lErrcode As UShort = iTCICOMM.ReadParameter(iTCI, iDeviceCommReference, iCIMasterPort(identityPoll.Port).Slot, iCIMasterPort(identityPoll.Port).SubSlot, identityPoll.Index, identityPoll.Subindex, DPP1(identityPoll.Port).data)
                         Select Case lErrcode
                             Case &HFFF0
-                                WriteLog("Read DPP1 Port " & temp2.Port & " failed", IOLDT_C.modCommon.eWriteLog.TraceError)
-                                DPrint("Read DPP1 failed Port " & CStr(temp2.Port))
+                                WriteLog("Read DPP1 Port " & identityPoll.Port & " failed", IOLDT_C.modCommon.eWriteLog.TraceError)
+                                DPrint("Read DPP1 failed Port " & CStr(identityPoll.Port))
                                 If Not IsNothing(D_IOL_DisconnectCon) Then
                                     IOL_DisconnectReq()
                                     D_IOL_DisconnectCon.Invoke(IOLDT_CI.CI.eError.CommLoss)
@@ -330,32 +330,32 @@ Public Class clsCI_CS
                                 If lErrcode <> 0 Then
                                     ' Any other non-zero code means no device. Clearing data makes
                                     ' ParseData zero the identity.
-                                    DPP1(temp2.Port).data = Nothing
-                                    DPrint("ReadCon DPP1 Port " & CStr(temp2.Port) & " no device found")
+                                    DPP1(identityPoll.Port).data = Nothing
+                                    DPrint("ReadCon DPP1 Port " & CStr(identityPoll.Port) & " no device found")
                                 Else
-                                    DPrint("ReadCon DPP1 Port " & CStr(temp2.Port), DPP1(temp2.Port).data)
+                                    DPrint("ReadCon DPP1 Port " & CStr(identityPoll.Port), DPP1(identityPoll.Port).data)
                                 End If
 
-                                DPP1(temp2.Port).ParseData()
+                                DPP1(identityPoll.Port).ParseData()
                                 ' A port that had a device gets one immediate re-read before the
                                 ' empty result counts. A single failed read followed by a good one
                                 ' therefore raises no device-lost event. The logged code is the
                                 ' one from the re-read.
-                                If IsNothing(DPP1(temp2.Port).data) AndAlso (DPP1(temp2.Port).LastVendorID > 0 And DPP1(temp2.Port).LastDeviceID > 0) Then
-                                    lErrcode = iTCICOMM.ReadParameter(iTCI, iDeviceCommReference, iCIMasterPort(temp2.Port).Slot, iCIMasterPort(temp2.Port).SubSlot, temp2.Index, temp2.Subindex, DPP1(temp2.Port).data)
-                                    DPP1(temp2.Port).ParseData()
-                                    WriteLog("DPP1 Read Error: 0x" + HEX4(lErrcode) + " on: Slot: " + iCIMasterPort(temp2.Port).Slot.ToString + " Subslot: " + iCIMasterPort(temp2.Port).SubSlot.ToString, IOLDT_C.modCommon.eWriteLog.TraceError)
-                                    DPrint("Read Error DPP1 Port " & CStr(temp2.Port))
+                                If IsNothing(DPP1(identityPoll.Port).data) AndAlso (DPP1(identityPoll.Port).LastVendorID > 0 And DPP1(identityPoll.Port).LastDeviceID > 0) Then
+                                    lErrcode = iTCICOMM.ReadParameter(iTCI, iDeviceCommReference, iCIMasterPort(identityPoll.Port).Slot, iCIMasterPort(identityPoll.Port).SubSlot, identityPoll.Index, identityPoll.Subindex, DPP1(identityPoll.Port).data)
+                                    DPP1(identityPoll.Port).ParseData()
+                                    WriteLog("DPP1 Read Error: 0x" + HEX4(lErrcode) + " on: Slot: " + iCIMasterPort(identityPoll.Port).Slot.ToString + " Subslot: " + iCIMasterPort(identityPoll.Port).SubSlot.ToString, IOLDT_C.modCommon.eWriteLog.TraceError)
+                                    DPrint("Read Error DPP1 Port " & CStr(identityPoll.Port))
                                 End If
                                 ' Per port, a device going away raises Appears and sets
                                 ' DeviceLost. A device returning after a loss raises Disappears
                                 ' after a 1 s pause. The pause holds up all three queues.
-                                If DPP1(temp2.Port).LastVendorID = 0 And DPP1(temp2.Port).VendorID > 0 And DPP1(temp2.Port).DeviceLost Then
-                                    DPrint("Device Lost disappears was detected on Port " & CStr(temp2.Port))
+                                If DPP1(identityPoll.Port).LastVendorID = 0 And DPP1(identityPoll.Port).VendorID > 0 And DPP1(identityPoll.Port).DeviceLost Then
+                                    DPrint("Device Lost disappears was detected on Port " & CStr(identityPoll.Port))
                                     Application.DoEvents()
                                     Thread.Sleep(1000)
                                     Application.DoEvents()
-                                    DPP1(temp2.Port).DeviceLost = False
+                                    DPP1(identityPoll.Port).DeviceLost = False
                                     Dim lEvent As New IOLDT_CI.CI.clsEvent
                                     lEvent.Instance = IOLDT_CI.CI.eEventInstance.IOLMaster
                                     lEvent.Type = IOLDT_CI.CI.eEventType.IOLInformation
@@ -364,14 +364,14 @@ Public Class clsCI_CS
                                     lEvent.Number = 16
                                     lEvent.EventCode = 16
                                     lEvent.PDValid = True
-                                    lEvent.Port = temp2.Port
+                                    lEvent.Port = identityPoll.Port
                                     lEvent.appeared = Now()
                                     If IsNothing(D_IOL_EventIndication) = False Then
-                                        D_IOL_EventIndication.Invoke(temp2.Port, lEvent)
+                                        D_IOL_EventIndication.Invoke(identityPoll.Port, lEvent)
                                     End If
-                                ElseIf DPP1(temp2.Port).LastVendorID > 0 And DPP1(temp2.Port).VendorID = 0 Then
-                                    DPrint("Device Lost appears was detected on Port " & CStr(temp2.Port))
-                                    DPP1(temp2.Port).DeviceLost = True
+                                ElseIf DPP1(identityPoll.Port).LastVendorID > 0 And DPP1(identityPoll.Port).VendorID = 0 Then
+                                    DPrint("Device Lost appears was detected on Port " & CStr(identityPoll.Port))
+                                    DPP1(identityPoll.Port).DeviceLost = True
                                     Dim lEvent As New IOLDT_CI.CI.clsEvent
                                     lEvent.Instance = IOLDT_CI.CI.eEventInstance.IOLMaster
                                     lEvent.Type = IOLDT_CI.CI.eEventType.IOLInformation
@@ -380,19 +380,19 @@ Public Class clsCI_CS
                                     lEvent.Number = 16
                                     lEvent.EventCode = 16
                                     lEvent.PDValid = True
-                                    lEvent.Port = temp2.Port
+                                    lEvent.Port = identityPoll.Port
                                     lEvent.appeared = Now()
                                     If IsNothing(D_IOL_EventIndication) = False Then
-                                        D_IOL_EventIndication.Invoke(temp2.Port, lEvent)
+                                        D_IOL_EventIndication.Invoke(identityPoll.Port, lEvent)
                                     End If
-                                ElseIf DPP1(temp2.Port).LastVendorID > 0 And DPP1(temp2.Port).VendorID > 0 And (Not (DPP1(temp2.Port).LastVendorID = DPP1(temp2.Port).VendorID) Or (Not (DPP1(temp2.Port).LastDeviceID = DPP1(temp2.Port).DeviceID))) Then
-                                    DPP1(temp2.Port).data = Nothing
-                                    DPP1(temp2.Port).ParseData()
-                                    DPrint("Device changed. Device lost was sent because change before device lost was detected" & CStr(temp2.Port))
+                                ElseIf DPP1(identityPoll.Port).LastVendorID > 0 And DPP1(identityPoll.Port).VendorID > 0 And (Not (DPP1(identityPoll.Port).LastVendorID = DPP1(identityPoll.Port).VendorID) Or (Not (DPP1(identityPoll.Port).LastDeviceID = DPP1(identityPoll.Port).DeviceID))) Then
+                                    DPP1(identityPoll.Port).data = Nothing
+                                    DPP1(identityPoll.Port).ParseData()
+                                    DPrint("Device changed. Device lost was sent because change before device lost was detected" & CStr(identityPoll.Port))
                                     Application.DoEvents()
                                     Thread.Sleep(1000)
                                     Application.DoEvents()
-                                    DPP1(temp2.Port).DeviceLost = True
+                                    DPP1(identityPoll.Port).DeviceLost = True
                                     Dim lEvent As New IOLDT_CI.CI.clsEvent
                                     lEvent.Instance = IOLDT_CI.CI.eEventInstance.IOLMaster
                                     lEvent.Type = IOLDT_CI.CI.eEventType.IOLInformation
@@ -401,16 +401,16 @@ Public Class clsCI_CS
                                     lEvent.Number = 16
                                     lEvent.EventCode = 16
                                     lEvent.PDValid = True
-                                    lEvent.Port = temp2.Port
+                                    lEvent.Port = identityPoll.Port
                                     lEvent.appeared = Now()
                                     If IsNothing(D_IOL_EventIndication) = False Then
-                                        D_IOL_EventIndication.Invoke(temp2.Port, lEvent)
+                                        D_IOL_EventIndication.Invoke(identityPoll.Port, lEvent)
                                     End If
                                 End If
                                 ' The last IDs always take this poll's result, including zeros
                                 ' after a loss or a change.
-                                DPP1(temp2.Port).LastVendorID = DPP1(temp2.Port).VendorID
-                                DPP1(temp2.Port).LastDeviceID = DPP1(temp2.Port).DeviceID
+                                DPP1(identityPoll.Port).LastVendorID = DPP1(identityPoll.Port).VendorID
+                                DPP1(identityPoll.Port).LastDeviceID = DPP1(identityPoll.Port).DeviceID
                         End Select
                     Case Else
                         Stop
@@ -426,38 +426,38 @@ Public Class clsCI_CS
                         lWaitPD = 2 * lWaitPDMax
                         lWaitCIMax = 5 * lWaitCIMax
                     End If
-                    Dim temp3 As clsQueueElement = Queue3.Dequeue
-                    Select Case temp3.CommCommand
+                    Dim callerRequest As clsQueueElement = Queue3.Dequeue
+                    Select Case callerRequest.CommCommand
                         Case &H2
-                            DPrint("ReadReq Port " & CStr(temp3.Port) & " | " & CStr(temp3.Index) & " | " & CStr(temp3.Subindex))
+                            DPrint("ReadReq Port " & CStr(callerRequest.Port) & " | " & CStr(callerRequest.Index) & " | " & CStr(callerRequest.Subindex))
                             Dim data(-1) As Byte
-                            Dim lErrcode As UShort = iTCICOMM.ReadParameter(iTCI, iDeviceCommReference, iCIMasterPort(temp3.Port).Slot, iCIMasterPort(temp3.Port).SubSlot, temp3.Index, temp3.Subindex, data)
+                            Dim lErrcode As UShort = iTCICOMM.ReadParameter(iTCI, iDeviceCommReference, iCIMasterPort(callerRequest.Port).Slot, iCIMasterPort(callerRequest.Port).SubSlot, callerRequest.Index, callerRequest.Subindex, data)
                             Select Case lErrcode
                                 Case 0
                                     DPrint("ReadCon", data)
                                 Case Else
-                                    Dim lstr As String = "Parameter Read Error: 0x" + HEX4(lErrcode) + " on: Slot: " + iCIMasterPort(temp3.Port).Slot.ToString + " Subslot: " + iCIMasterPort(temp3.Port).SubSlot.ToString + " Index: " + temp3.Index.ToString + " Subindex: " + temp3.Subindex.ToString
+                                    Dim lstr As String = "Parameter Read Error: 0x" + HEX4(lErrcode) + " on: Slot: " + iCIMasterPort(callerRequest.Port).Slot.ToString + " Subslot: " + iCIMasterPort(callerRequest.Port).SubSlot.ToString + " Index: " + callerRequest.Index.ToString + " Subindex: " + callerRequest.Subindex.ToString
                                     WriteLog(lstr, IOLDT_C.modCommon.eWriteLog.TraceError)
                                     DPrint(lstr)
                             End Select
                             ' The callback runs on this worker thread for success and failure
                             ' alike. The outcome is only in lErrcode, and eError is always none.
                             ' CallBack must be an IOL_ReadCon, which IOL_ReadReq ensures.
-                            CType(temp3.CallBack, IOLDT_CI.CI.IOL_ReadCon).Invoke(temp3.Port, temp3.Index, temp3.Subindex, data, lErrcode, IOLDT_CI.CI.eError.none)
+                            CType(callerRequest.CallBack, IOLDT_CI.CI.IOL_ReadCon).Invoke(callerRequest.Port, callerRequest.Index, callerRequest.Subindex, data, lErrcode, IOLDT_CI.CI.eError.none)
                         Case &H3
-                            DPrint("WriteReq Port " & CStr(temp3.Port) & " | " & CStr(temp3.Index) & " | " & CStr(temp3.Subindex))
-                            Dim lerror As UShort = iTCICOMM.WriteParameter(iTCI, iDeviceCommReference, iCIMasterPort(temp3.Port).Slot, iCIMasterPort(temp3.Port).SubSlot, temp3.Index, temp3.Subindex, temp3.data)
+                            DPrint("WriteReq Port " & CStr(callerRequest.Port) & " | " & CStr(callerRequest.Index) & " | " & CStr(callerRequest.Subindex))
+                            Dim lerror As UShort = iTCICOMM.WriteParameter(iTCI, iDeviceCommReference, iCIMasterPort(callerRequest.Port).Slot, iCIMasterPort(callerRequest.Port).SubSlot, callerRequest.Index, callerRequest.Subindex, callerRequest.data)
                             Select Case lerror
                                 Case 0
-                                    DPrint("WriteCon Port " & CStr(temp3.Port) & " ok")
+                                    DPrint("WriteCon Port " & CStr(callerRequest.Port) & " ok")
                                 Case Else
-                                    Dim lstr As String = "Parameter Write Error: 0x" + HEX4(lerror) + " on: Slot: " + iCIMasterPort(temp3.Port).Slot.ToString + " Subslot: " + iCIMasterPort(temp3.Port).SubSlot.ToString + " Index: " + temp3.Index.ToString + " Subindex: " + temp3.Subindex.ToString
+                                    Dim lstr As String = "Parameter Write Error: 0x" + HEX4(lerror) + " on: Slot: " + iCIMasterPort(callerRequest.Port).Slot.ToString + " Subslot: " + iCIMasterPort(callerRequest.Port).SubSlot.ToString + " Index: " + callerRequest.Index.ToString + " Subindex: " + callerRequest.Subindex.ToString
                                     WriteLog(lstr, IOLDT_C.modCommon.eWriteLog.TraceError)
                                     DPrint(lstr)
                             End Select
                             ' Same as for reads: the result is only in lerror, and CallBack must
                             ' be the IOL_WriteCon stored by IOL_WriteReq.
-                            CType(temp3.CallBack, IOLDT_CI.CI.IOL_WriteCon).Invoke(temp3.Port, temp3.Index, temp3.Subindex, lerror, IOLDT_CI.CI.eError.none)
+                            CType(callerRequest.CallBack, IOLDT_CI.CI.IOL_WriteCon).Invoke(callerRequest.Port, callerRequest.Index, callerRequest.Subindex, lerror, IOLDT_CI.CI.eError.none)
                         Case Else
                             Stop
                     End Select
