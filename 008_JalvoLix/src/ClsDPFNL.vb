@@ -691,8 +691,7 @@ Public Class ClsDPFNL
 
         Dim i As Integer
         If MailBox.Header.Result = 0 Then
-            ' A successful confirmation with zero length gives an empty array; a result other
-            ' than 0 and 9 is reported the same way as result 9.
+            ' A successful confirmation with zero length gives an empty array.
             If MailBox.Length > 0 Then
                 ReDim MyReceiveData(MailBox.Length - 1)
 
@@ -704,11 +703,8 @@ Public Class ClsDPFNL
                 MyReceiveData = New Byte() {}
                 m_ReadConfirmation = 1
             End If
-        ElseIf MailBox.Header.Result = &H9 Then
-            ReDim MyReceiveData(0)
-            MyReceiveData(0) = MailBox.Index
-            m_ReadConfirmation = -1
         Else
+            ' Any result other than 0, 9 among them, gives Index as the only byte and confirmation -1.
             ReDim MyReceiveData(0)
             MyReceiveData(0) = MailBox.Index
             m_ReadConfirmation = -1
