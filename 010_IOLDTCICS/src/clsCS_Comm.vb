@@ -29,7 +29,7 @@ Public Class clsCS_Comm
     ''' <para>In case of an sub-level error code (80c2) it tries the handshake again</para></remarks>
     Public Function ReadParameter(ByRef iTCI As ClsCSTCI, ByVal DeviceCommReference As String, ByVal Slot As Integer, ByVal SubSlot As Integer, ByVal Index As Integer, ByVal Subindex As Integer, ByRef Data() As Byte) As UInt16
         ' Catches a nested call, which can happen because the polling below pumps Windows
-        ' messages. The Return paths clear the flag again.
+        ' messages. Finally clears the flag again on every way out, also when a read throws.
         If inwork Then System.Diagnostics.Debugger.Break()
         inwork = True
         Try
@@ -82,7 +82,6 @@ Public Class clsCS_Comm
                                     ' gives 4 data bytes and an 8-byte reply gives an empty array.
                                     ReDim Data(Response.Length - 8 - 1)
                                     Array.ConstrainedCopy(Response, 8, Data, 0, Response.Length - 8)
-                                    inwork = False
                                     Return &H0
                                 ElseIf Response(4) = &H1 Then 'Read-request acknowledge
                                     WaitForBytes = True
@@ -92,11 +91,9 @@ Public Class clsCS_Comm
                                         ' A 10-byte reply carries the device error code big-endian
                                         ' in bytes 8 and 9, e.g. 0x80, 0x11 gives &H8011.
                                         Dim rt As UInt16 = Response(8) * 256 + Response(9)
-                                        inwork = False
                                         Return rt 'ErrorCode from Slave-Device
                                     Else
                                         Dim rt As UInt16 = &HE123
-                                        inwork = False
                                         Return rt ' Error: No Response data
                                     End If
                                 End If
@@ -105,7 +102,6 @@ Public Class clsCS_Comm
                         ' Reached with no response, fewer than 8 bytes or an acknowledge. Only the
                         ' acknowledge keeps the loop polling.
                         If Not WaitForBytes Then
-                            inwork = False
                             Return &H1000 ' Default reply error in case of missing response
                         End If
                     Case Else
@@ -113,10 +109,8 @@ Public Class clsCS_Comm
                         Threading.Thread.Sleep(100)
                 End Select
             Next
-            inwork = False
             Return &H1100 'Timeout
         Else
-            inwork = False
             Return &HFFF0
         End If 'if write-request ok
         Finally
