@@ -452,7 +452,6 @@ Public Class ClsTPF
                     Case Else : Return ("Not estimated element")
                 End Select
             End While
-            .Close()
         End With
         Finally
             oReader.Close()
