@@ -150,18 +150,9 @@ Partial Public Class clsGetMasterConfig_Valvinix
         If IOLModules.Length > 0 Then
 
             'get number of ports
-            Select Case MasterT
-                Case eMasterT.CUBE_DP
-                    ' The CUBE port count per module is the channel count of the first module. MVK
-                    ' uses the port count of its single module.
-                    Slot_Sum = IOLModules(0).ConfigIOL.Length
-                Case eMasterT.CUBE_PN
-                    Slot_Sum = IOLModules(0).ConfigIOL.Length
-                Case eMasterT.MVK2
-                    Slot_Sum = IOLModules(0).ConfigIOL.Length
-                Case eMasterT.MVK4
-                    Slot_Sum = IOLModules(0).ConfigIOL.Length
-            End Select
+            ' For every master type the port count per module is the channel count of the first
+            ' module; MVK has a single module.
+            Slot_Sum = IOLModules(0).ConfigIOL.Length
 
             ReDim IOL_Master_Ports(IOLModules.Length * Slot_Sum - 1)
             ReDim Port_Copy(IOLModules.Length * Slot_Sum - 1)
