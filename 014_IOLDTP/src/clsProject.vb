@@ -222,8 +222,7 @@ Public Class clsProject
       vFileName = NewFileName
     End If
     If vFileName <> "" Then
-      WriteProjectFile()
-      If Not vWriteOk Then Return ""
+      If Not WriteProjectFile() Then Return ""
       WriteProjectFolder()
       vChanged = False
     End If
@@ -262,9 +261,7 @@ Public Class clsProject
     End With
   End Function
   Private PathToDevices As String
-  Private vWriteOk As Boolean = False
-  Private Sub WriteProjectFile()
-    vWriteOk = False
+  Private Function WriteProjectFile() As Boolean
     ' The existing file is deleted first. If deletion fails, nothing is written and the old file
     ' stays.
     If Dir(FileName) <> "" Then
@@ -272,7 +269,7 @@ Public Class clsProject
         Kill(FileName)
       Catch ex As Exception
         MsgBox(msg.Invoke("ErrorUpdateProjectFile", "Error Update ProjectFile: Not enough rights. You have to be Main User or Administrator"), MsgBoxStyle.Critical)
-        Exit Sub
+        Return False
       End Try
     End If
     ' UnicodeEncoding writes UTF-16 with a byte order mark. ReadAllText in OpenProject detects
@@ -283,7 +280,7 @@ Public Class clsProject
       XMLWriter = New Xml.XmlTextWriter(FileName, E)
     Catch ex As Exception
       MsgBox(msg.Invoke("ErrorWriteProjectFile", "Error Write ProjectFile: Not enough rights. You have to be Main User or Administrator"), MsgBoxStyle.Critical, cTitel)
-      Exit Sub
+      Return False
     End Try
     With XMLWriter
       .Formatting = Xml.Formatting.Indented
@@ -337,9 +334,9 @@ Public Class clsProject
       .Close()
     End With
     XMLWriter = Nothing
-    vWriteOk = True
     FullControlFile(FileName)
-  End Sub
+    Return True
+  End Function
   Private Sub WriteProjectFolder()
     ' This folder name must be built the same way as in OpenProject, or the copied descriptions
     ' are not found when the project is reopened.
