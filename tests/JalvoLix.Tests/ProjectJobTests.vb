@@ -79,14 +79,20 @@ Public Class ProjectJobTests
         End Try
     End Sub
 
+    ''' <summary>The device read from the test IODD, with the given variables, written into dir.</summary>
+    Private Shared Function ReadDevice(dir As String, Optional variables As String = "") As clsDevice
+        modCommon.TempPath = Path.Combine(dir, "temp")
+        Dim dev As New clsDevice
+        Assert.Equal(clsErr.Code.ok, dev.IODDRead(MainWindowJobTests.WriteIODD(dir, variables)).Code)
+        Return dev
+    End Function
+
     <Fact>
     Public Sub DeviceDescriptionReadsWithTheShippedStandardDefinitions()
         Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-read-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Try
-            modCommon.TempPath = Path.Combine(dir, "temp")
-            Dim dev As New clsDevice
-            Assert.Equal(clsErr.Code.ok, dev.IODDRead(MainWindowJobTests.WriteIODD(dir)).Code)
+            Dim dev As clsDevice = ReadDevice(dir)
             Dim v = dev.GetVariable("V_ProductName")
             Assert.Equal(18, CInt(v.index))
             Assert.Equal("Product name", dev.GetText(v.Name.textId))
@@ -104,13 +110,11 @@ Public Class ProjectJobTests
         Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-rec-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Try
-            modCommon.TempPath = Path.Combine(dir, "temp")
-            Dim dev As New clsDevice
-            Assert.Equal(clsErr.Code.ok, dev.IODDRead(MainWindowJobTests.WriteIODD(dir,
+            Dim dev As clsDevice = ReadDevice(dir,
                 "<Variable id=""V_Rec"" index=""80"" accessRights=""rw""><Datatype xsi:type=""RecordT"" bitLength=""48"">" &
                 "<RecordItem subindex=""1"" bitOffset=""4""><SimpleDatatype xsi:type=""UIntegerT"" bitLength=""8"" /><Name textId=""TI_ProductName"" /></RecordItem>" &
                 "<RecordItem subindex=""2"" bitOffset=""16""><SimpleDatatype xsi:type=""Float32T"" /><Name textId=""TI_ProductName"" /></RecordItem>" &
-                "</Datatype><Name textId=""TI_ProductName"" /></Variable>")).Code)
+                "</Datatype><Name textId=""TI_ProductName"" /></Variable>")
             Dim DT As New clsDataTypes, b() As Byte = Nothing
             dev.VariableValue("V_Rec", 1, False) = "171"
             dev.VariableValue("V_Rec", 2, False) = "1.5"
@@ -133,10 +137,8 @@ Public Class ProjectJobTests
         Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-time-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Try
-            modCommon.TempPath = Path.Combine(dir, "temp")
-            Dim dev As New clsDevice
-            Assert.Equal(clsErr.Code.ok, dev.IODDRead(MainWindowJobTests.WriteIODD(dir,
-                "<Variable id=""V_Time"" index=""81"" accessRights=""rw""><Datatype xsi:type=""TimeT"" /><Name textId=""TI_ProductName"" /></Variable>")).Code)
+            Dim dev As clsDevice = ReadDevice(dir,
+                "<Variable id=""V_Time"" index=""81"" accessRights=""rw""><Datatype xsi:type=""TimeT"" /><Name textId=""TI_ProductName"" /></Variable>")
             Dim DT As New clsDataTypes, b() As Byte = Nothing
             DT.WriteBytesToVar(dev, dev("V_Time"), New Byte() {&H7, &H54, &HFD, 0, &H80, 0, 0, 0}, True)
             Assert.Equal("2040-01-01 00:00:00.500", dev.VariableValue("V_Time", 0, True))
