@@ -155,6 +155,15 @@ Public Class GuiSession
         Return False
     End Function
 
+    ''' <summary>Waits until the program's work shows in a check of the test (up to 30 s).</summary>
+    Public Shared Function WaitUntil(check As Func(Of Boolean)) As Boolean
+        For i = 1 To 120
+            If check() Then Return True
+            Thread.Sleep(250)
+        Next
+        Return False
+    End Function
+
     Public ReadOnly Property AppRunning As Boolean
         Get
             Return App IsNot Nothing AndAlso Not App.HasExited

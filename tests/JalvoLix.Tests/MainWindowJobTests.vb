@@ -69,14 +69,12 @@ Public Class MainWindowJobTests
                 s.InstallDemoAndLogIn()
 
                 Import(s, iodd)
-                Assert.True(File.Exists(copied))
-                Assert.Contains("Test Sensor TS-1", File.ReadAllText(catalog))
+                Assert.True(GuiSession.WaitUntil(Function() File.Exists(copied) AndAlso File.ReadAllText(catalog).Contains("Test Sensor TS-1")))
 
                 s.WidenCatalog()
                 s.Click(1105, 390, 3)   ' the device in the catalog tree, context menu
                 s.Click(1034, 402)      ' Delete
-                Assert.False(File.Exists(copied))
-                Assert.DoesNotContain("Test Sensor TS-1", File.ReadAllText(catalog))
+                Assert.True(GuiSession.WaitUntil(Function() Not File.Exists(copied) AndAlso Not File.ReadAllText(catalog).Contains("Test Sensor TS-1")))
 
                 File.WriteAllText(iodd, File.ReadAllText(iodd).Replace("A sensor for the test", "A changed sensor"))
                 Import(s, iodd)
