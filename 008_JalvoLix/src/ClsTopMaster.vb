@@ -135,7 +135,7 @@ Public MustInherit Class ClsTopMaster
 		Dim tempAnsware As clsProject.s_Device.s_IOL_Master_Ports = Nothing
 		If Invokation.IOL_Master_Ports(Port).Pin4.PortType = clsProject.e_iolink_modes.IOLINK Then
 			tempAnsware = Invokation.IOL_Master_Ports(Port)
-			' Index 0 is read as the direct parameter page. Byte 3 holds the cycle time, bytes 7–8
+			' Index 0 is read as the direct parameter page. Byte 2 holds the minimum cycle time, bytes 7–8
 			' the vendor, and bytes 9–11 the device. The array must hold at least 12 bytes.
 			Dim IndexData() As Byte = ReadParameter(Port, 0, 0)
 			If Not IsNothing(IndexData) Then
@@ -145,15 +145,15 @@ Public MustInherit Class ClsTopMaster
 				Dim tcycl1 As Integer = 0
 				' The top two bits pick the base and the low six the multiplier. &H45 → case 1,
 				' multiplier 5 → 6400 + 400·5 = 8400.
-				Select Case (CByte(IndexData(3) >> 6))
+				Select Case (CByte(IndexData(2) >> 6))
 					Case 0
-						tcycl1 = (100 * (IndexData(3) And &H3F))
+						tcycl1 = (100 * (IndexData(2) And &H3F))
 					Case 1
-						tcycl1 = (6400 + 400 * ((IndexData(3) And &H3F)))
+						tcycl1 = (6400 + 400 * ((IndexData(2) And &H3F)))
 					Case 2
-						tcycl1 = (32000 + 1600 * ((IndexData(3) And &H3F)))
+						tcycl1 = (32000 + 1600 * ((IndexData(2) And &H3F)))
 					Case 3
-						tcycl1 = (134400 + 6400 * (IndexData(3) And &H3F))
+						tcycl1 = (134400 + 6400 * (IndexData(2) And &H3F))
 				End Select
 				tempAnsware.Pin4.MinCycleTime = tcycl1.ToString
 			Else

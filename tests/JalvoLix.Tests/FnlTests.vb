@@ -36,6 +36,7 @@ Public Class FnlTests
             Assert.True(m.GoOnline())
             Dim ids = Function(p As Integer) m.GetConfig(p).Pin4.VendorID & ":" & m.GetConfig(p).Pin4.DeviceID
             Assert.Equal({":", "32766:17", "32766:18", ":"}, {ids(4), ids(5), ids(6), ids(7)})
+            Assert.Equal("2000", m.GetConfig(5).Pin4.MinCycleTime)   ' byte 2 of index 0 (&H14)
         Finally
             top.GoOffline()
         End Try
