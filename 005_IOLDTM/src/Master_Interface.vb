@@ -269,6 +269,7 @@ End Enum
     ' Physics must be set before saving, or this line throws. The enum values below are written by
     ' name so that Enum.Parse in ReadFromXML can read them back.
     .WriteAttributeString("Physics", Physics.CommNetProfile.ToString)
+    .WriteAttributeString("Technology", Physics.Technology)
     .WriteAttributeString("id", id.ToString)
     .WriteAttributeString("PortMode", PortMode.ToString)
     .WriteAttributeString("PortModeDetails", PortModeDetails.ToString)

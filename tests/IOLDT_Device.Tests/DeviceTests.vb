@@ -224,6 +224,7 @@ Public Class DeviceTests
         Assert.Equal({"X2", "2"}, {M.IOL_Master_Port(5).PortName, M.IOL_Master_Port(5).ModuleName})
         Assert.Null(M.IOL_Master_Port(8))
         ' A port saved with the project and loaded back.
+        M.IOL_Master_Port(5).Physics = New clsIOLCommNetProfile(eIOLCommNetProfile.Technology, "Tech_RFID")
         Dim SW As New StringWriter
         Using W As New System.Xml.XmlTextWriter(SW)
             M.IOL_Master_Port(5).WriteAsXML(W)
@@ -232,7 +233,8 @@ Public Class DeviceTests
         Loaded.ReadFromXML(SW.ToString, "Port")
         Assert.Equal({"X2", "2", "5"}, {Loaded.PortName, Loaded.ModuleName, Loaded.id.ToString})
         Assert.Equal(CI.eConfiguredMode.IOLINK_PO, Loaded.PortMode)
-        Assert.Equal(M.IOL_Master_Port(1).Physics.CommNetProfile, Loaded.Physics.CommNetProfile)
+        Assert.Equal(eIOLCommNetProfile.Technology, Loaded.Physics.CommNetProfile)
+        Assert.Equal("Tech_RFID", Loaded.Physics.Technology)
     End Sub
 
     <Fact>
