@@ -146,9 +146,11 @@ Partial Public Class clsVariableInstanceValue
         Dim LastByteMask As Byte
         Dim j As Integer
         startOffset = bitOffset Mod 8
-        ' A shift by startOffset can spill into one more byte.
+        ' A shift by startOffset can spill into one more byte, at the front (the more significant end).
         If (startOffset + bitLength - 1) \ 8 > data.Length - 1 Then
             ReDim Preserve data(data.Length)
+            Array.Copy(data, 0, data, 1, data.Length - 1)
+            data(0) = 0
         End If
         ' Shifts the whole field left by startOffset. High bits carry into the next more
         ' significant byte, which has the lower index.

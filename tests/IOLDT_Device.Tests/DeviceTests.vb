@@ -30,7 +30,8 @@ Public Class DeviceTests
     Private Shared Function TypesCatalog() As clsDeviceCatalog
         Dim Vars As String = String.Join("", {"70|BooleanT|", "71|Float32T|", "72|StringT|fixedLength=""4"" encoding=""US-ASCII""", "73|OctetStringT|fixedLength=""3""",
                                              "74|TimeT|", "75|TimeSpanT|", "76|IntegerT|bitLength=""12""", "77|IntegerT|bitLength=""64"""}.Select(
-            Function(V) String.Format("<Variable id=""V_{0}"" index=""{0}"" accessRights=""rw""><Datatype xsi:type=""{1}"" {2}/><Name textId=""T""/></Variable>", V.Split("|"c))))
+            Function(V) String.Format("<Variable id=""V_{0}"" index=""{0}"" accessRights=""rw""><Datatype xsi:type=""{1}"" {2}/><Name textId=""T""/></Variable>", V.Split("|"c)))) &
+            "<Variable id=""V_78"" index=""78"" accessRights=""rw""><Datatype xsi:type=""RecordT"" bitLength=""16""><RecordItem subindex=""1"" bitOffset=""4""><SimpleDatatype xsi:type=""UIntegerT"" bitLength=""8""/><Name textId=""T""/></RecordItem></Datatype><Name textId=""T""/></Variable>"
         Dim Text As String = "<?xml version=""1.0"" encoding=""utf-8""?><IODevice xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns=""http://www.io-link.com/IODD/2010/10"">" &
             "<DocumentInfo version=""V1.0"" releaseDate=""2020-01-01""/><ProfileBody><DeviceIdentity vendorId=""888"" vendorName=""IOLDT Test"" deviceId=""4712""><DeviceName textId=""T""/>" &
             "<DeviceVariantCollection><DeviceVariant productId=""TY-1""><Name textId=""T""/><Description textId=""T""/></DeviceVariant></DeviceVariantCollection></DeviceIdentity>" &
@@ -135,6 +136,10 @@ Public Class DeviceTests
             Assert.Equal(Datatype_Interface.eDataReadError.ok, IV.PutBytes(IV.GetBytes))
             Assert.Equal(R.Item4, IV.Value)
         Next
+        ' A record item off the byte grid (8 bits at offset 4) spans two bytes.
+        Dim Rec As clsVariableInstanceValue = D.VariableInstance(78).Value
+        Rec(1).Value = "171"
+        Assert.Equal({&HA, &HB0}, Rec.GetInstanceBytes)
         ' Process data out is there this time: one byte.
         D.ProcessDataOutputInstance.Value(0).Value = "200"
         Assert.Equal({&HC8}, D.ProcessDataOutputInstance.Value.GetInstanceBytes)
