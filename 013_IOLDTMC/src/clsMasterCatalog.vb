@@ -673,11 +673,12 @@ Public Class clsMasterCatalog
             Dim go As Boolean = True
             If vError = clsErr.Code.SameVersionDeviceType Or vError = clsErr.Code.NewDeviceType Then
                 ' A missing logo or picture, or a name outside the devices folder, ends the whole
-                ' import loop. Files copied for earlier entries stay in place.
+                ' import loop. Files copied for earlier entries stay in place. A new candidate is
+                ' the last entry and is dropped; one of the same version was dropped already.
                 If Not My.Computer.FileSystem.FileExists(GetPathWithSlash(file) & vMasterTypes(TempDeviceNumber).DocumentInfo.fileNameLogo) Then
                     'Fehler > Logo nicht vorhanden
                     MsgBox(msg("ImportFileNotFound", "Required file not found: ") & vMasterTypes(TempDeviceNumber).DocumentInfo.fileNameLogo, MsgBoxStyle.Critical, cTitel)
-                    ReDim Preserve vMasterTypes(vMasterTypes.Length - 2)
+                    If vError = clsErr.Code.NewDeviceType Then ReDim Preserve vMasterTypes(vMasterTypes.Length - 2)
                     go = False
                     Exit For
                 End If
@@ -687,7 +688,7 @@ Public Class clsMasterCatalog
                 If Not My.Computer.FileSystem.FileExists(GetPathWithSlash(file) & vMasterTypes(TempDeviceNumber).DocumentInfo.fileNamePicture) Then
                     'Fehler > Picture nicht vorhanden
                     MsgBox(msg("ImportFileNotFound", "Required file not found: ") & vMasterTypes(TempDeviceNumber).DocumentInfo.fileNamePicture, MsgBoxStyle.Critical, cTitel)
-                    ReDim Preserve vMasterTypes(vMasterTypes.Length - 2)
+                    If vError = clsErr.Code.NewDeviceType Then ReDim Preserve vMasterTypes(vMasterTypes.Length - 2)
                     go = False
                     Exit For
                 End If
@@ -700,7 +701,7 @@ Public Class clsMasterCatalog
                         IsInsideDevicesFolder(vMasterTypes(TempDeviceNumber).DocumentInfo.fileNamePicture) AndAlso _
                         IsInsideDevicesFolder(vMasterTypes(TempDeviceNumber).DocumentInfo.fileNameLogo)) Then
                     MsgBox(msg("ErrorImportIOLM", "System Error with Import IOLM") & ": '" & GetFile(file) & "'", MsgBoxStyle.Critical, cTitel)
-                    ReDim Preserve vMasterTypes(vMasterTypes.Length - 2)
+                    If vError = clsErr.Code.NewDeviceType Then ReDim Preserve vMasterTypes(vMasterTypes.Length - 2)
                     go = False
                     Exit For
                 End If
