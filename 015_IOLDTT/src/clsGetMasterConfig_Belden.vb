@@ -18,13 +18,16 @@ Public Class clsGetMasterConfig_Belden
 
                 With DeviceItem.ModuleItem(1).SubmoduleItem(idx)
 
+                    ' This runs even when the records are missing. It sets the defaults and the data
+                    ' lengths from the ident number; the mode read from record 0 below overrides it.
+                    GetSubModuleType(IOLM.IOL_Master_Port(subslt), DeviceItem.ModuleItem(1).SubmoduleItem(idx))
 
                     ' Records 0, 1 and 2 carry port mode, data storage and inspection level, each
                     ' in byte 4.
                     If .RecordDataObject.Length >= 3 Then
 
-                        ' Values not listed leave the port's previous mode. Both 2 and 6 map to
-                        ' Safety.
+                        ' Values not listed leave the mode from the ident number. Both 2 and 6 map
+                        ' to Safety.
                         Select Case .RecordDataObject(0).Data(4)
                             Case 0
                                 IOLM.IOL_Master_Port(subslt).PortMode = IOLDT_CI.CI.eConfiguredMode.Undefined
@@ -108,10 +111,6 @@ Public Class clsGetMasterConfig_Belden
                     Else
                         IOLDT_C.modCommon.WriteLog("Get Master Config Belden: not expected nb of records", IOLDT_C.modCommon.eWriteLog.Warning)
                     End If
-
-                    ' This runs even when the records were missing. It overwrites PortMode, so the
-                    ' mode read from record 0 never survives.
-                    GetSubModuleType(IOLM.IOL_Master_Port(subslt), DeviceItem.ModuleItem(1).SubmoduleItem(idx))
 
                     ' Must follow the record parsing, because device creation depends on the
                     ' inspection level, the IDs and the data storage setting read above.

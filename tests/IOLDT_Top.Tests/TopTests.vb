@@ -130,6 +130,23 @@ Public Class TopTests
     End Sub
 
     ''' <summary>
+    ''' A port submodule from the tool call: the data lengths come from its ident number, the port
+    ''' mode from its record 0.
+    ''' </summary>
+    <Fact>
+    Public Sub TCI_PortSubmodule_TakesTheModeFromItsRecord()
+        Dim P As IOLDT_P.clsProject = NewProject(NewFolder())
+        Dim Id As String = P.CreateNewMaster(MasterVendor, MasterDevice, "SUB_TOPOL", Nothing)
+        Dim Rec = Function(V As Byte) New IOLDT_T.ClsTPF.clsRecordDataObject With {.Data = {0, 0, 0, 0, V}}
+        Dim Port0 As New IOLDT_T.ClsTPF.clsSubmoduleItem With {.Subslot = 2, .IdentNumber = "0x00000024", .RecordDataObject = {Rec(3), Rec(0), Rec(0)}}
+        Dim Dev As New IOLDT_T.ClsTPF.clsDeviceItem With {.ModuleItem = {New IOLDT_T.ClsTPF.clsModuleItem, New IOLDT_T.ClsTPF.clsModuleItem With {.SubmoduleItem = {Port0}}}}
+        Assert.Equal(0, New IOLDT_T.clsGetMasterConfig_Belden().GetMasterConfig(P, Nothing, Id, Dev, Nothing, False))
+        Dim Port As IOLDT_M.Master_Interface.clsIOL_Master_Port = P.GetMaster(Id).IOL_Master_Port(0)
+        Assert.Equal({2, 0}, {Port.NbOfInputData, Port.NbOfOutputData})
+        Assert.Equal(IOLDT_CI.CI.eConfiguredMode.ManualConfiguration, Port.PortMode)
+    End Sub
+
+    ''' <summary>
     ''' A TPF with two subsystems, the first with two devices of two modules each: every item is
     ''' read from its own element.
     ''' </summary>
