@@ -190,7 +190,9 @@ Public Class frmMain
                 If My.Computer.FileSystem.FileExists(IOLDT_C.modCommon.PathUserData & "\Devices\DeviceGUICatalog.xml") Then
                     My.Computer.FileSystem.DeleteFile(IOLDT_C.modCommon.PathUserData & "\Devices\DeviceGUICatalog.xml")
                 End If
-                My.Computer.FileSystem.DeleteDirectory(IOLDT_C.modCommon.PathUserData & "\Temp", FileIO.DeleteDirectoryOption.DeleteAllContents)
+                If My.Computer.FileSystem.DirectoryExists(IOLDT_C.modCommon.PathUserData & "\Temp") Then
+                    My.Computer.FileSystem.DeleteDirectory(IOLDT_C.modCommon.PathUserData & "\Temp", FileIO.DeleteDirectoryOption.DeleteAllContents)
+                End If
                 If My.Computer.FileSystem.FileExists(My.Application.Info.DirectoryPath & "\IO-Link Device Tool - PID.xml") Then
                     My.Computer.FileSystem.DeleteFile(My.Application.Info.DirectoryPath & "\IO-Link Device Tool - PID.xml")
                 End If
