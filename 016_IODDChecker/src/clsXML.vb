@@ -225,7 +225,7 @@ Done:
                     Do
                         If Not SkipRead Then
                             Try
-                                .Read()
+                                If .Read() = False Then Return False
                             Catch
                                 Return False
                             End Try

@@ -188,3 +188,17 @@ Public Class CheckerTests
         Assert.Contains("7 warnings found", o)
     End Sub
 End Class
+
+''' <summary>
+''' The checker's own XML paths, read through clsXML as the test cases read them.
+''' </summary>
+Public Class XmlPathTests
+
+    <Fact>
+    Sub PathBelowSelfClosingRootIsNotFound()
+        Dim x As New clsXML
+        Dim t = Threading.Tasks.Task.Run(Function() x.XmlGetElementString("<IODevice/>", "IODevice\Stamp"))
+        Assert.True(t.Wait(TimeSpan.FromSeconds(10)), "the path search does not end")
+        Assert.Equal("", t.Result)
+    End Sub
+End Class
