@@ -201,7 +201,7 @@ NextElement:
                             Try
                                 ' Non-element nodes such as the declaration, comments and
                                 ' whitespace are read past here.
-                                .Read()
+                                If .Read() = False Then Return False
                             Catch
                                 Return False
                             End Try

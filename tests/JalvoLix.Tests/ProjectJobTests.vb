@@ -50,6 +50,14 @@ Public Class ProjectJobTests
     End Sub
 
     <Fact>
+    Public Sub XmlPathBelowSelfClosingRootIsNotFound()
+        Dim x As New clsXML
+        Dim t = Tasks.Task.Run(Function() x.XmlGetElementString("<A/>", "A\B"))
+        Assert.True(t.Wait(TimeSpan.FromSeconds(10)), "the path search does not end")
+        Assert.Equal("", t.Result)
+    End Sub
+
+    <Fact>
     Public Sub SavedProjectOpensAgainWithTheSameTopology()
         Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-prj-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
