@@ -296,9 +296,9 @@ Partial Public Class clsTC
       Select Case dtp.xsitype
         Case "UIntegerT", "IntegerT", "BooleanT"
         Case "RecordT"
-          ' RecordItem is indexed by subindex minus one, so subindex 1 reads element 0 and
-          ' subindex 3 reads element 2.
-          Select Case v.Datatype.RecordItem(v.subindex - 1).SimpleDatatype.xsitype
+          ' The record item is found by its subindex attribute. No item has subindex 0, so the
+          ' whole record fails the check.
+          Select Case Array.Find(v.Datatype.RecordItem, Function(ri) ri.subindex = v.subindex).SimpleDatatype.xsitype
             Case "UIntegerT", "IntegerT", "BooleanT"
             Case Else
               ok = False

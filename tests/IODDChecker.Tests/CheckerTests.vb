@@ -187,6 +187,20 @@ Public Class CheckerTests
         Assert.Contains("warning : Text id=TI_VendorText is not translated", o)
         Assert.Contains("7 warnings found", o)
     End Sub
+
+    <Fact>
+    Sub ConditionOnWholeRecordIsNotAllowed()
+        Dim o As String = ""
+        Edit(IODD, Function(s) s.Replace("<StdVariableRef id=""V_DirectParameters_2""/>", "<StdVariableRef id=""V_DirectParameters_2""/>" &
+            "<Variable id=""V_Rec"" index=""64"" accessRights=""ro""><Datatype xsi:type=""RecordT"" bitLength=""16"">" &
+            "<RecordItem subindex=""1"" bitOffset=""8""><SimpleDatatype xsi:type=""UIntegerT"" bitLength=""8""/><Name textId=""TI_PDIn""/></RecordItem>" &
+            "<RecordItem subindex=""2"" bitOffset=""0""><SimpleDatatype xsi:type=""UIntegerT"" bitLength=""8""/><Name textId=""TI_PDIn""/></RecordItem>" &
+            "</Datatype><Name textId=""TI_PDIn""/></Variable>") _
+                                .Replace("<VariableRef variableId=""V_DirectParameters_1""/>", "<VariableRef variableId=""V_DirectParameters_1""/><MenuRef menuId=""M_Sub""><Condition variableId=""V_Rec"" value=""1""/></MenuRef>"))
+        Assert.Equal(1, Run(o, F(IODD)))
+        Assert.DoesNotContain("test case : ""TC_MenuCondition""", o)
+        Assert.Contains("error : xsi:type RecordT not allowed", o)
+    End Sub
 End Class
 
 ''' <summary>
