@@ -292,7 +292,7 @@ Partial Public Class clsTC
                             ' Rounds bits up to whole bytes. For example, 97 bits gives (97 + 7) \
                             ' 8 = 13 bytes, which is over the 12-byte limit, while 96 bits gives
                             ' exactly 12 and passes.
-                            If (bitlength + 7) \ 8 > 12 Then vtbl = True
+                            If (bitlength * VarStdIO.Datatype.count + 7) \ 8 > 12 Then vtbl = True
                         ' For strings fixedLength is a byte count, so it is compared with 12
                         ' directly. Inside arrays the same field is multiplied by 8 to get bits.
                         Case "StringT" : If VarStdIO.Datatype.fixedLength > 12 Then vtbl = True 'd21

@@ -201,6 +201,15 @@ Public Class CheckerTests
         Assert.DoesNotContain("test case : ""TC_MenuCondition""", o)
         Assert.Contains("error : xsi:type RecordT not allowed", o)
     End Sub
+
+    <Fact>
+    Sub ArrayOfTwentyBytesNeedsConfig3()
+        Dim o As String = ""
+        Edit(IODD, Function(s) s.Replace("<StdVariableRef id=""V_DirectParameters_2""/>", "<StdVariableRef id=""V_DirectParameters_2""/>" &
+            "<Variable id=""V_Arr"" index=""64"" accessRights=""rw""><Datatype xsi:type=""ArrayT"" count=""20""><SimpleDatatype xsi:type=""UIntegerT"" bitLength=""8""/></Datatype><Name textId=""TI_PDIn""/></Variable>"))
+        Assert.Equal(1, Run(o, F(IODD)))
+        Assert.Contains("error : variable with length > 12 bytes is found. Test/Config3 shall be defined", o)
+    End Sub
 End Class
 
 ''' <summary>
