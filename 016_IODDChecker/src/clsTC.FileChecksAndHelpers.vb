@@ -359,7 +359,7 @@ Partial Public Class clsTC
                 If Left(Right(fileName, suffix.Length + 9), 1) <> "-" Then
                     ok = False
                 Else
-                    Dim vendorDevice As String = Mid(fileName, 1, fileName.Length - 21)
+                    Dim vendorDevice As String = Mid(fileName, 1, fileName.Length - suffix.Length - 9)
                     If InStr(vendorDevice, "-") = 0 Then ok = False
                     Dim allowedCharacters As String
                     allowedCharacters = "ABCDEFGHIJKLMNOPQRSTUVWXYZ" & _

@@ -203,6 +203,14 @@ Public Class CheckerTests
     End Sub
 
     <Fact>
+    Sub LanguageFileNameWithoutDashBetweenVendorAndDevice()
+        Dim o As String = ""
+        File.Move(F(LANG), F("AcmeSensor1-20240101-IODD1.1-de.xml"))
+        Run(o, F("AcmeSensor1-20240101-IODD1.1-de.xml"))
+        Assert.Contains("error : IODD language file name convention", o)
+    End Sub
+
+    <Fact>
     Sub ArrayOfTwentyBytesNeedsConfig3()
         Dim o As String = ""
         Edit(IODD, Function(s) s.Replace("<StdVariableRef id=""V_DirectParameters_2""/>", "<StdVariableRef id=""V_DirectParameters_2""/>" &
