@@ -218,6 +218,37 @@ Public Class CheckerTests
         Assert.Equal(1, Run(o, F(IODD)))
         Assert.Contains("error : variable with length > 12 bytes is found. Test/Config3 shall be defined", o)
     End Sub
+
+    <Fact>
+    Sub RecordItemWithTooManyValueRanges()
+        Dim o As String = ""
+        Edit(IODD, Function(s) s.Replace("<StdVariableRef id=""V_DirectParameters_2""/>", "<StdVariableRef id=""V_DirectParameters_2""/>" &
+            "<Variable id=""V_Rec"" index=""64"" accessRights=""ro""><Datatype xsi:type=""RecordT"" bitLength=""8"">" &
+            "<RecordItem subindex=""1"" bitOffset=""0""><SimpleDatatype xsi:type=""UIntegerT"" bitLength=""8"">" & String.Concat(Enumerable.Range(0, 33).Select(Function(i) "<ValueRange lowerValue=""" & 2 * i & """ upperValue=""" & 2 * i + 1 & """/>")) &
+            "</SimpleDatatype><Name textId=""TI_PDIn""/></RecordItem></Datatype><Name textId=""TI_PDIn""/></Variable>"))
+        Assert.Equal(1, Run(o, F(IODD)))
+        Assert.Contains("error : number of SingleValues exceeds 255 or number of ValueRanges exceeds 32", o)
+    End Sub
+
+    <Fact>
+    Sub UnknownStdVariableRefIsNotCheckedAgainstAnotherVariable()
+        Dim o As String = ""
+        Edit(IODD, Function(s) s.Replace("<StdVariableRef id=""V_DirectParameters_2""/>", "<StdVariableRef id=""V_DirectParameters_2""/>" &
+            "<StdVariableRef id=""V_Unknown""><ValueRange lowerValue=""0"" upperValue=""1""/></StdVariableRef>"))
+        Run(o, F(IODD))
+        Assert.DoesNotContain("error : lowerValue out of range", o)
+    End Sub
+
+    <Fact>
+    Sub UnionVariableOtherThanProcessDataIsAnError()
+        Dim o As String = ""
+        Edit(IODD, Function(s) s.Replace("<StdVariableRef id=""V_DirectParameters_2""/>", "<StdVariableRef id=""V_DirectParameters_2""/>" &
+            "<Variable id=""V_Union"" index=""64"" accessRights=""ro""><Datatype xsi:type=""ProcessDataInUnionT""/><Name textId=""TI_PDIn""/></Variable>") _
+                                .Replace("<VariableRef variableId=""V_DirectParameters_1""/>", "<VariableRef variableId=""V_DirectParameters_1""/><VariableRef variableId=""V_Union""/>"))
+        Assert.Equal(1, Run(o, F(IODD)))
+        Assert.Contains("test case : ""Menu references"" : errors occured", o)
+        Assert.DoesNotContain("test case : ""Menu references"" : warnings occured", o)
+    End Sub
 End Class
 
 ''' <summary>
