@@ -63,8 +63,9 @@ Public Class clsXML
                         End If
                     Loop
                 End If
-                ' An element without WhereAttribute ends the whole search, not just that element.
-                If AttricuteFound = False Then Exit Do
+                ' An element without WhereAttribute is passed over at ReadNext; the end of input ends
+                ' the search.
+                If Xtr.EOF Then Exit Do
                 If AttributeValueFound = False Then GoTo ReadNext
                 'Attribute found 
                 XmlFindValue = AttributeValue
@@ -83,8 +84,8 @@ ContinueLoop:
 
                 End Select
 ReadNext:
-                ' At end of input Read returns False, so control falls to the loop top, where a
-                ' node with no attributes ends the search.
+                ' At end of input Read returns False, so control falls to the loop top, where the
+                ' search ends.
                 If Xtr.Read() Then GoTo ContinueLoop
 NextElement:
             Loop

@@ -58,6 +58,13 @@ Public Class ProjectJobTests
     End Sub
 
     <Fact>
+    Public Sub XmlFindValuePassesOverASiblingWithoutTheSearchedAttribute()
+        Dim x As New clsXML
+        Dim s = "<L><T v=""1"" /><T id=""b"" v=""2"" /></L>"
+        Assert.Equal("2", x.XmlFindValue(s, "L\T", "id", "b", "v"))
+    End Sub
+
+    <Fact>
     Public Sub SavedProjectOpensAgainWithTheSameTopology()
         Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-prj-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
