@@ -65,6 +65,23 @@ Public Class ProjectJobTests
     End Sub
 
     <Fact>
+    Public Sub TextsOfALanguageTheDescriptionLacksAreThePrimaryLanguageOnes()
+        Dim etc As New clsIODD.s_ExternalTextCollection
+        etc.Language = {New clsIODD.s_Language With {.xmllang = "en", .Text = {New clsIODD.s_Text With {.id = "TI_Name", .value = "Sensor"}}},
+                        New clsIODD.s_Language With {.xmllang = "fr", .Text = {New clsIODD.s_Text With {.id = "TI_Name", .value = "Capteur"}}}}
+        Dim lang = modCommon.INI.DTini.Language
+        modCommon.INI.DTini.Language = clsText.e_Language.de
+        Try
+            Dim iod As New clsIODD
+            Assert.Equal("Sensor", iod.GetInternationalText("TI_Name", etc))
+            iod.SetInternationalText("TI_Name", "Sonde", etc)
+            Assert.Equal({"Sonde", "Capteur"}, {etc.Language(0).Text(0).value, etc.Language(1).Text(0).value})
+        Finally
+            modCommon.INI.DTini.Language = lang
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SavedProjectOpensAgainWithTheSameTopology()
         Dim dir = Path.Combine(Path.GetTempPath(), "jalvolix-prj-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
