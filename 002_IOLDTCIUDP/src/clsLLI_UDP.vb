@@ -418,7 +418,7 @@ Public Class clsLLI_UDP
 
                 DebugPrint("Receive", ReceivedData)
 
-                If ReceivedData.Length < 5 OrElse ((ReceivedData(0) + ReceivedData(1) * 256) <> ReceivedData.Length) Or
+                If ReceivedData.Length < 5 OrElse ((ReceivedData(0) + ReceivedData(1) * 256) <> ReceivedData.Length) OrElse
                 (ReceivedData(2) <> 2 And ReceivedData(2) <> 3) Then
                     WriteLog("UDP communication: non valid telegram: " & GetHexStr(ReceivedData), eWriteLog.Err)
                 Else

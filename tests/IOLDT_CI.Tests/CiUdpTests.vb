@@ -51,4 +51,18 @@ Public Class CiUdpTests
         Assert.Equal(CI.eError.timeout, err)
         Assert.False(udp.IOL_IsConnected())
     End Sub
+
+    <Fact>
+    Public Sub Receive_OneByteDatagram_IsDroppedAndTheMasterInfoStillArrives()
+        Using master As New StandIn("--udp", "127.0.0.4", "1:0x7FFE:0x000001")
+            Dim l As IOLDT_CIUDP.clsLLI_UDP = Lli.Value
+            Using c As New Net.Sockets.UdpClient
+                c.Send({1}, 1, "127.0.0.1", 2000)
+            End Using
+            Threading.Thread.Sleep(200)
+            Dim got As String = "no answer"
+            l.LLI_GetMasterInfoReq("127.0.0.4", Sub(ByRef cr As String, ByRef mi As CI_LLI.clsMasterInfo, ByRef e As CI.eError) got = mi.DeviceId & " " & CInt(e))
+            Assert.Equal("0x000042 0", got)
+        End Using
+    End Sub
 End Class
