@@ -328,8 +328,8 @@ Public Class clsCI_UDP_Comm
                         d_IOL_GetPortConfigCon(recPort, PortConfig, IOLDT_CI.CI.eError.ok)
                         QueueHandler.Execute()
                     End If
-                Else
-                    d_IOL_GetPortConfigCon(recPort, PortConfig, IOLDT_CI.CI.eError.ok)
+                ElseIf Not IsNothing(d_IOL_GetPortConfigCon) Then
+                    d_IOL_GetPortConfigCon(recPort, PortConfig, IOLDT_CI.CI.eError.master_error)
                     QueueHandler.Execute()
                 End If
 

@@ -65,4 +65,63 @@ Public Class CiUdpTests
             Assert.Equal("0x000042 0", got)
         End Using
     End Sub
+
+    ''' <summary>Test helper: a UDP master behind the CI_LLI calls that answers on a thread of its
+    ''' own: CONNECT, DISCONNECT and IDLE ok, GETPORTCONFIG with result 1, DSCONTENTSETSTART with
+    ''' a buffer of 256 and segments of 4 bytes, and the last DSCONTENTSET; it keeps each segment's
+    ''' length.</summary>
+    Private Class UdpMaster
+        Inherits LinkDouble
+        Public ReadOnly Segments As New Concurrent.ConcurrentQueue(Of Integer)
+        Private ReadOnly Wire As New Concurrent.BlockingCollection(Of Byte())
+
+        Public Sub New()
+            Dim t As New Threading.Thread(AddressOf Serve) With {.IsBackground = True}
+            t.Start()
+        End Sub
+
+        Private Sub Serve()
+            For Each f() As Byte In Wire.GetConsumingEnumerable()
+                Dim r() As Byte = Nothing
+                Select Case f(3)
+                    Case &H99, &H9A, &H9B
+                        r = {6, 0, 2, f(3), 0, 0}
+                    Case &H10
+                        r = New Byte() {37, 0, 2, &H10, f(4), 1}.Concat(New Byte(30) {}).ToArray
+                    Case &H18
+                        r = {10, 0, 2, &H18, f(4), 0, 0, 1, 4, 0}
+                    Case &H17
+                        Segments.Enqueue(f(6) + f(7) * 256)
+                        If f(5) >= 128 Then r = {6, 0, 2, &H17, f(4), 0}
+                End Select
+                If r IsNot Nothing Then Rec("127.0.0.9", r, CI.eError.ok)
+            Next
+        End Sub
+
+        Protected Overrides Sub Take(ByVal Data() As Byte)
+            Wire.Add(Data)
+        End Sub
+    End Class
+
+    ''' <summary>Test helper: a clsCI_UDP gone online with the master; the connect's answer is
+    ''' taken from answers.</summary>
+    Private Shared Function Connected(ByVal link As UdpMaster, ByVal answers As Concurrent.BlockingCollection(Of String)) As IOLDT_CIUDP.clsCI_UDP
+        Dim udp As New IOLDT_CIUDP.clsCI_UDP("127.0.0.9", link, "V3")
+        udp.IOL_ConnectReq("127.0.0.9", 0, 3, Sub(ByRef e As CI.eError) answers.Add("connect " & CInt(e)), Nothing, Nothing)
+        Dim a As String = Nothing
+        Assert.True(answers.TryTake(a, 3000))
+        Assert.Equal("connect 0", a)
+        Return udp
+    End Function
+
+    <Fact>
+    Public Sub GetPortConfig_MasterAnswersAnError_IsAMasterError()
+        Dim answers As New Concurrent.BlockingCollection(Of String)
+        Dim udp As IOLDT_CIUDP.clsCI_UDP = Connected(New UdpMaster, answers)
+        udp.IOL_GetPortConfigReq(1, Sub(p As UInteger, ByRef pc As CI.clsPortConfig, ByRef e As CI.eError) answers.Add(p & " " & CInt(e)))
+        Dim a As String = Nothing
+        Assert.True(answers.TryTake(a, 3000))
+        Assert.Equal("1 " & CInt(CI.eError.master_error), a)
+        udp.IOL_DisconnectReq()
+    End Sub
 End Class
