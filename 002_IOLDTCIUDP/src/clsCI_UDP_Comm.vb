@@ -506,7 +506,7 @@ Public Class clsCI_UDP_Comm
                 Dim maxbufferlength = request(6) + request(7) * 256
                 Dim ContentSegmentLength = request(8) + request(9) * 256
                 If Not IsNothing(D_IOL_DSContentSetStartCon_1.SetStartCon) Then
-                    D_IOL_DSContentSetStartCon_1.SetStartCon(recPort, D_IOL_DSContentSetStartCon_1.Counter, D_IOL_DSContentSetStartCon_1.Content, maxbufferlength, ContentSegmentLength, D_IOL_DSContentSetStartCon_1.SetCon, recErrorValue_shared)
+                    D_IOL_DSContentSetStartCon_1.SetStartCon(recPort, D_IOL_DSContentSetStartCon_1.Counter, D_IOL_DSContentSetStartCon_1.Content, ContentSegmentLength, maxbufferlength, D_IOL_DSContentSetStartCon_1.SetCon, recErrorValue_shared)
                     QueueHandler.Execute()
                 End If
 

@@ -124,4 +124,17 @@ Public Class CiUdpTests
         Assert.Equal("1 " & CInt(CI.eError.master_error), a)
         udp.IOL_DisconnectReq()
     End Sub
+
+    <Fact>
+    Public Sub DataStorageDownload_GoesOutInTheMastersSegmentLength()
+        Dim answers As New Concurrent.BlockingCollection(Of String)
+        Dim link As New UdpMaster
+        Dim udp As IOLDT_CIUDP.clsCI_UDP = Connected(link, answers)
+        udp.IOL_DSContentSetReq(1, New Byte(9) {}, Sub(p As UInteger, ByRef e As CI.eError) answers.Add(p & " " & CInt(e)))
+        Dim a As String = Nothing
+        Assert.True(answers.TryTake(a, 3000))
+        Assert.Equal("1 0", a)
+        Assert.Equal({4, 4, 2}, link.Segments.ToArray)
+        udp.IOL_DisconnectReq()
+    End Sub
 End Class
