@@ -94,10 +94,10 @@ Public Class clsCI_UDP
             ' ServiceInWork stays True from sending a request until Execute or Disconnect clears
             ' it, so no second request goes out while one is pending.
             If Not ServiceInWork Then
+                Mut.WaitOne()
                 If Q(CommRef).Queue.Count > 0 Then
                     Dim err As CI.eError
                     ServiceInWork = True
-                    Mut.WaitOne()
                     qe = Q(CommRef).Queue.Dequeue
                     Mut.ReleaseMutex()
                     ' Sending any request restarts the count of missed keep-alive periods.
@@ -142,6 +142,7 @@ Public Class clsCI_UDP
                     End Select
 
                 Else
+                    Mut.ReleaseMutex()
                     ' IdleOK is only set at a period boundary, so at most one idle request goes
                     ' out per period, and only when no other request is waiting.
                     If IdleOK Then
