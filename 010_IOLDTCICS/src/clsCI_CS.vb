@@ -19,11 +19,12 @@ Public Class clsCI_CS
     Private iBuscategory As IOLDT_CI.CI.eBuscategory
     ''' <summary>
     ''' Queue1 holds process-data reads, Queue2 identity polls and Queue3 caller reads and writes.
-    ''' Texecute serves them in that priority.
+    ''' Texecute serves them in that priority. Callers fill Queue3 from their own threads, so it is
+    ''' synchronized.
     ''' </summary>
     Private Queue1 As New Queue
     Private Queue2 As New Queue
-    Private Queue3 As New Queue
+    Private Queue3 As Queue = Queue.Synchronized(New Queue)
     Private D_IOL_EventIndication As IOLDT_CI.CI.IOL_EventIndication
     Private PD() As clsProcessData
     Private DPP1() As clsDPP1
