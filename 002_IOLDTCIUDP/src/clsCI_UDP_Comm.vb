@@ -84,6 +84,7 @@ Public Class clsCI_UDP_Comm
                         End If
                     Else
                         Log("CONNECT failed", request)
+                        If Not IsNothing(D_IOL_ConnectCon) Then D_IOL_ConnectCon(IOLDT_CI.CI.eError.master_error)
                     End If
                 Else
                     Log("CONNECT illegal response", request)

@@ -53,6 +53,22 @@ Public Class CiUdpTests
     End Sub
 
     <Fact>
+    Public Sub Connect_MasterHeldByAnotherTool_ReportsTheRefusal()
+        Using master As New StandIn("--udp", "127.0.0.5")
+            Using other As New Net.Sockets.UdpClient(New Net.IPEndPoint(Net.IPAddress.Parse("127.0.0.6"), 0))
+                other.Send({5, 0, 2, &H99, 0}, 5, "127.0.0.5", 1999)
+            End Using
+            Threading.Thread.Sleep(200)
+            Dim udp As New IOLDT_CIUDP.clsCI_UDP("127.0.0.5", Lli.Value, "V3")
+            Dim result As New Concurrent.BlockingCollection(Of String)
+            udp.IOL_ConnectReq("127.0.0.5", 0, 3, Sub(ByRef e As CI.eError) result.Add("connect " & CInt(e)), Sub(ByRef e As CI.eError) result.Add("disconnect " & CInt(e)), Nothing)
+            Dim a As String = Nothing
+            Assert.True(result.TryTake(a, 3000))
+            Assert.Equal("disconnect " & CInt(CI.eError.master_error), a)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Receive_OneByteDatagram_IsDroppedAndTheMasterInfoStillArrives()
         Using master As New StandIn("--udp", "127.0.0.4", "1:0x7FFE:0x000001")
             Dim l As IOLDT_CIUDP.clsLLI_UDP = Lli.Value
