@@ -520,7 +520,7 @@ Public Class clsCI_UDP_Comm
                 Dim recPort As Byte = request(4)
                 Dim recErrorcode As Byte = request(5)
                 If Not IsNothing(D_IOL_DSContentSetStartCon_1.SetStartCon) Then
-                    D_IOL_DSContentSetStartCon_1.SetStartCon(recPort, D_IOL_DSContentSetStartCon_1.Counter, D_IOL_DSContentSetStartCon_1.Content, D_IOL_DSContentSetStartCon_1.SegmentLength, D_IOL_DSContentSetStartCon_1.MaxBufferLength, D_IOL_DSContentSetStartCon_1.SetCon, IOLDT_CI.CI.eError.ok)
+                    D_IOL_DSContentSetStartCon_1.SetStartCon(recPort, D_IOL_DSContentSetStartCon_1.Counter, D_IOL_DSContentSetStartCon_1.Content, D_IOL_DSContentSetStartCon_1.SegmentLength, D_IOL_DSContentSetStartCon_1.MaxBufferLength, D_IOL_DSContentSetStartCon_1.SetCon, If(recErrorcode = 0, IOLDT_CI.CI.eError.ok, IOLDT_CI.CI.eError.master_error))
                     QueueHandler.Execute()
                 End If
 

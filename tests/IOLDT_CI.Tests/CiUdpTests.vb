@@ -84,11 +84,12 @@ Public Class CiUdpTests
 
     ''' <summary>Test helper: a UDP master behind the CI_LLI calls that answers on a thread of its
     ''' own: CONNECT, DISCONNECT and IDLE ok, GETPORTCONFIG with result 1, DSCONTENTSETSTART with
-    ''' a buffer of 256 and segments of 4 bytes, and the last DSCONTENTSET; it keeps each segment's
-    ''' length.</summary>
+    ''' a buffer of 256 and segments of 4 bytes, and the last DSCONTENTSET with SetResult; it keeps
+    ''' each segment's length.</summary>
     Private Class UdpMaster
         Inherits LinkDouble
         Public ReadOnly Segments As New Concurrent.ConcurrentQueue(Of Integer)
+        Public SetResult As Byte = 0
         Private ReadOnly Wire As New Concurrent.BlockingCollection(Of Byte())
 
         Public Sub New()
@@ -108,7 +109,7 @@ Public Class CiUdpTests
                         r = {10, 0, 2, &H18, f(4), 0, 0, 1, 4, 0}
                     Case &H17
                         Segments.Enqueue(f(6) + f(7) * 256)
-                        If f(5) >= 128 Then r = {6, 0, 2, &H17, f(4), 0}
+                        If f(5) >= 128 Then r = {6, 0, 2, &H17, f(4), SetResult}
                 End Select
                 If r IsNot Nothing Then Rec("127.0.0.9", r, CI.eError.ok)
             Next
@@ -151,6 +152,17 @@ Public Class CiUdpTests
         Assert.True(answers.TryTake(a, 3000))
         Assert.Equal("1 0", a)
         Assert.Equal({4, 4, 2}, link.Segments.ToArray)
+        udp.IOL_DisconnectReq()
+    End Sub
+
+    <Fact>
+    Public Sub DataStorageDownload_MasterRefusesIt_IsAMasterError()
+        Dim answers As New Concurrent.BlockingCollection(Of String)
+        Dim udp As IOLDT_CIUDP.clsCI_UDP = Connected(New UdpMaster With {.SetResult = 1}, answers)
+        udp.IOL_DSContentSetReq(1, New Byte(9) {}, Sub(p As UInteger, ByRef e As CI.eError) answers.Add(p & " " & CInt(e)))
+        Dim a As String = Nothing
+        Assert.True(answers.TryTake(a, 3000))
+        Assert.Equal("1 " & CInt(CI.eError.master_error), a)
         udp.IOL_DisconnectReq()
     End Sub
 End Class
