@@ -133,7 +133,11 @@ Public Class clsMasterGoOnline
     Private Sub GoOnline3(ByVal Port As UInt32, _
                                 ByRef PC As CI.clsPortConfig, _
                                 ByRef err As CI.eError)
+        ' After a failed port the try has ended: the other ports' replies are not taken.
+        If IsNothing(mp) Then Exit Sub
         If err <> CI.eError.NOERROR Then
+            mp = Nothing
+            IOLM.MasterConfigState = 0
             cbResult.Invoke(Master_Interface.eGoOnlineResult.MasterNotAvailable)
             Exit Sub
         End If

@@ -8,10 +8,11 @@ Public Class GoOnlineTests
     ''' a thread of its own, as the serial port's thread hands them on: GETMASTERINFO (vendor
     ''' 0x7FFF, device 0x000042), GETPORTCONFIG from and SETPORTCONFIG into its port store. The
     ''' last port's GETPORTCONFIG confirmation is handed on twice, as it reaches the go-online chain
-    ''' twice through clsCI_USB's queue.</summary>
+    ''' twice through clsCI_USB's queue. PortError is the error code of its GETPORTCONFIG answers.</summary>
     Private Class SerialMaster
         Inherits LinkDouble
         Public ReadOnly Commands As New Concurrent.ConcurrentQueue(Of Byte)
+        Public PortError As Byte
         Private ReadOnly Ports(3)() As Byte
         Private ReadOnly Wire As New Concurrent.BlockingCollection(Of Byte())
 
@@ -31,7 +32,7 @@ Public Class GoOnlineTests
                     Case &H67
                         r = {20, 0, 2, &H67, 0, Asc("1"), Asc("0"), Asc("0"), Asc("S"), Asc("E"), 0, &H7F, &HFF, 0, 0, &H42, Asc("1"), 3, Asc("0"), 0}
                     Case &H10
-                        r = New Byte() {37, 0, 2, &H10, f(4), 0}.Concat(Ports(f(4))).ToArray
+                        r = New Byte() {37, 0, 2, &H10, f(4), PortError}.Concat(Ports(f(4))).ToArray
                     Case &HF
                         Ports(f(4)) = f.Skip(6).ToArray
                         r = {6, 0, 2, &HF, f(4), 0}
@@ -55,6 +56,36 @@ Public Class GoOnlineTests
     ''' </summary>
     <Fact>
     Public Sub GoOnline_WritesEachPortOnceAndReportsOnlineOnce()
+        Dim link As New SerialMaster
+        GoOnline(link, Sub(M, Results)
+                           Dim First As IOLDT_M.Master_Interface.eGoOnlineResult
+                           Assert.True(Results.TryTake(First, 5000))
+                           Assert.Equal(IOLDT_M.Master_Interface.eGoOnlineResult.isOnline, First)
+                           Threading.Thread.Sleep(1000)
+                           Assert.Equal(0, Results.Count)
+                           Assert.Equal(8, link.Commands.Where(Function(C) C = &HF).Count)
+                       End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Every port's configuration read fails: the try ends once, as not available, and the master's
+    ''' config state goes back to 0.
+    ''' </summary>
+    <Fact>
+    Public Sub GoOnline_FailingPortReads_EndTheTryOnce()
+        GoOnline(New SerialMaster With {.PortError = 1}, Sub(M, Results)
+                                                              Dim First As IOLDT_M.Master_Interface.eGoOnlineResult
+                                                              Assert.True(Results.TryTake(First, 5000))
+                                                              Assert.Equal(IOLDT_M.Master_Interface.eGoOnlineResult.MasterNotAvailable, First)
+                                                              Threading.Thread.Sleep(1000)
+                                                              Assert.Equal(0, Results.Count)
+                                                              Assert.Equal(0, M.MasterConfigState)
+                                                          End Sub)
+    End Sub
+
+    ''' <summary>Test helper: a master of the shipped catalog on the serial master link goes online;
+    ''' Check gets the master and the results as they come.</summary>
+    Private Shared Sub GoOnline(ByVal link As SerialMaster, ByVal Check As Action(Of IOLDT_M.clsMaster, Concurrent.BlockingCollection(Of IOLDT_M.Master_Interface.eGoOnlineResult)))
         Dim Dir As String = Path.Combine(Path.GetTempPath(), "IOLDT_CI_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Dir)
         Try
@@ -62,7 +93,6 @@ Public Class GoOnlineTests
                 File.Copy(F, Path.Combine(Dir, Path.GetFileName(F)))
             Next
             Dim MC As New IOLDT_MC.clsMasterCatalog(Dir, IOLDT_C.clsText.e_Language.en)
-            Dim link As New SerialMaster
             Dim usb As New IOLDT_CIUSB.clsCI_USB("COM9", 0, link, "V2")
             Dim M As New IOLDT_M.clsMaster(MC.GetMasterType("0x7FFF", "0x000042"), usb, link, Nothing, "SUB_TOPOL_M001")
             M.MasterInstanceData.UniqueDeviceIdentifier = "COM9"
@@ -70,12 +100,7 @@ Public Class GoOnlineTests
             Dim Results As New Concurrent.BlockingCollection(Of IOLDT_M.Master_Interface.eGoOnlineResult)
             Dim G As New IOLDT_M.clsMasterGoOnline(M, Nothing, Nothing)
             G.GoOnline(Sub(R) Results.Add(R), Nothing, Nothing)
-            Dim First As IOLDT_M.Master_Interface.eGoOnlineResult
-            Assert.True(Results.TryTake(First, 5000))
-            Assert.Equal(IOLDT_M.Master_Interface.eGoOnlineResult.isOnline, First)
-            Threading.Thread.Sleep(1000)
-            Assert.Equal(0, Results.Count)
-            Assert.Equal(8, link.Commands.Where(Function(C) C = &HF).Count)
+            Check(M, Results)
         Finally
             Directory.Delete(Dir, True)
         End Try
