@@ -31,9 +31,9 @@ Public Class clsXML
     'Returns the value of the ReturnAttribute or the OuterXML of the Element that contains the WhereAttribute with the WhereValue
     Public Function XmlFindValue(ByRef sXML As String, ByRef Path As String, ByVal WhereAttribute As String, ByVal WhereValue As String, ByVal ReturnAttribute As String) As String
         ' Scans elements named like the last path segment, ignoring case, and returns
-        ' ReturnAttribute of the first one whose WhereAttribute equals WhereValue. The scan ends
-        ' with "" at the first such element without WhereAttribute, or at the end tag of the
-        ' second-last segment, so the path needs at least two segments.
+        ' ReturnAttribute of the first one whose WhereAttribute equals WhereValue. Such an element
+        ' without WhereAttribute is passed over. The scan ends with "" at the end of the document,
+        ' or at the end tag of the second-last segment, so the path needs at least two segments.
         Dim sReturn As String = ""
         Dim Pathes() As s_Path = XmlGetPath(Path)
         Dim txtReader As System.IO.TextReader = New System.IO.StringReader(sXML)
@@ -71,8 +71,10 @@ Public Class clsXML
                             ' to the next node.
                             GoTo NextNode
                         End If
-                    Else
+                    ElseIf .EOF Then
                         Exit Do
+                    Else
+                        GoTo NextNode
                     End If
                     Do
                         Select Case .NodeType

@@ -38,6 +38,9 @@ Public Class CommonTests
         Assert.Equal(0, X.XmlGetNumberOfElements(s, "Root\C"))
         ' A second document of the same length gives its own values, not the first one's.
         Assert.Equal("9", X.XmlGetValue(s.Replace("x=""3""", "x=""9"""), "Root\A(2)", "x"))
+        ' A search by attribute passes over a sibling without that attribute.
+        Dim t As String = "<Root><A /><A id=""b"" x=""2"" /></Root>"
+        Assert.Equal("2", X.XmlFindValue(t, "Root\A", "id", "b", "x"))
     End Sub
 
 End Class
