@@ -87,36 +87,24 @@ Public Class CiUdpTests
     ''' a buffer of 256 and segments of 4 bytes, and the last DSCONTENTSET with SetResult; it keeps
     ''' each segment's length.</summary>
     Private Class UdpMaster
-        Inherits LinkDouble
+        Inherits ServedLinkDouble
         Public ReadOnly Segments As New Concurrent.ConcurrentQueue(Of Integer)
         Public SetResult As Byte = 0
-        Private ReadOnly Wire As New Concurrent.BlockingCollection(Of Byte())
 
-        Public Sub New()
-            Dim t As New Threading.Thread(AddressOf Serve) With {.IsBackground = True}
-            t.Start()
-        End Sub
-
-        Private Sub Serve()
-            For Each f() As Byte In Wire.GetConsumingEnumerable()
-                Dim r() As Byte = Nothing
-                Select Case f(3)
-                    Case &H99, &H9A, &H9B
-                        r = {6, 0, 2, f(3), 0, 0}
-                    Case &H10
-                        r = New Byte() {37, 0, 2, &H10, f(4), 1}.Concat(New Byte(30) {}).ToArray
-                    Case &H18
-                        r = {10, 0, 2, &H18, f(4), 0, 0, 1, 4, 0}
-                    Case &H17
-                        Segments.Enqueue(f(6) + f(7) * 256)
-                        If f(5) >= 128 Then r = {6, 0, 2, &H17, f(4), SetResult}
-                End Select
-                If r IsNot Nothing Then Rec("127.0.0.9", r, CI.eError.ok)
-            Next
-        End Sub
-
-        Protected Overrides Sub Take(ByVal Data() As Byte)
-            Wire.Add(Data)
+        Protected Overrides Sub Serve(ByVal f() As Byte)
+            Dim r() As Byte = Nothing
+            Select Case f(3)
+                Case &H99, &H9A, &H9B
+                    r = {6, 0, 2, f(3), 0, 0}
+                Case &H10
+                    r = New Byte() {37, 0, 2, &H10, f(4), 1}.Concat(New Byte(30) {}).ToArray
+                Case &H18
+                    r = {10, 0, 2, &H18, f(4), 0, 0, 1, 4, 0}
+                Case &H17
+                    Segments.Enqueue(f(6) + f(7) * 256)
+                    If f(5) >= 128 Then r = {6, 0, 2, &H17, f(4), SetResult}
+            End Select
+            If r IsNot Nothing Then Rec("127.0.0.9", r, CI.eError.ok)
         End Sub
     End Class
 

@@ -10,43 +10,34 @@ Public Class GoOnlineTests
     ''' last port's GETPORTCONFIG confirmation is handed on twice, as it reaches the go-online chain
     ''' twice through clsCI_USB's queue. PortError is the error code of its GETPORTCONFIG answers.</summary>
     Private Class SerialMaster
-        Inherits LinkDouble
+        Inherits ServedLinkDouble
         Public ReadOnly Commands As New Concurrent.ConcurrentQueue(Of Byte)
         Public PortError As Byte
         Private ReadOnly Ports(3)() As Byte
-        Private ReadOnly Wire As New Concurrent.BlockingCollection(Of Byte())
 
         Public Sub New()
             For p As Integer = 0 To 3
                 Ports(p) = New Byte(30) {}
             Next
-            Dim t As New Threading.Thread(AddressOf Serve) With {.IsBackground = True}
-            t.Start()
         End Sub
 
-        Private Sub Serve()
-            For Each f() As Byte In Wire.GetConsumingEnumerable()
-                Commands.Enqueue(f(3))
-                Dim r() As Byte
-                Select Case f(3)
-                    Case &H67
-                        r = {20, 0, 2, &H67, 0, Asc("1"), Asc("0"), Asc("0"), Asc("S"), Asc("E"), 0, &H7F, &HFF, 0, 0, &H42, Asc("1"), 3, Asc("0"), 0}
-                    Case &H10
-                        r = New Byte() {37, 0, 2, &H10, f(4), PortError}.Concat(Ports(f(4))).ToArray
-                    Case &HF
-                        Ports(f(4)) = f.Skip(6).ToArray
-                        r = {6, 0, 2, &HF, f(4), 0}
-                End Select
+        Protected Overrides Sub Serve(ByVal f() As Byte)
+            Commands.Enqueue(f(3))
+            Dim r() As Byte
+            Select Case f(3)
+                Case &H67
+                    r = {20, 0, 2, &H67, 0, Asc("1"), Asc("0"), Asc("0"), Asc("S"), Asc("E"), 0, &H7F, &HFF, 0, 0, &H42, Asc("1"), 3, Asc("0"), 0}
+                Case &H10
+                    r = New Byte() {37, 0, 2, &H10, f(4), PortError}.Concat(Ports(f(4))).ToArray
+                Case &HF
+                    Ports(f(4)) = f.Skip(6).ToArray
+                    r = {6, 0, 2, &HF, f(4), 0}
+            End Select
+            Rec("COM9", r, CI.eError.ok)
+            If f(3) = &H10 AndAlso f(4) = 3 Then
+                Threading.Thread.Sleep(50)
                 Rec("COM9", r, CI.eError.ok)
-                If f(3) = &H10 AndAlso f(4) = 3 Then
-                    Threading.Thread.Sleep(50)
-                    Rec("COM9", r, CI.eError.ok)
-                End If
-            Next
-        End Sub
-
-        Protected Overrides Sub Take(ByVal Data() As Byte)
-            Wire.Add(Data)
+            End If
         End Sub
     End Class
 

@@ -34,3 +34,25 @@ Friend MustInherit Class LinkDouble
         Return True
     End Function
 End Class
+
+''' <summary>Test helper: a LinkDouble that answers what is sent on a thread of its own, one
+''' telegram after another, as a master's receive thread hands them on.</summary>
+Friend MustInherit Class ServedLinkDouble
+    Inherits LinkDouble
+    Private ReadOnly Wire As New Concurrent.BlockingCollection(Of Byte())
+
+    Public Sub New()
+        Dim t As New Threading.Thread(Sub()
+                                          For Each f() As Byte In Wire.GetConsumingEnumerable()
+                                              Serve(f)
+                                          Next
+                                      End Sub) With {.IsBackground = True}
+        t.Start()
+    End Sub
+
+    Protected MustOverride Sub Serve(ByVal f() As Byte)
+
+    Protected Overrides Sub Take(ByVal Data() As Byte)
+        Wire.Add(Data)
+    End Sub
+End Class
