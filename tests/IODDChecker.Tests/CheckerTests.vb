@@ -29,6 +29,11 @@ Public Class CheckerTests
         File.WriteAllText(F(name), Change(File.ReadAllText(F(name))))
     End Sub
 
+    ''' <summary>The IODD text with Xml in its variable collection, after the standard variables.</summary>
+    Private Shared Function WithVariables(s As String, Xml As String) As String
+        Return s.Replace("<StdVariableRef id=""V_DirectParameters_2""/>", "<StdVariableRef id=""V_DirectParameters_2""/>" & Xml)
+    End Function
+
     Private Function Run(ByRef Output As String, ParamArray args() As String) As Integer
         Dim sw As New StringWriter, old = Console.Out
         Console.SetOut(sw)
@@ -172,7 +177,7 @@ Public Class CheckerTests
     <Fact>
     Sub IntegerBeyondLongRangeIsOutOfRange()
         Dim o As String = ""
-        Edit(IODD, Function(s) s.Replace("<StdVariableRef id=""V_DirectParameters_2""/>", "<StdVariableRef id=""V_DirectParameters_2""/>" &
+        Edit(IODD, Function(s) WithVariables(s,
             "<Variable id=""V_Big"" index=""64"" accessRights=""ro""><Datatype xsi:type=""IntegerT"" bitLength=""64""><ValueRange lowerValue=""0"" upperValue=""99999999999999999999""/></Datatype><Name textId=""TI_PDIn""/></Variable>"))
         Assert.Equal(1, Run(o, F(IODD)))
         Assert.Contains("error : upperValue out of range", o)
@@ -191,7 +196,7 @@ Public Class CheckerTests
     <Fact>
     Sub ConditionOnWholeRecordIsNotAllowed()
         Dim o As String = ""
-        Edit(IODD, Function(s) s.Replace("<StdVariableRef id=""V_DirectParameters_2""/>", "<StdVariableRef id=""V_DirectParameters_2""/>" &
+        Edit(IODD, Function(s) WithVariables(s,
             "<Variable id=""V_Rec"" index=""64"" accessRights=""ro""><Datatype xsi:type=""RecordT"" bitLength=""16"">" &
             "<RecordItem subindex=""1"" bitOffset=""8""><SimpleDatatype xsi:type=""UIntegerT"" bitLength=""8""/><Name textId=""TI_PDIn""/></RecordItem>" &
             "<RecordItem subindex=""2"" bitOffset=""0""><SimpleDatatype xsi:type=""UIntegerT"" bitLength=""8""/><Name textId=""TI_PDIn""/></RecordItem>" &
@@ -213,7 +218,7 @@ Public Class CheckerTests
     <Fact>
     Sub ArrayOfTwentyBytesNeedsConfig3()
         Dim o As String = ""
-        Edit(IODD, Function(s) s.Replace("<StdVariableRef id=""V_DirectParameters_2""/>", "<StdVariableRef id=""V_DirectParameters_2""/>" &
+        Edit(IODD, Function(s) WithVariables(s,
             "<Variable id=""V_Arr"" index=""64"" accessRights=""rw""><Datatype xsi:type=""ArrayT"" count=""20""><SimpleDatatype xsi:type=""UIntegerT"" bitLength=""8""/></Datatype><Name textId=""TI_PDIn""/></Variable>"))
         Assert.Equal(1, Run(o, F(IODD)))
         Assert.Contains("error : variable with length > 12 bytes is found. Test/Config3 shall be defined", o)
@@ -222,7 +227,7 @@ Public Class CheckerTests
     <Fact>
     Sub RecordItemWithTooManyValueRanges()
         Dim o As String = ""
-        Edit(IODD, Function(s) s.Replace("<StdVariableRef id=""V_DirectParameters_2""/>", "<StdVariableRef id=""V_DirectParameters_2""/>" &
+        Edit(IODD, Function(s) WithVariables(s,
             "<Variable id=""V_Rec"" index=""64"" accessRights=""ro""><Datatype xsi:type=""RecordT"" bitLength=""8"">" &
             "<RecordItem subindex=""1"" bitOffset=""0""><SimpleDatatype xsi:type=""UIntegerT"" bitLength=""8"">" & String.Concat(Enumerable.Range(0, 33).Select(Function(i) "<ValueRange lowerValue=""" & 2 * i & """ upperValue=""" & 2 * i + 1 & """/>")) &
             "</SimpleDatatype><Name textId=""TI_PDIn""/></RecordItem></Datatype><Name textId=""TI_PDIn""/></Variable>"))
@@ -233,7 +238,7 @@ Public Class CheckerTests
     <Fact>
     Sub UnknownStdVariableRefIsNotCheckedAgainstAnotherVariable()
         Dim o As String = ""
-        Edit(IODD, Function(s) s.Replace("<StdVariableRef id=""V_DirectParameters_2""/>", "<StdVariableRef id=""V_DirectParameters_2""/>" &
+        Edit(IODD, Function(s) WithVariables(s,
             "<StdVariableRef id=""V_Unknown""><ValueRange lowerValue=""0"" upperValue=""1""/></StdVariableRef>"))
         Run(o, F(IODD))
         Assert.DoesNotContain("error : lowerValue out of range", o)
@@ -242,7 +247,7 @@ Public Class CheckerTests
     <Fact>
     Sub UnionVariableOtherThanProcessDataIsAnError()
         Dim o As String = ""
-        Edit(IODD, Function(s) s.Replace("<StdVariableRef id=""V_DirectParameters_2""/>", "<StdVariableRef id=""V_DirectParameters_2""/>" &
+        Edit(IODD, Function(s) WithVariables(s,
             "<Variable id=""V_Union"" index=""64"" accessRights=""ro""><Datatype xsi:type=""ProcessDataInUnionT""/><Name textId=""TI_PDIn""/></Variable>") _
                                 .Replace("<VariableRef variableId=""V_DirectParameters_1""/>", "<VariableRef variableId=""V_DirectParameters_1""/><VariableRef variableId=""V_Union""/>"))
         Assert.Equal(1, Run(o, F(IODD)))
