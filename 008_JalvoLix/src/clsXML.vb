@@ -37,7 +37,7 @@ Public Class clsXML
         Dim Sr As System.IO.TextReader
         Dim Xtr As Xml.XmlReader
         Dim XP As s_Path()
-        Dim AttricuteFound, AttributeValueFound As Boolean
+        Dim AttributeValueFound As Boolean
         Dim AttributeName, AttributeValue As String
 
         XmlFindValue = ""
@@ -46,14 +46,12 @@ Public Class clsXML
         Xtr = New Xml.XmlTextReader(Sr) With {.XmlResolver = Nothing}
         If XmlGotoElement(Xtr, XP) = True Then
             Do
-                AttricuteFound = False
                 AttributeValueFound = False
                 AttributeValue = ""
                 If Xtr.AttributeCount > 0 Then
                     Do While Xtr.MoveToNextAttribute
                         AttributeName = Xtr.Name
                         If AttributeName = WhereAttribute Then
-                            AttricuteFound = True
                             ' Exit Do leaves only the attribute loop, and the element is then
                             ' skipped at ReadNext.
                             If Xtr.Value <> WhereValue Then Exit Do
