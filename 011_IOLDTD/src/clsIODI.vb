@@ -140,17 +140,19 @@ Partial Public Class clsIODI
         ' sets it again.
         WriteProcessDataOutput_Flag = False
         vDev.DCI.IOL_WriteProcessDataOutputsReq(Outputs, AddressOf WriteProcessDataOutput1)
-        ' 21 polls of 20 ms, so about 420 ms pass before TimeOut is returned. The callback's
-        ' err is not looked at; its arrival alone counts as success.
+        ' 21 polls of 20 ms, so about 420 ms pass before TimeOut is returned. An error the
+        ' callback reports is returned as internalError.
         For i = 0 To 20
             If WriteProcessDataOutput_Flag = True Then Exit For
             Threading.Thread.Sleep(20)
         Next
-        If WriteProcessDataOutput_Flag = True Then Return IOLDT_IODI.iIODI.eIODIError.no_error
+        If WriteProcessDataOutput_Flag = True Then Return If(WriteProcessDataOutput_Err = CI.eError.no_error, IOLDT_IODI.iIODI.eIODIError.no_error, IOLDT_IODI.iIODI.eIODIError.internalError)
         Return IOLDT_IODI.iIODI.eIODIError.TimeOut
     End Function
     Private WriteProcessDataOutput_Flag As Boolean
+    Private WriteProcessDataOutput_Err As CI.eError
     Private Sub WriteProcessDataOutput1(ByVal Port As UInteger, ByRef err As CI.eError)
+        WriteProcessDataOutput_Err = err
         WriteProcessDataOutput_Flag = True
     End Sub
     ''' <summary>

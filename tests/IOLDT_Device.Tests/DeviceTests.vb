@@ -265,4 +265,46 @@ Public Class DeviceTests
         Assert.Null(M.IOL_Master_Port(2).Device)
     End Sub
 
+    ''' <summary>
+    ''' A device's link whose master answers every process-data write with an error.
+    ''' </summary>
+    Private Class RefusingLink
+        Implements Device_Comm_Interface
+        Public Function IOL_WriteProcessDataOutputsReq(ByRef ProcessData() As Byte, d As CI.IOL_WriteProcessDataOutputsCon) As CI.eError Implements Device_Comm_Interface.IOL_WriteProcessDataOutputsReq
+            d(0, CI.eError.master_error)
+            Return CI.eError.success
+        End Function
+        Public Function IOL_GetCommState() As CI.eDeviceConnected Implements Device_Comm_Interface.IOL_GetCommState
+            Return CI.eDeviceConnected.COM
+        End Function
+        Public Function IOL_RegisterCommStateChanged(d As Device_Comm_Interface.IOL_CommStateChangedCon) As CI.eError Implements Device_Comm_Interface.IOL_RegisterCommStateChanged
+            Return CI.eError.success
+        End Function
+        Public Sub CommStateChanged(DeviceConnected As CI.eDeviceConnected) Implements Device_Comm_Interface.CommStateChanged
+        End Sub
+        Public Function IOL_ReadReq(Index As Integer, subindex As Integer, d As CI.IOL_ReadCon) As CI.eError Implements Device_Comm_Interface.IOL_ReadReq
+            Return CI.eError.master_error
+        End Function
+        Public Function IOL_WriteReq(Index As Integer, subindex As Integer, ByRef data() As Byte, d As CI.IOL_WriteCon) As CI.eError Implements Device_Comm_Interface.IOL_WriteReq
+            Return CI.eError.master_error
+        End Function
+        Public Function IOL_ReadProcessDataInputsReq(d As CI.IOL_ReadProcessDataInputsCon) As CI.eError Implements Device_Comm_Interface.IOL_ReadProcessDataInputsReq
+            Return CI.eError.master_error
+        End Function
+        Public Function IOL_ReadProcessDataOutputsReq(d As CI.IOL_ReadProcessDataOutputsCon) As CI.eError Implements Device_Comm_Interface.IOL_ReadProcessDataOutputsReq
+            Return CI.eError.master_error
+        End Function
+        Public Sub IOL_SetCommandReq(Command As CI.eCommand, CycleTime As UInteger, d As CI.IOL_SetCommandCon) Implements Device_Comm_Interface.IOL_SetCommandReq
+        End Sub
+        Public Sub AssignNewCommRef(CommRef As String) Implements Device_Comm_Interface.AssignNewCommRef
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub ProcessDataWrite_MasterAnswersAnError_IsNotReportedAsWritten()
+        Dim BL As DeviceCatalogBLInterface = TypesCatalog()
+        Dim D As New clsDevice(BL.DeviceType(888US, 4712UI, IOLDT_IODI.iIODI.eIOLRevision.V11), Nothing, 0, New RefusingLink, Device_Interface.eUserRole.SpecialistRole, "en", Nothing, BL.StdEventCollection, BL.StdErrorCollection)
+        Assert.Equal(IOLDT_IODI.iIODI.eIODIError.internalError, D.IODI.WriteProcessDataOutput(New Byte() {200}, True))
+    End Sub
+
 End Class
