@@ -64,7 +64,7 @@ Public Class clsOctetString
         arrOctets(arrOctets.Length - 1) = sTemp
 
         For o = 0 To arrOctets.Length - 1
-            If LCase(Mid(arrOctets(o), 1, 2)) = "0x" Then arrOctets(o) = CByte(Val("&H" & Mid(arrOctets(o), 3))).ToString
+            If LCase(Mid(arrOctets(o), 1, 2)) = "0x" Then arrOctets(o) = Val("&H" & Mid(arrOctets(o), 3)).ToString
         Next
 
         Return arrOctets

@@ -127,7 +127,7 @@ Public Class DeviceTests
         Dim D As New clsDevice(BL.DeviceType(888US, 4712UI, IOLDT_IODI.iIODI.eIOLRevision.V11), Nothing, 0, Nothing, Device_Interface.eUserRole.SpecialistRole, "en", Nothing, BL.StdEventCollection, BL.StdErrorCollection)
         ' index, value, device bytes, the value read back from those bytes
         Dim Rows = {(70, "true", {&HFF}, "true"), (71, "1.5", {&H3F, &HC0, 0, 0}, "1.5"), (72, "AB", {&H41, &H42, 0, 0}, "AB" & vbNullChar & vbNullChar),
-                    (73, "10,0xff,7", {10, 255, 7}, "10,255,7"), (74, "2020-01-01 12:00:00.500", {&HE1, &HB7, &H8, &H40, &H80, 0, 0, 0}, "2020-01-01 12:00:00.500"),
+                    (73, "10,0xff,7", {10, 255, 7}, "10,255,7"), (73, "0x100,1,2", {0, 1, 2}, "0,1,2"), (74, "2020-01-01 12:00:00.500", {&HE1, &HB7, &H8, &H40, &H80, 0, 0, 0}, "2020-01-01 12:00:00.500"),
                     (75, "PT12.5S", {0, 0, 0, 12, &H80, 0, 0, 0}, "PT12.5S"), (76, "-2", {&HF, &HFE}, "-2")}
         For Each R In Rows
             Dim IV As clsVariableInstanceItemValue = D.VariableInstance(R.Item1).Value(0)
