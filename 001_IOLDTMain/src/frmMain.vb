@@ -1283,7 +1283,7 @@ Public Class frmMain
     Private Sub MS_FWUpdate1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MS_FWUpdate1.Click
         Dim Cmd As String = My.Application.Info.DirectoryPath & "\Start Update 2.0.2.bat"
         ' Waits without timeout (-1) until the batch file ends, so the UI is blocked meanwhile.
-        Shell(Cmd, AppWinStyle.NormalFocus, True, -1)
+        Shell("""" & Cmd & """", AppWinStyle.NormalFocus, True, -1)
 
     End Sub
 
