@@ -420,9 +420,10 @@ Public Class clsCI_CS
                 If Queue3.Count > 0 Then
                     ' MsgBox is modal on this worker thread, so all polling stops until it is
                     ' closed. Afterwards lWaitPD is 4000 ms and lWaitCIMax is five times its value
-                    ' (3000 becomes 15000 ms), both above their caps. Only a later backlog in
-                    ' Queue2 or Queue1 brings them back to their caps.
-                    If Queue3.Count > 200 Then
+                    ' (3000 becomes 15000 ms), both above their caps. While lWaitPD stays above its
+                    ' cap the backlog is not reported again; only a later backlog in Queue2 or
+                    ' Queue1 brings them back to their caps.
+                    If Queue3.Count > 200 AndAlso lWaitPD <= lWaitPDMax Then
                         MsgBox("System Overflow in TCI Communication Server", MsgBoxStyle.Critical, "")
                         lWaitPD = 2 * lWaitPDMax
                         lWaitCIMax = 5 * lWaitCIMax

@@ -89,6 +89,34 @@ Public Class CiCsTests
         Assert.False(cs.IOL_IsConnected())
     End Sub
 
+    ''' <summary>
+    ''' More than 200 caller reads pending: the worker reports the backlog once (its message box,
+    ''' closed here), and the reads go on being answered.
+    ''' </summary>
+    <Fact>
+    Public Sub CallerReads_Over200Pending_ReportTheBacklogOnce()
+        Environment.SetEnvironmentVariable("FDT_GATEWAY", "0:0x7FFE:0x000001")
+        Dim Master As IOLDT_M.Master_Interface = ProjectMaster("IOLDT.FdtCommServer")
+        Call New IOLDT_M.clsMasterGoOnline(Master, Nothing, Nothing).GoOnline(Sub(R) Return, Sub(ByRef e As CI.eError) Return, Nothing)
+        Dim answered As Integer = 0
+        For i As Integer = 1 To 205
+            Master.MCI.IOL_ReadReq(0, 24, 0, Sub(p As UInteger, x As Integer, s As Integer, ByRef d() As Byte, ByRef code As UShort, ByRef e As CI.eError) Threading.Interlocked.Increment(answered))
+        Next
+        Dim boxes As Integer = 0
+        Dim Until As Date = Now.AddSeconds(60)
+        While answered < 10 AndAlso Now < Until
+            Dim Box As Windows.Forms.Form = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray.FirstOrDefault(Function(F) F.GetType.Name = "MessageBoxForm")
+            If Not IsNothing(Box) Then
+                boxes += 1
+                Box.Invoke(Sub() Box.Close())
+            End If
+            Threading.Thread.Sleep(50)
+        End While
+        Assert.Equal(1, boxes)
+        Assert.True(answered >= 10)
+        Master.MCI.IOL_DisconnectReq()
+    End Sub
+
     Private Const Head As String = "<?xml version=""1.0""?><FDT xmlns=""x-schema:FDTProfinetIOCommunicationSchema.xml"" xmlns:fdt=""x-schema:FDTDataTypesSchema.xml"">"
 
     <Fact>
