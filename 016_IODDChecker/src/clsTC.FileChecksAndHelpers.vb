@@ -140,7 +140,7 @@ Partial Public Class clsTC
                 If UCase(Trim(value2)) = "-INF" Then CompGtEq = True : Exit Function
                 If UCase(Trim(value2)) = "INF" Then CompGtEq = (UCase(Trim(Value1)) = "INF") : Exit Function
                 If Not (IsNumeric(Value1) And IsNumeric(value2)) Then CompGtEq = False : Exit Function
-                CompGtEq = CDbl(Value1) >= CDbl(value2)
+                CompGtEq = XmlConvert.ToDouble(Value1) >= XmlConvert.ToDouble(value2)
         End Select
     End Function
     ''' <summary>

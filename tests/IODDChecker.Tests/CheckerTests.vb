@@ -185,6 +185,21 @@ Public Class CheckerTests
     End Sub
 
     <Fact>
+    Sub FloatRangeIsReadWithItsPointUnderACommaLocale()
+        Dim o As String = ""
+        Edit(IODD, Function(s) WithVariables(s,
+            "<Variable id=""V_F"" index=""64"" accessRights=""ro""><Datatype xsi:type=""Float32T""><ValueRange lowerValue=""1.5"" upperValue=""10""/></Datatype><Name textId=""TI_PDIn""/></Variable>"))
+        Dim Culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Run(o, F(IODD))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
+        Assert.Contains("test case : ""Variable Definition"" : ok", o)
+    End Sub
+
+    <Fact>
     Sub LanguageFileWithoutTexts()
         Dim o As String = ""
         Edit(LANG, Function(s) s.Replace("    <Text id=""TI_VendorText"" value=""Acme Sensoren""/>" & vbLf, "").Replace("    <Text id=""TI_ProductDescr"" value=""Ein kleiner Sensor""/>" & vbLf, ""))
