@@ -530,13 +530,13 @@ Leave:
         XPathNodeIterator = XPathNav.Select(XMLpath, XMLNamespaceMngr)
 
         Dim Found As Boolean = False
-        ' Every node checked before the match must carry WhereAttr, and the matched node must
-        ' carry FindAttr, because their values are read without testing for Nothing.
+        ' A node without WhereAttr is passed over. The matched node must carry FindAttr, because
+        ' its value is read without testing for Nothing.
         Do While XPathNodeIterator.MoveNext()
             'find XML elem in the IODD        
             If WhereAttr <> "" Then
                 'find also the attribute WhereAttr = WhereAttrValue
-                If XPathNodeIterator.Current.SelectSingleNode("@" & WhereAttr).Value = WhereAttrValue Then
+                If IsNothing(XPathNodeIterator.Current.SelectSingleNode("@" & WhereAttr)) = False AndAlso XPathNodeIterator.Current.SelectSingleNode("@" & WhereAttr).Value = WhereAttrValue Then
                     Found = True
                     Exit Do
                 End If

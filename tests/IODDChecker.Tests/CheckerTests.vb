@@ -283,4 +283,10 @@ Public Class XmlPathTests
         Assert.True(t.Wait(TimeSpan.FromSeconds(10)), "the path search does not end")
         Assert.Equal("", t.Result)
     End Sub
+
+    <Fact>
+    Sub AttributeValuePassesOverAnElementWithoutTheWhereAttribute()
+        Dim s As String = "<IODevice xmlns=""http://www.io-link.com/IODD/2010/10""><Text value=""a""/><Text id=""T2"" value=""b""/></IODevice>"
+        Assert.Equal("b", New clsXML().GetAttributeValue(s, "//iodd:Text", "id", "T2", "value"))
+    End Sub
 End Class
