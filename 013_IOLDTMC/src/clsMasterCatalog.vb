@@ -508,7 +508,8 @@ Public Class clsMasterCatalog
 
     ''' <summary>
     ''' Removes every catalog entry that shares vendor and device ID with the keyed master, one per
-    ''' pass, and reloads from disk after each removal. The loop ends with a pass that removes none.
+    ''' pass, and reloads from disk after each removal. The loop ends with a pass that removes none,
+    ''' or at a description file that can't be deleted.
     ''' The return value tells whether the keyed master had a TCI device ID, decided before anything
     ''' is deleted, and says nothing about whether deletion worked.
     ''' </summary>
@@ -535,9 +536,10 @@ Public Class clsMasterCatalog
                         Dim FileNameIODD As String = vMasterTypes(x).DocumentInfo.fileName
                         Dim FileNameLogo As String = vMasterTypes(x).DocumentInfo.fileNameLogo
                         Dim FileNamePicture As String = vMasterTypes(x).DocumentInfo.fileNamePicture
-                        ' Errors deleting the description file are ignored, but those for the logo
-                        ' and picture are not caught here. Xor clears the read-only bit only
-                        ' because the If has just found it set.
+                        ' A description file that can't be deleted ends the deletion and leaves the
+                        ' entry, its logo and picture. Errors deleting the logo and picture are not
+                        ' caught here. Xor clears the read-only bit only because the If has just
+                        ' found it set.
                         Try
                             Dim infoIODD As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(vPathToDevices & "\" & FileNameIODD)
                             If (infoIODD.Attributes And IO.FileAttributes.ReadOnly) > 0 Then
@@ -546,7 +548,7 @@ Public Class clsMasterCatalog
 
                             My.Computer.FileSystem.DeleteFile(vPathToDevices & "\" & FileNameIODD)
                         Catch ex As Exception
-
+                            If My.Computer.FileSystem.FileExists(vPathToDevices & "\" & FileNameIODD) Then Exit Do
                         End Try
 
                         Dim y As Integer

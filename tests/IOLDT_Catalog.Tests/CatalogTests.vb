@@ -221,6 +221,31 @@ Public Class CatalogTests
         Assert.Empty(CType(UI, MasterCatalogBLInterface).MasterTypes)
     End Sub
 
+    ''' <summary>
+    ''' A master whose description file can't be deleted (made immutable, as a locked file on
+    ''' Windows) stays whole, with its picture, and the delete ends.
+    ''' </summary>
+    <Fact>
+    Public Sub MasterCatalog_DeleteOfAnUndeletableFile_EndsAndKeepsTheMaster()
+        Dim Repo As String = NewFolder()
+        For Each F As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Devices", "Master"))
+            File.Copy(F, Path.Combine(Repo, Path.GetFileName(F)))
+        Next
+        Dim Cat As New clsMasterCatalog(Repo, clsText.e_Language.en)
+        Dim Key As String = "M_" & Array.FindIndex(Cat.MasterTypes, Function(M) M.DocumentInfo.fileName = MasterFile)
+        Dim Locked As String = Path.Combine(Repo, MasterFile)
+        Diagnostics.Process.Start("chattr", "+i """ & Locked & """").WaitForExit()
+        Try
+            Dim Del As New Threading.Thread(Sub() CType(Cat, CatalogUIInterface).DeleteDeviceType(Key)) With {.IsBackground = True}
+            Del.Start()
+            Assert.True(Del.Join(10000), "the delete does not end")
+        Finally
+            Diagnostics.Process.Start("chattr", "-i """ & Locked & """").WaitForExit()
+        End Try
+        Assert.True(File.Exists(Path.Combine(Repo, "IOLDT-UDPMaster4.png")))
+        Assert.Equal(2, New clsMasterCatalog(Repo, clsText.e_Language.en).MasterTypes.Length)
+    End Sub
+
     <Fact>
     Public Sub MasterCatalog_DropsIOLMWithOtherHeader()
         Dim Repo As String = NewFolder()
