@@ -94,7 +94,7 @@ Public Class clsTCI
                 If (Not Mtype.FieldbusInterface.TCIInterface.deviceId = "") And Not Mtype.FieldbusInterface.TCIInterface.deviceId = "0x0000" Then
                     ReDim Preserve TCI_DPdevices(TCI_DPdevices.Length)
                     ' Only the id is written for PROFIBUS entries, with no vendor prefix.
-                    DPId = "0x" & Right(Mtype.DeviceIdentity.deviceId, 4)
+                    DPId = "0x" & Right(Mtype.FieldbusInterface.TCIInterface.deviceId, 4)
                     TCI_DPdevices(TCI_DPdevices.Length - 1) = DPId
                 End If
             End If

@@ -257,6 +257,24 @@ Public Class TopTests
     End Sub
 
     ''' <summary>
+    ''' /TCI_Install: a PROFIBUS master is registered by its TCI device id, the id a tool call
+    ''' names it by, as a PROFINET master is.
+    ''' </summary>
+    <Fact>
+    Public Sub TCI_InstallRegistersAProfibusMasterByItsTCIDeviceId()
+        Dim Reg As String = NewFolder()
+        Const GUID As String = "{65B51B44-6AD1-41BE-8D4A-57834C667F5C}"
+        Dim MC As New IOLDT_MC.clsMasterCatalog(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Devices", "Master"), IOLDT_C.clsText.e_Language.en)
+        MC.MasterTypes(0).FieldbusInterface.type = IOLDT_C.modCommNetProfile.eFBCommNetProfile.PROFIBUS
+        MC.MasterTypes(0).FieldbusInterface.TCIInterface.deviceId = "0x0B8F"
+        IOLDT_C.modCommon.PathUserData = NewFolder()
+        Directory.CreateDirectory(Path.Combine(IOLDT_C.modCommon.PathUserData, "Temp"))
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Reg)
+        Assert.True(New IOLDT_T.clsTCI(New IOLDT_P.clsIni(Path.Combine(IOLDT_C.modCommon.PathUserData, "ini.xml"))).Install(MC, GUID))
+        Assert.True(Directory.Exists(Path.Combine(Reg, "LocalMachine", "software", "profibus international", "tci", "dp-devices", "0x0b8f", GUID.ToLower)))
+    End Sub
+
+    ''' <summary>
     ''' /TCI_Debug: a call in debug mode keeps a copy of its TPF in PathUserData\Temp; the replay
     ''' (the path as the main window builds it) reads that copy and keeps it for the next one.
     ''' </summary>
