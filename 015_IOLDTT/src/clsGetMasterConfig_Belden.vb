@@ -8,6 +8,8 @@ Public Class clsGetMasterConfig_Belden
         Dim IOLM As IOLDT_M.Master_Interface = Project.GetMaster(MKey)
         Dim c As Integer = IOLM.GetNbOfPorts
         Dim idx, subslt As Integer
+        IOLM.MasterInstanceData.UniqueDeviceIdentifier = DeviceItem.DeviceReference
+        IOLM.MasterInstanceData.CommRef = DeviceItem.DeviceCommReference
         For idx = 0 To DeviceItem.ModuleItem(1).SubmoduleItem.Length - 1
 
             'Get Port used by each submodule
@@ -122,8 +124,6 @@ Public Class clsGetMasterConfig_Belden
 
         Next
 
-        IOLM.MasterInstanceData.UniqueDeviceIdentifier = DeviceItem.DeviceReference
-        IOLM.MasterInstanceData.CommRef = DeviceItem.DeviceCommReference
         Return 0
 
     End Function

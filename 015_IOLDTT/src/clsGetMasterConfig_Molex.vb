@@ -38,6 +38,9 @@ Public Class clsGetMasterConfig_Molex
         Next
            
 
+        IOLM.MasterInstanceData.UniqueDeviceIdentifier = DeviceItem.DeviceReference
+        IOLM.MasterInstanceData.CommRef = DeviceItem.DeviceCommReference
+
         For i As Integer = 0 To DeviceItem.ModuleItem.Length - 1
            
             If DeviceItem.ModuleItem(i).Slot >= 2 And DeviceItem.ModuleItem(i).Slot <= 9 Then
@@ -84,11 +87,6 @@ Public Class clsGetMasterConfig_Molex
 
             End If
         Next
-
-        ' The ports above read CommRef before this assignment, so they see the value the master
-        ' held when this method was entered.
-        IOLM.MasterInstanceData.UniqueDeviceIdentifier = DeviceItem.DeviceReference
-        IOLM.MasterInstanceData.CommRef = DeviceItem.DeviceCommReference
 
         ' Always returns 0, including when records are missing, in which case only a log entry is
         ' written.
