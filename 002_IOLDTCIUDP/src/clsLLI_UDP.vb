@@ -93,9 +93,12 @@ Public Class clsLLI_UDP
 
         Dim RemoteIpEndPoint As New System.Net.IPEndPoint(System.Net.IPAddress.Parse(CommRef), 1999)
         Mut.WaitOne()
-        m_Client.Send(b, b.Length, RemoteIpEndPoint)
-        DebugPrint("Send", b)
-        Mut.ReleaseMutex()
+        Try
+            m_Client.Send(b, b.Length, RemoteIpEndPoint)
+            DebugPrint("Send", b)
+        Finally
+            Mut.ReleaseMutex()
+        End Try
 
         Dim err As Boolean = False
 
@@ -205,9 +208,12 @@ Public Class clsLLI_UDP
         Dim b() As Byte = {5, 0, CI.eTelType.e2, CI.eCommCommand.Int_MasterDiscoveryBlink, 0}
         Dim RemoteIpEndPoint As New System.Net.IPEndPoint(System.Net.IPAddress.Parse(CommRef), 1999)
         Mut.WaitOne()
-        m_Client.Send(b, b.Length, RemoteIpEndPoint)
-        DebugPrint("Send", b)
-        Mut.ReleaseMutex()
+        Try
+            m_Client.Send(b, b.Length, RemoteIpEndPoint)
+            DebugPrint("Send", b)
+        Finally
+            Mut.ReleaseMutex()
+        End Try
 
     End Sub
 
@@ -252,9 +258,12 @@ Public Class clsLLI_UDP
 
             Dim RemoteIpEndPoint As New System.Net.IPEndPoint(System.Net.IPAddress.Parse(IPAdr), 1999)
             Mut.WaitOne()
-            m_Client.Send(b, b.Length, RemoteIpEndPoint)
-            DebugPrint("Send", b)
-            Mut.ReleaseMutex()
+            Try
+                m_Client.Send(b, b.Length, RemoteIpEndPoint)
+                DebugPrint("Send", b)
+            Finally
+                Mut.ReleaseMutex()
+            End Try
         Catch ex As System.Exception
 
         End Try
@@ -366,9 +375,12 @@ Public Class clsLLI_UDP
 
         RemoteIpEndPoint = New System.Net.IPEndPoint(System.Net.IPAddress.Parse(CommRef), 1999)
         Mut.WaitOne()
-        m_Client.Send(b, b.Length, RemoteIpEndPoint)
-        DebugPrint("Send", b)
-        Mut.ReleaseMutex()
+        Try
+            m_Client.Send(b, b.Length, RemoteIpEndPoint)
+            DebugPrint("Send", b)
+        Finally
+            Mut.ReleaseMutex()
+        End Try
 
     End Sub
 

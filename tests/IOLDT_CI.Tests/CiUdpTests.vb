@@ -82,6 +82,30 @@ Public Class CiUdpTests
         End Using
     End Sub
 
+    ''' <summary>Test helper: a discovery answer without the master-info block (262 bytes) from the
+    ''' master with this MAC's last byte at this address.</summary>
+    Private Shared Sub ShortDiscoveryAnswer(ByVal Mac As Byte, ByVal Address As String)
+        Dim r(261) As Byte
+        r(0) = 6 : r(1) = 1 : r(2) = 2 : r(3) = &H96 : r(11) = Mac
+        Net.IPAddress.Parse(Address).GetAddressBytes.CopyTo(r, 12)
+        Using c As New Net.Sockets.UdpClient
+            c.Send(r, r.Length, "127.0.0.1", 2000)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Scan_BroadcastRefused_TheMasterThatAnsweredIsStillAsked()
+        ' Without another network than loopback the broadcast can't be sent.
+        Using master As New StandIn("--udp", "127.0.0.7")
+            Dim found As New Concurrent.BlockingCollection(Of CI_LLI.clsMasterDiscoveryList)
+            Lli.Value.LLI_MasterDiscoveryGetReq("255.255.255.255", New CI_LLI.clsMasterDiscoveryList, Sub(l As CI_LLI.clsMasterDiscoveryList) found.Add(l))
+            ShortDiscoveryAnswer(7, "127.0.0.7")
+            Dim list As CI_LLI.clsMasterDiscoveryList = Nothing
+            Assert.True(found.TryTake(list, 6000))
+            Assert.Equal("0x000042", Assert.Single(list.MasterDiscoveryGet).DeviceID)
+        End Using
+    End Sub
+
     ''' <summary>Test helper: a UDP master behind the CI_LLI calls that answers on a thread of its
     ''' own: CONNECT, DISCONNECT and IDLE ok, GETPORTCONFIG with result 1, DSCONTENTSETSTART with
     ''' a buffer of 256 and segments of 4 bytes, and the last DSCONTENTSET with SetResult; it keeps
