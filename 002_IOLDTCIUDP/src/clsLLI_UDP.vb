@@ -340,7 +340,7 @@ Public Class clsLLI_UDP
                     End If
 
                 End If
-                If IOLMaster.MasterDiscoveryGet(j).DeviceID = "" Then
+                If IOLMaster.MasterDiscoveryGet(j).DeviceID = "" And Not IOLMaster.MasterDiscoveryGet(j).multipleIP Then
                     ready = False
                 End If
             End If

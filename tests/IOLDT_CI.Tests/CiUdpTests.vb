@@ -106,6 +106,26 @@ Public Class CiUdpTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Scan_TwoMastersShareAnAddress_TheScanEndsWithBoth()
+        Dim found As New Concurrent.BlockingCollection(Of CI_LLI.clsMasterDiscoveryList)
+        Lli.Value.LLI_MasterDiscoveryGetReq("127.0.0.8", New CI_LLI.clsMasterDiscoveryList, Sub(l As CI_LLI.clsMasterDiscoveryList) found.Add(l))
+        ShortDiscoveryAnswer(1, "127.0.0.8")
+        ShortDiscoveryAnswer(2, "127.0.0.8")
+        Dim list As CI_LLI.clsMasterDiscoveryList = Nothing
+        Dim boxes As Integer = 0
+        For i As Integer = 1 To 60
+            If found.TryTake(list, 100) Then Exit For
+            For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray
+                f.Invoke(Sub() f.Close()) ' the message about the shared address
+                boxes += 1
+            Next
+        Next
+        Assert.NotNull(list)
+        Assert.Equal(1, boxes)
+        Assert.Equal({True, True}, list.MasterDiscoveryGet.Select(Function(m) m.multipleIP).ToArray)
+    End Sub
+
     ''' <summary>Test helper: a UDP master behind the CI_LLI calls that answers on a thread of its
     ''' own: CONNECT, DISCONNECT and IDLE ok, GETPORTCONFIG with result 1, DSCONTENTSETSTART with
     ''' a buffer of 256 and segments of 4 bytes, and the last DSCONTENTSET with SetResult; it keeps
