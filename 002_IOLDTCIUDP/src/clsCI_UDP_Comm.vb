@@ -165,6 +165,7 @@ Public Class clsCI_UDP_Comm
                     PData(0) = New IOLDT_CI.CI.clsProcessData
                     ReDim PData(0).data(Length - 1)
                     Array.ConstrainedCopy(request, 5, PData(0).data, 0, Length)
+                    PData(0).Port = readPort
                     PData(0).PDvalid = True ' not given in request, assume True
                     If Not IsNothing(D_IOL_ReadProcessDataOutputsCon) Then
                         D_IOL_ReadProcessDataOutputsCon(PData, IOLDT_CI.CI.eError.ok)

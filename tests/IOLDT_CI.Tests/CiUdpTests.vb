@@ -127,9 +127,9 @@ Public Class CiUdpTests
     End Sub
 
     ''' <summary>Test helper: a UDP master behind the CI_LLI calls that answers on a thread of its
-    ''' own: CONNECT, DISCONNECT and IDLE ok, GETPORTCONFIG with result 1, DSCONTENTSETSTART with
-    ''' a buffer of 256 and segments of 4 bytes, and the last DSCONTENTSET with SetResult; it keeps
-    ''' each segment's length.</summary>
+    ''' own: CONNECT, DISCONNECT and IDLE ok, GETPORTCONFIG with result 1, READPROCESSOUTPUTS of
+    ''' one port with the output byte &H55, DSCONTENTSETSTART with a buffer of 256 and segments of 4
+    ''' bytes, and the last DSCONTENTSET with SetResult; it keeps each segment's length.</summary>
     Private Class UdpMaster
         Inherits ServedLinkDouble
         Public ReadOnly Segments As New Concurrent.ConcurrentQueue(Of Integer)
@@ -142,6 +142,8 @@ Public Class CiUdpTests
                     r = {6, 0, 2, f(3), 0, 0}
                 Case &H10
                     r = New Byte() {37, 0, 2, &H10, f(4), 1}.Concat(New Byte(30) {}).ToArray
+                Case &HD
+                    r = {6, 0, 2, &HD, f(4), &H55}
                 Case &H18
                     r = {10, 0, 2, &H18, f(4), 0, 0, 1, 4, 0}
                 Case &H17
@@ -171,6 +173,17 @@ Public Class CiUdpTests
         Dim a As String = Nothing
         Assert.True(answers.TryTake(a, 3000))
         Assert.Equal("1 " & CInt(CI.eError.master_error), a)
+        udp.IOL_DisconnectReq()
+    End Sub
+
+    <Fact>
+    Public Sub ReadOutputs_OnePort_ReportsThatPort()
+        Dim answers As New Concurrent.BlockingCollection(Of String)
+        Dim udp As IOLDT_CIUDP.clsCI_UDP = Connected(New UdpMaster, answers)
+        udp.IOL_ReadProcessDataOutputsReq(2, Sub(ByRef pd() As CI.clsProcessData, ByRef e As CI.eError) answers.Add(pd(0).Port & " " & BitConverter.ToString(pd(0).data)))
+        Dim a As String = Nothing
+        Assert.True(answers.TryTake(a, 3000))
+        Assert.Equal("2 55", a)
         udp.IOL_DisconnectReq()
     End Sub
 
