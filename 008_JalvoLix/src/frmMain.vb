@@ -483,8 +483,9 @@ Partial Public Class frmMain
                     Me.Text = "IO-Link Device Tool : " & GetFile(Project.ProjectRelatedPath)
                     INI.AddLastOpen(Project.ProjectRelatedPath)
                     MenueControl()
-                    ' A file that fails to load is also removed from the recent list.
-                    If TOPO.Load_Topologie(TreeViewTopologie, Project.ProjectRelatedPath) = False Then MsgBox(msg("NotValidProjectFormat1"), MsgBoxStyle.Exclamation) : INI.DeleteLastOpen(i) : MenueControl()
+                    ' A file that fails to load is also removed from the recent list, and its path is cleared so
+                    ' the project is not treated as saved to that file.
+                    If TOPO.Load_Topologie(TreeViewTopologie, Project.ProjectRelatedPath) = False Then MsgBox(msg("NotValidProjectFormat1"), MsgBoxStyle.Exclamation) : Project.ProjectRelatedPath = "" : INI.DeleteLastOpen(i) : MenueControl()
                 Else
                     MsgBox(msg("ErrorFileMoved"), MsgBoxStyle.Exclamation)
                     INI.DeleteLastOpen(i)

@@ -88,6 +88,30 @@ Public Class MainWindowJobTests
         End Using
     End Sub
 
+    ''' <summary>A recent project file that fails to load is not saved over.</summary>
+    <Fact>
+    Public Sub RecentProjectThatFailsToLoadIsNotSavedOver()
+        Using s As New GuiSession
+            Assert.True(s.Run("/DEMO").WaitForExit(60000), "install run did not end")
+            Dim other = Path.Combine(s.AppDir, "Projects", "Other.xml"), plant = Path.Combine(s.AppDir, "Projects", "Plant.xml")
+            File.WriteAllText(other, "<Notes>other</Notes>")
+            File.WriteAllText(plant, "<Notes>keep me</Notes>")
+            Dim ini = Path.Combine(s.AppDir, "IO-Link Device Tool INI.xml")
+            File.WriteAllText(ini, File.ReadAllText(ini).Replace("<Projects_SA />", "<Projects_SA /><ProjectsLastOpen><ProjectLastOpen Path=""" & other &
+                              """ /><ProjectLastOpen Path=""" & plant & """ /></ProjectsLastOpen>"), Text.Encoding.Unicode)
+            s.Run("")
+            s.LogIn()
+            s.Click(28, 14)     ' File
+            s.Click(80, 156)    ' 2 Plant.xml
+            Assert.NotNull(s.WaitForMessage("The project file has an unknown format."))
+            s.XDoTool("key Return")
+            s.Click(28, 14)
+            s.Click(66, 84)     ' Save
+            s.XDoTool("key Escape")
+            Assert.Equal("<Notes>keep me</Notes>", File.ReadAllText(plant))
+        End Using
+    End Sub
+
     Private Shared Sub ChangeLogin(s As GuiSession, password As String)
         s.Click(88, 14)     ' Options
         s.Click(138, 68)    ' Change login
