@@ -483,9 +483,9 @@ Partial Public Class frmMain
                     Me.Text = "IO-Link Device Tool : " & GetFile(Project.ProjectRelatedPath)
                     INI.AddLastOpen(Project.ProjectRelatedPath)
                     MenueControl()
-                    ' A file that fails to load is also removed from the recent list, and its path is cleared so
-                    ' the project is not treated as saved to that file.
-                    If TOPO.Load_Topologie(TreeViewTopologie, Project.ProjectRelatedPath) = False Then MsgBox(msg("NotValidProjectFormat1"), MsgBoxStyle.Exclamation) : Project.ProjectRelatedPath = "" : INI.DeleteLastOpen(i) : MenueControl()
+                    ' A file that fails to load is also removed from the recent list (AddLastOpen has moved it to
+                    ' the top), and its path is cleared so the project is not treated as saved to that file.
+                    If TOPO.Load_Topologie(TreeViewTopologie, Project.ProjectRelatedPath) = False Then MsgBox(msg("NotValidProjectFormat1"), MsgBoxStyle.Exclamation) : Project.ProjectRelatedPath = "" : INI.DeleteLastOpen(0) : MenueControl()
                 Else
                     MsgBox(msg("ErrorFileMoved"), MsgBoxStyle.Exclamation)
                     INI.DeleteLastOpen(i)

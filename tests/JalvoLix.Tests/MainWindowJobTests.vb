@@ -88,7 +88,7 @@ Public Class MainWindowJobTests
         End Using
     End Sub
 
-    ''' <summary>A recent project file that fails to load is not saved over.</summary>
+    ''' <summary>A recent project file that fails to load is not saved over, and it leaves the recent list.</summary>
     <Fact>
     Public Sub RecentProjectThatFailsToLoadIsNotSavedOver()
         Using s As New GuiSession
@@ -109,6 +109,10 @@ Public Class MainWindowJobTests
             s.Click(66, 84)     ' Save
             s.XDoTool("key Escape")
             Assert.Equal("<Notes>keep me</Notes>", File.ReadAllText(plant))
+            s.Click(28, 14)
+            s.Click(60, 40)     ' New, which writes the INI: only the other project is left in the recent list
+            Assert.True(GuiSession.WaitUntil(Function() Not File.ReadAllText(ini).Contains(plant)))
+            Assert.Contains(other, File.ReadAllText(ini))
         End Using
     End Sub
 
