@@ -417,8 +417,8 @@ NextElement:
     End Function
     ''' <summary>
     ''' Returns FindAttr of the first node selected by XMLpath, or of the first whose WhereAttr
-    ''' equals WhereAttrValue when WhereAttr is given. Returns "" when no node matches or FindAttr
-    ''' is empty.
+    ''' equals WhereAttrValue when WhereAttr is given. Returns "" when no node matches, FindAttr
+    ''' is empty or the node lacks it.
     ''' </summary>
     Public Function GetAttributeValue(ByRef XMLstr As String, ByVal XMLpath As String, _
                         ByVal WhereAttr As String, _
@@ -461,9 +461,7 @@ NextElement:
                 Loop
 
                 If r = True Then
-                    If FindAttr <> "" Then
-                        ' The matched node must carry FindAttr; otherwise SelectSingleNode returns
-                        ' Nothing and reading Value throws.
+                    If FindAttr <> "" AndAlso IsNothing(xp.Current.SelectSingleNode("@" & FindAttr)) = False Then
                         GetAttributeValue = xp.Current.SelectSingleNode("@" & FindAttr).Value
                         Exit Function
                     End If

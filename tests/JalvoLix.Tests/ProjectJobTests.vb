@@ -65,6 +65,11 @@ Public Class ProjectJobTests
     End Sub
 
     <Fact>
+    Public Sub XmlAttributeValueOfAMatchedNodeWithoutTheAttributeIsEmpty()
+        Assert.Equal("", New clsXML().GetAttributeValue("<L><T id=""b"" /></L>", "//T", "id", "b", "v"))
+    End Sub
+
+    <Fact>
     Public Sub TextsOfALanguageTheDescriptionLacksAreThePrimaryLanguageOnes()
         Dim etc As New clsIODD.s_ExternalTextCollection
         etc.Language = {New clsIODD.s_Language With {.xmllang = "en", .Text = {New clsIODD.s_Text With {.id = "TI_Name", .value = "Sensor"}}},
