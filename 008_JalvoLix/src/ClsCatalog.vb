@@ -7,7 +7,7 @@ Public Class ClsCatalog
     Public xmlns As String
     Public xsischemaLocation As String
 
-    Public DocumentInfo As s_DocumentInfo
+    Public DocumentInfo As New s_DocumentInfo
     Class s_DocumentInfo
         Public version As String = ""
         Public releaseDate As Date = GetDateAndTimeFromString("1.1.2000")
@@ -1154,7 +1154,7 @@ Public Class ClsCatalog
                             ' keys that DeleteIOLD and GetDevTypeFromNodeName split on
                             ' underscores.
                             For j As Integer = 0 To iod.DeviceIdentity.DeviceVariantCollection.Length - 1
-                                Dim U As Integer = Ctg.IOL_Devices.Length
+                                Dim U As Integer = If(IsNothing(Ctg.IOL_Devices), 0, Ctg.IOL_Devices.Length)
                                 ReDim Preserve Ctg.IOL_Devices(U)
                                 Ctg.IOL_Devices(U) = New s_Device
                                 With Ctg.IOL_Devices(U)

@@ -88,6 +88,17 @@ Public Class MainWindowJobTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub DeviceDescriptionFoundWithoutACatalogFileIsCatalogued()
+        Using s As New GuiSession
+            Dim catalog = Path.Combine(s.AppDir, "Devices", "IO-Link Device Tool Catalog.xml")
+            File.Delete(catalog)
+            WriteIODD(Path.Combine(s.AppDir, "Devices", "IO-Link"))
+            Assert.True(s.Run("/DEMO").WaitForExit(60000), "install run did not end")
+            Assert.Contains("Test Sensor TS-1", File.ReadAllText(catalog))
+        End Using
+    End Sub
+
     ''' <summary>A recent project file that fails to load is not saved over, and it leaves the recent list.</summary>
     <Fact>
     Public Sub RecentProjectThatFailsToLoadIsNotSavedOver()
