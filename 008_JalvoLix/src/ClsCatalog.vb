@@ -3,9 +3,10 @@ Imports System.Xml
 Public Class ClsCatalog
 
 
-    Public xmlnsxsi As String
-    Public xmlns As String
-    Public xsischemaLocation As String
+    ' The catalog's own namespaces, also written when no catalog file was there to read them from.
+    Public xmlnsxsi As String = "http://www.w3.org/2001/XMLSchema-instance"
+    Public xmlns As String = "urn:IO-Link-Device-Tool:Catalog"
+    Public xsischemaLocation As String = "urn:IO-Link-Device-Tool:Catalog IO-Link Device Tool Catalog.xsd"
 
     Public DocumentInfo As New s_DocumentInfo
     Class s_DocumentInfo

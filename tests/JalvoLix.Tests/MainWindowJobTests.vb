@@ -95,7 +95,7 @@ Public Class MainWindowJobTests
             File.Delete(catalog)
             WriteIODD(Path.Combine(s.AppDir, "Devices", "IO-Link"))
             Assert.True(s.Run("/DEMO").WaitForExit(60000), "install run did not end")
-            Assert.Contains("Test Sensor TS-1", File.ReadAllText(catalog))
+            Assert.Contains("Test Sensor TS-1", XDocument.Load(catalog).ToString())    ' a catalog the next start reads
         End Using
     End Sub
 
