@@ -78,8 +78,9 @@ Public Class ClsTopSubnetTCP
             InDataLength = 0
             Return True
         Catch
+            ' m_Server stays Nothing when its local port is already in use.
             m_Client.Close()
-            m_Server.Close()
+            If Not IsNothing(m_Server) Then m_Server.Close()
             m_Client = Nothing
             m_Server = Nothing
             Return False

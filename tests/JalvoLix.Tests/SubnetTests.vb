@@ -55,4 +55,12 @@ Public Class SubnetTests
             End Try
         End Using
     End Sub
+
+    <Fact>
+    Public Sub UdpMaster_LocalPortInUse_DoesNotGoOnline()
+        Using busy As New Net.Sockets.Socket(Net.Sockets.AddressFamily.InterNetwork, Net.Sockets.SocketType.Dgram, Net.Sockets.ProtocolType.Udp) With {.ExclusiveAddressUse = True}
+            busy.Bind(New Net.IPEndPoint(Net.IPAddress.Any, 2000))
+            Assert.False(MasterOn(New ClsTopSubnetTCP, "127.0.0.4").GoOnline())
+        End Using
+    End Sub
 End Class
