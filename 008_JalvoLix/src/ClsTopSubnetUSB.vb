@@ -92,7 +92,11 @@ Public Class ClsTopSubnetUSB
 
                             myUSBPort.Length = myUSBPort.ReceiveBuffer(0) + 256 * myUSBPort.ReceiveBuffer(1)
                             AvailableData -= 5
-                            If AvailableData >= myUSBPort.Length - 5 Then
+                            If myUSBPort.Length < 5 OrElse myUSBPort.Length > myUSBPort.ReceiveBuffer.Length Then
+                                ' a length below the header's own 5 bytes or beyond the buffer is no telegram:
+                                ' the header is dropped, as on the UDP route
+                                myUSBPort.Length = 0
+                            ElseIf AvailableData >= myUSBPort.Length - 5 Then
                                 '
                                 ' Rest lesen
                                 '

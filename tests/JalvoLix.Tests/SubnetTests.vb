@@ -63,4 +63,43 @@ Public Class SubnetTests
             Assert.False(MasterOn(New ClsTopSubnetTCP, "127.0.0.4").GoOnline())
         End Using
     End Sub
+
+    <Runtime.InteropServices.DllImport("libc")> Private Shared Function posix_openpt(ByVal flags As Integer) As Integer
+    End Function
+    <Runtime.InteropServices.DllImport("libc")> Private Shared Function grantpt(ByVal fd As Integer) As Integer
+    End Function
+    <Runtime.InteropServices.DllImport("libc")> Private Shared Function unlockpt(ByVal fd As Integer) As Integer
+    End Function
+    <Runtime.InteropServices.DllImport("libc")> Private Shared Function ptsname(ByVal fd As Integer) As IntPtr
+    End Function
+    <Runtime.InteropServices.DllImport("libc")> Private Shared Function symlink(ByVal target As String, ByVal path As String) As Integer
+    End Function
+    <Runtime.InteropServices.DllImport("libc")> Private Shared Function write(ByVal fd As Integer, ByVal buf() As Byte, ByVal n As IntPtr) As IntPtr
+    End Function
+    <Runtime.InteropServices.DllImport("libc")> Private Shared Function close(ByVal fd As Integer) As Integer
+    End Function
+
+    ''' <summary>
+    ''' The serial route on a pseudo-terminal of the test's own: a header whose length is below its
+    ''' own 5 bytes is no telegram, and the write confirmation after it still reaches the master.
+    ''' </summary>
+    <Fact>
+    Public Sub SerialMaster_AHeaderOfNoTelegram_TheNextTelegramStillArrives()
+        Dim fd As Integer = posix_openpt(&H102) ' O_RDWR | O_NOCTTY
+        grantpt(fd) : unlockpt(fd)
+        Dim port As String = StandIn.PortName(6)
+        Assert.Equal(0, symlink(Runtime.InteropServices.Marshal.PtrToStringAnsi(ptsname(fd)), port))
+        Dim subnet As New ClsTopSubnetUSB
+        Try
+            Dim m As ClsTopMasterUSB = MasterOn(subnet, port)
+            Assert.True(m.GoOnline())
+            Dim b() As Byte = {2, 0, 0, 0, 0, 5, 0, 0, 8, 0}
+            write(fd, b, New IntPtr(b.Length))
+            Assert.True(GuiSession.WaitUntil(Function() m.ReadMessages() <> ""))
+        Finally
+            subnet.GoOffline(port)
+            close(fd)
+            File.Delete(port)
+        End Try
+    End Sub
 End Class
