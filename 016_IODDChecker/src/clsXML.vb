@@ -530,8 +530,7 @@ Leave:
         XPathNodeIterator = XPathNav.Select(XMLpath, XMLNamespaceMngr)
 
         Dim Found As Boolean = False
-        ' A node without WhereAttr is passed over. The matched node must carry FindAttr, because
-        ' its value is read without testing for Nothing.
+        ' A node without WhereAttr is passed over. A matched node without FindAttr gives "".
         Do While XPathNodeIterator.MoveNext()
             'find XML elem in the IODD        
             If WhereAttr <> "" Then
@@ -548,7 +547,7 @@ Leave:
 
         ' Parsed as Found And (FindAttr <> ""), so "" is returned when nothing matched or FindAttr
         ' is empty.
-        If Found And FindAttr = "" = False Then
+        If Found And FindAttr = "" = False AndAlso IsNothing(XPathNodeIterator.Current.SelectSingleNode("@" & FindAttr)) = False Then
             'find the given attribute in the XML element
             Return XPathNodeIterator.Current.SelectSingleNode("@" & FindAttr).Value
         End If

@@ -288,5 +288,7 @@ Public Class XmlPathTests
     Sub AttributeValuePassesOverAnElementWithoutTheWhereAttribute()
         Dim s As String = "<IODevice xmlns=""http://www.io-link.com/IODD/2010/10""><Text value=""a""/><Text id=""T2"" value=""b""/></IODevice>"
         Assert.Equal("b", New clsXML().GetAttributeValue(s, "//iodd:Text", "id", "T2", "value"))
+        ' the matched element without the attribute asked for
+        Assert.Equal("", New clsXML().GetAttributeValue(s, "//iodd:Text", "id", "T2", "lang"))
     End Sub
 End Class
