@@ -19,6 +19,17 @@ Public Class CatalogTests
         Return F
     End Function
 
+    ''' <summary>
+    ''' A new repository holding a copy of the shipped masters (Devices\Master).
+    ''' </summary>
+    Private Shared Function ShippedMasters() As String
+        Dim Repo As String = NewFolder()
+        For Each F As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Devices", "Master"))
+            File.Copy(F, Path.Combine(Repo, Path.GetFileName(F)))
+        Next
+        Return Repo
+    End Function
+
     Private Shared Function CatalogNames(ByVal UI As CatalogUIInterface) As List(Of String)
         Dim Names As New List(Of String)
         Dim Key As String = "D_0"
@@ -195,10 +206,7 @@ Public Class CatalogTests
     <Fact>
     Public Sub MasterCatalog_LoadsIOLMAndFindsItById_ImportsAndDeletes()
         Dim Shipped As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Devices", "Master")
-        Dim Repo As String = NewFolder()
-        For Each F As String In Directory.GetFiles(Shipped)
-            File.Copy(F, Path.Combine(Repo, Path.GetFileName(F)))
-        Next
+        Dim Repo As String = ShippedMasters()
 
         Dim BL As MasterCatalogBLInterface = New clsMasterCatalog(Repo, clsText.e_Language.de)
         Assert.Equal(2, BL.MasterTypes.Length)
@@ -227,10 +235,7 @@ Public Class CatalogTests
     ''' </summary>
     <Fact>
     Public Sub MasterCatalog_DeleteOfAnUndeletableFile_EndsAndKeepsTheMaster()
-        Dim Repo As String = NewFolder()
-        For Each F As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Devices", "Master"))
-            File.Copy(F, Path.Combine(Repo, Path.GetFileName(F)))
-        Next
+        Dim Repo As String = ShippedMasters()
         Dim Cat As New clsMasterCatalog(Repo, clsText.e_Language.en)
         Dim Key As String = "M_" & Array.FindIndex(Cat.MasterTypes, Function(M) M.DocumentInfo.fileName = MasterFile)
         Dim Locked As String = Path.Combine(Repo, MasterFile)
@@ -248,10 +253,7 @@ Public Class CatalogTests
 
     <Fact>
     Public Sub MasterCatalog_DropsIOLMWithOtherHeader()
-        Dim Repo As String = NewFolder()
-        For Each F As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Devices", "Master"))
-            File.Copy(F, Path.Combine(Repo, Path.GetFileName(F)))
-        Next
+        Dim Repo As String = ShippedMasters()
         File.Copy(Path.Combine(DataDir("Master"), "IOLDT-BadHeader-20200101-IOLM1.3.xml"), Path.Combine(Repo, "IOLDT-BadHeader-20200101-IOLM1.3.xml"))
 
         Dim Cat As New clsMasterCatalog(Repo, clsText.e_Language.en)
